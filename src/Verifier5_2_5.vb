@@ -1,0 +1,64 @@
+Imports DocumentFormat.OpenXml.Wordprocessing
+Imports Zalrovan.Mos.Mos2019.Core
+
+Public Class Verifier5_2_5
+    Inherits Mos2019.Core.AbstractWordprocessingDocumentVerifier
+
+    Private Const TargetText As String = "日本の文化遺産"
+
+    Protected Overrides Function VerifyInner() As Boolean
+
+        '一本目の表を取得
+        Dim work1 As Table = WorkDocument.GetTables.FirstOrDefault(Function(t) t.Descendants(Of Text).Where(Function(te) te.Text.Equals(TargetText)).Count > 0)
+        '二本目の表を取得
+        Dim work2 As Table = AnswerDocument.GetTables.Where(Function(t) t.Descendants(Of Text).Where(Function(te) te.Text.Equals(TargetText)).Count > 0).FirstOrDefault()
+
+
+        If Not IsSameTableHeader(work1, work2) Then
+            Return False
+        End If
+
+        Return True
+
+    End Function
+
+    ''' <summary>
+    ''' 二つの表の繰り返し行設定が同じかを検証します
+    ''' </summary>
+    Private Function IsSameTableHeader(workTable As Table, answerTable As Table) As Boolean
+        ' Only direct rows are compared, paired by index.
+        Dim work = workTable.Elements(Of TableRow)()
+        Dim answer = answerTable.Elements(Of TableRow)()
+
+        '行数が違えば誤り
+        If Not work.Count = answer.Count Then
+            Return False
+        End If
+
+        For i As Integer = 0 To work.Count - 1
+            Dim workRow As TableRow = work(i)
+            Dim answerRow As TableRow = answer(i)
+
+            'どちらか片方にだけ行の詳細がある場合
+            If workRow.TableRowProperties Is Nothing Xor answerRow.TableRowProperties Is Nothing Then
+                Return False
+            End If
+            'どちらにも行の詳細がない場合はスルー
+            If workRow.TableRowProperties Is Nothing AndAlso answerRow.TableRowProperties Is Nothing Then
+                Continue For
+            End If
+
+            Dim workTableHeader = workRow.TableRowProperties.Elements(Of TableHeader).FirstOrDefault()
+            Dim answerTableHeader = answerRow.TableRowProperties.Elements(Of TableHeader).FirstOrDefault()
+
+            'どちらか片方にだけテーブルヘッダーがある場合はエラー
+            If workTableHeader Is Nothing Xor answerTableHeader Is Nothing Then
+                Return False
+            End If
+
+        Next
+
+        Return True
+    End Function
+
+End Class
