@@ -29,8 +29,8 @@ Public Class Verifier1_4_1
         Dim ansAnstShTree As ShapeTree = answerLayParts.RootElement.Elements(Of ShapeTree).FirstOrDefault()
         ' Shapes are matched by their position in the shape tree, so order matters as well as
         ' count.
-        Dim worShapes As IEnumerable(Of Shape) = worAnstShTree.Elements(Of Shape)()
-        Dim ansShapes As IEnumerable(Of Shape) = ansAnstShTree.Elements(Of Shape)()
+        Dim worShapes As IEnumerable(Of DocumentFormat.OpenXml.Office.Drawing.Shape) = worAnstShTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)()
+        Dim ansShapes As IEnumerable(Of DocumentFormat.OpenXml.Office.Drawing.Shape) = ansAnstShTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)()
 
         Dim cworShapes As Integer = worShapes.Count
         Dim cansShapes As Integer = ansShapes.Count

@@ -98,8 +98,8 @@ Public Class Verifier2_3_5
         If textBoxContent.Elements(Of Paragraph).IndexOf(paraPicture) <> textBoxContentAnswer.Elements(Of Paragraph)().IndexOf(paraPictureAnswer) Then Return False
 
         '図参照
-        Dim blip As Drawing.Pictures.BlipFill = drawing.Descendants(Of Drawing.Pictures.BlipFill).LastOrDefault
-        Dim blipAnswer As Drawing.Pictures.BlipFill = drawingAnswer.Descendants(Of Drawing.Pictures.BlipFill).LastOrDefault
+        Dim blip As DocumentFormat.OpenXml.Drawing.Pictures.BlipFill = drawing.Descendants(Of DocumentFormat.OpenXml.Drawing.Pictures.BlipFill).LastOrDefault
+        Dim blipAnswer As DocumentFormat.OpenXml.Drawing.Pictures.BlipFill = drawingAnswer.Descendants(Of DocumentFormat.OpenXml.Drawing.Pictures.BlipFill).LastOrDefault
 
         '図情報
         Dim imagePart As System.IO.Packaging.ZipPackagePart = GetMainDocumentImagePart(WorkDocument.Document.MainDocumentPart, blip.Blip.Embed)

@@ -136,13 +136,13 @@ Public Class Verifier5_1_1
 
     Protected Overrides Function VerifyInner() As Boolean
         ' The learner's picture is found by its name "Picture 3". Without it the task fails.
-        Dim wkNVPR As NonVisualDrawingProperties = WorkDocument.Body.Descendants(Of NonVisualDrawingProperties) _
+        Dim wkNVPR As DocumentFormat.OpenXml.Drawing.Pictures.NonVisualDrawingProperties = WorkDocument.Body.Descendants(Of DocumentFormat.OpenXml.Drawing.Pictures.NonVisualDrawingProperties) _
             .FirstOrDefault(Function(cnvpr) "Picture 3".Equals(cnvpr.Name.Value))
         If wkNVPR Is Nothing Then
             Return False
         End If
 
-        Dim ansNVPR As NonVisualDrawingProperties = AnswerDocument.Body.Descendants(Of NonVisualDrawingProperties) _
+        Dim ansNVPR As DocumentFormat.OpenXml.Drawing.Pictures.NonVisualDrawingProperties = AnswerDocument.Body.Descendants(Of DocumentFormat.OpenXml.Drawing.Pictures.NonVisualDrawingProperties) _
             .FirstOrDefault(Function(cnvpr) "Picture 3".Equals(cnvpr.Name.Value))
 
         Dim wkPic As Picture = wkNVPR.Ancestors(Of Picture).FirstOrDefault()

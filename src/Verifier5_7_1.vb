@@ -34,8 +34,8 @@ Public Class Verifier5_7_1
         Dim answerShapeTree As ShapeTree = answerSmrtArtlayoutPart.RootElement.Elements(Of ShapeTree).FirstOrDefault()
 
         ' Only direct Shape children of the shape tree are compared, matched by position.
-        Dim workSp As IEnumerable(Of Shape) = workShapeTree.Elements(Of Shape)
-        Dim answerSp As IEnumerable(Of Shape) = answerShapeTree.Elements(Of Shape)
+        Dim workSp As IEnumerable(Of DocumentFormat.OpenXml.Office.Drawing.Shape) = workShapeTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)
+        Dim answerSp As IEnumerable(Of DocumentFormat.OpenXml.Office.Drawing.Shape) = answerShapeTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)
 
         Dim workSpCounnt = workSp.Count
         Dim answerSpCounnt = answerSp.Count
@@ -45,12 +45,12 @@ Public Class Verifier5_7_1
         End If
         Dim spCounnt As Integer = answerSpCounnt - 1
 
-        Dim workPs As IEnumerable(Of Drawing.Paragraph)
-        Dim answerPs As IEnumerable(Of Drawing.Paragraph)
+        Dim workPs As IEnumerable(Of DocumentFormat.OpenXml.Drawing.Paragraph)
+        Dim answerPs As IEnumerable(Of DocumentFormat.OpenXml.Drawing.Paragraph)
 
         For c = 0 To spCounnt
-            workPs = workSp(c).Descendants(Of Drawing.Paragraph)
-            answerPs = answerSp(c).Descendants(Of Drawing.Paragraph)
+            workPs = workSp(c).Descendants(Of DocumentFormat.OpenXml.Drawing.Paragraph)
+            answerPs = answerSp(c).Descendants(Of DocumentFormat.OpenXml.Drawing.Paragraph)
             Dim workPsCount = workPs.Count
             Dim answerPsCount = answerPs.Count
 
