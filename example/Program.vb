@@ -6,7 +6,7 @@ Imports Zalrovan.Mos.Mos2019.Core
 Module Program
 
     Private Const Usage As String =
-        "usage: verify X_Y_Z work.docx answer.docx [--mode Edit|Quality|RestoreCheck]"
+        "usage: verify X_Y_Z work.docx answer.docx [--mode Edit|Quality|RestoreCheck] [--show-comments true|false]"
 
     Function Main(args As String()) As Integer
         Dim arguments As New List(Of String)(args)
@@ -19,6 +19,16 @@ Module Program
             arguments.RemoveRange(modeIndex, 2)
         End If
         TestManager.Instance.CurrentTestContent.TestMode = mode
+        ' 学習者が閉じたときに Word がコメントを表示していたか（既定は表示）
+        Dim showIndex As Integer = arguments.IndexOf("--show-comments")
+        If showIndex >= 0 Then
+            Dim showComments As Boolean
+            If showIndex + 1 >= arguments.Count OrElse Not Boolean.TryParse(arguments(showIndex + 1), showComments) Then
+                Return Fail()
+            End If
+            Zalrovan.Mos.Mos2019.WorkOfficeManager.LastStatus.ShowComments = showComments
+            arguments.RemoveRange(showIndex, 2)
+        End If
 
         If arguments.Count = 4 AndAlso arguments(0) = "verify" Then
             Dim verifierType As Type = GetType(Zalrovan.Mos.Word2019.Verifier3_1_2).Assembly.GetType("Zalrovan.Mos.Word2019.Verifier" & arguments(1))
