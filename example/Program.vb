@@ -2,11 +2,13 @@ Imports Zalrovan.Mos.Mos2019.Core
 
 ''' <summary>
 ''' 練習プログラムの役を務める例: 試験モードを設定し、課題の検証クラスを作って文書を渡し、結果を表示します。
+''' settings では課題の設定ワーカーを作り、手順（バックアップ、クリア、復元、バックアップの破棄）を順に行います。
 ''' </summary>
 Module Program
 
     Private Const Usage As String =
-        "usage: verify X_Y_Z work.docx answer.docx [--mode Edit|Quality|RestoreCheck]"
+        "usage: verify X_Y_Z work.docx answer.docx [--mode Edit|Quality|RestoreCheck]" & vbLf &
+        "       settings X_Y_Z backup|remove|restore|remove-backup [...] RepeatLesson|RestoreDecision [--mode Edit|Quality|RestoreCheck]"
 
     Function Main(args As String()) As Integer
         Dim arguments As New List(Of String)(args)
@@ -32,7 +34,40 @@ Module Program
             Console.WriteLine(If(result, "PASS", "FAIL"))
             Return If(result, 0, 1)
         End If
+
+        If arguments.Count >= 4 AndAlso arguments(0) = "settings" Then
+            Return RunSettings(arguments(1), arguments.GetRange(2, arguments.Count - 3), arguments.Last())
+        End If
         Return Fail()
+    End Function
+
+    ''' <summary>
+    ''' 設定ワーカーの手順を、1つのワーカーで順に行います（レジストリのワーカーはバックアップをメモリに持つため）
+    ''' </summary>
+    Private Function RunSettings(id As String, steps As List(Of String), modeName As String) As Integer
+        Dim workerType As Type = GetType(Zalrovan.Mos.Word2019.Verifier3_1_2).Assembly.GetType("Zalrovan.Mos.Word2019.SettingsWorker" & id)
+        Dim mode As AbstractSettingsWorker.RestoreMode
+        If workerType Is Nothing OrElse Not [Enum].TryParse(modeName, mode) OrElse
+           steps.Except({"backup", "remove", "restore", "remove-backup"}).Any() Then
+            Return Fail()
+        End If
+        Dim worker = CType(Activator.CreateInstance(workerType), AbstractSettingsWorker)
+        For Each [step] As String In steps
+            ' 手順の例外は標準エラーに出して終了します
+            Try
+                Select Case [step]
+                    Case "backup" : worker.BackupSettings(mode)
+                    Case "remove" : worker.RemoveSettings()
+                    Case "restore" : worker.RestoreSettings(mode)
+                    Case "remove-backup" : worker.RemoveBackupSettings(mode)
+                End Select
+            Catch ex As Exception
+                Console.Error.WriteLine(ex)
+                Return 1
+            End Try
+            Console.WriteLine([step] & " done")
+        Next
+        Return 0
     End Function
 
     Private Function Fail() As Integer
