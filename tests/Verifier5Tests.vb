@@ -1,0 +1,157 @@
+Imports DocumentFormat.OpenXml.Packaging
+
+''' <summary>
+''' One test per grader of chapter 5: the model answer passes, a work with the exercise's mistake fails.
+''' </summary>
+Public Class Verifier5Tests
+
+    ''' <summary>A part of type T under the main part, written from XML.</summary>
+    Private Function Part(Of T As {OpenXmlPart, IFixedContentTypePart})(xml As String) As Action(Of MainDocumentPart)
+        Return Sub(m) WritePart(m.AddNewPart(Of T)(), xml)
+    End Function
+
+    ''' <summary>A paragraph holding one inline drawing named name, whose graphic data of uri holds graphic.</summary>
+    Private Function Inline(name As String, uri As String, graphic As String) As String
+        Return "<w:p><w:r><w:drawing><wp:inline><wp:extent cx=""1"" cy=""1""/><wp:docPr id=""1"" name=""" & name &
+               """/><a:graphic><a:graphicData uri=""http://schemas." & uri & """>" & graphic &
+               "</a:graphicData></a:graphic></wp:inline></w:drawing></w:r></w:p>"
+    End Function
+
+    ''' <summary>A picture named name whose image layer holds effect.</summary>
+    Private Function Pic(name As String, effect As String) As String
+        Return Inline(name, "openxmlformats.org/drawingml/2006/picture",
+                      "<pic:pic><pic:nvPicPr><pic:cNvPr id=""1"" name=""" & name & """/><pic:cNvPicPr/></pic:nvPicPr><pic:blipFill><a:blip><a:extLst>" &
+                      "<a:ext uri=""{BEBA8EAE-BF5A-486C-A8C5-ECC9F3942E4B}""><a14:imgProps><a14:imgLayer><a14:imgEffect>" & effect &
+                      "</a14:imgEffect></a14:imgLayer></a14:imgProps></a:ext></a:extLst></a:blip></pic:blipFill><pic:spPr/></pic:pic>")
+    End Function
+
+    ''' <summary>A paragraph of runs, with paragraph properties.</summary>
+    Private Function Para(pPr As String, ParamArray runs As String()) As String
+        Return "<w:p><w:pPr>" & pPr & "</w:pPr>" & String.Concat(runs) & "</w:p>"
+    End Function
+
+    ''' <summary>A run of text.</summary>
+    Private Function R(text As String, Optional rPr As String = "") As String
+        Return "<w:r><w:rPr>" & rPr & "</w:rPr><w:t>" & text & "</w:t></w:r>"
+    End Function
+
+    ''' <summary>A table of rows; each row's cells are given as "text|tcPr|pPr" separated by "^".</summary>
+    Private Function Tbl(ParamArray rows As String()) As String
+        Return "<w:tbl>" & String.Concat(rows.Select(Function(row) "<w:tr>" & String.Concat(row.Split("^"c).Select(
+            Function(c)
+                Dim f = (c & "||").Split("|"c)
+                Return "<w:tc><w:tcPr>" & f(1) & "</w:tcPr>" & Para(f(2), R(f(0))) & "</w:tc>"
+            End Function)) & "</w:tr>")) & "</w:tbl>"
+    End Function
+
+    <Fact>
+    Public Sub Verifier5_1_1()
+        Dim removal As String = "<a14:backgroundRemoval t=""0"" b=""90000"" l=""20000"" r=""90000""><a14:foregroundMark x1=""30000"" y1=""35000"" x2=""40000"" y2=""40000""/></a14:backgroundRemoval>"
+        Dim answer As String = MakeDocument(Pic("Picture 3", removal))
+        Assert.True(Grade(New Verifier5_1_1(), answer, answer))
+        Assert.False(Grade(New Verifier5_1_1(), MakeDocument(Pic("Picture 3", "")), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier5_1_2()
+        Dim answer As String = MakeDocument(Pic("Picture 26", "<a14:artisticMarker/>"))
+        Assert.True(Grade(New Verifier5_1_2(), answer, answer))
+        Assert.False(Grade(New Verifier5_1_2(), MakeDocument(Pic("Picture 26", "")), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier5_1_3()
+        Dim answer As String = MakeDocument(Para("", R("高まります。"), "<w:sdt><w:sdtContent>" & R("2020年") & "</w:sdtContent></w:sdt>"))
+        Assert.True(Grade(New Verifier5_1_3(), answer, answer))
+        Assert.False(Grade(New Verifier5_1_3(), MakeDocument(P("高まります。2020年")), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier5_1_5()
+        Dim answer As String = MakeDocument(P("本文"), Part(Of EndnotesPart)("<w:endnotes><w:endnote w:id=""1""><w:p/></w:endnote></w:endnotes>"))
+        Assert.True(Grade(New Verifier5_1_5(), answer, answer))
+        Assert.False(Grade(New Verifier5_1_5(), MakeDocument(P("本文")), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier5_1_6()
+        Dim numbering = Part(Of NumberingDefinitionsPart)("<w:numbering><w:abstractNum w:abstractNumId=""0""><w:lvl w:ilvl=""0""><w:numFmt w:val=""bullet""/><w:lvlText w:val=""※""/>" &
+                                                         "<w:pPr><w:ind w:left=""420"" w:hanging=""420""/></w:pPr></w:lvl></w:abstractNum><w:num w:numId=""1""><w:abstractNumId w:val=""0""/></w:num></w:numbering>")
+        Dim items = {"脂溶性ビタミン", "水溶性ビタミン", "ミネラル", "食物繊維"}
+        Dim numPr As String = "<w:numPr><w:ilvl w:val=""0""/><w:numId w:val=""1""/></w:numPr>"
+        Dim answer As String = MakeDocument(String.Concat(items.Select(Function(t) Para(numPr, R(t)))), numbering)
+        Assert.True(Grade(New Verifier5_1_6(), answer, answer))
+        Assert.False(Grade(New Verifier5_1_6(), MakeDocument(String.Concat(items.Select(Function(t, i) Para(If(i < 2, numPr, ""), R(t)))), numbering), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier5_2_1()
+        Dim answer As String = MakeDocument(P("世界遺産について", "<w:rFonts w:hint=""eastAsia""/>") & P("世界遺産とは"))
+        Assert.True(Grade(New Verifier5_2_1(), answer, answer, TestMode.Quality))
+        Assert.False(Grade(New Verifier5_2_1(), MakeDocument(P("世界遺産について", "<w:rFonts w:hint=""eastAsia""/><w:b/>") & P("世界遺産とは")), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier5_2_2()
+        Dim answer As String = MakeDocument(Tbl("世界遺産の種類|<w:gridSpan w:val=""2""/>", "文化|<w:vAlign w:val=""center""/>^自然|"))
+        Assert.True(Grade(New Verifier5_2_2(), answer, answer))
+        Assert.False(Grade(New Verifier5_2_2(), MakeDocument(Tbl("世界遺産の種類|^|", "文化|<w:vAlign w:val=""center""/>^自然|")), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier5_2_3()
+        Dim answer As String = MakeDocument(Tbl("世界遺産の種類") & Tbl("日本の自然遺産", "屋久島"))
+        Assert.True(Grade(New Verifier5_2_3(), answer, answer, TestMode.Quality))
+        Assert.False(Grade(New Verifier5_2_3(), MakeDocument(Tbl("世界遺産の種類") & Tbl("日本の自然遺産")), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier5_2_4()
+        Dim answer As String = MakeDocument(Tbl("知床||<w:spacing w:line=""360"" w:lineRule=""auto""/>"))
+        Assert.True(Grade(New Verifier5_2_4(), answer, answer))
+        Assert.False(Grade(New Verifier5_2_4(), MakeDocument(Tbl("知床")), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier5_2_5()
+        Dim answer As String = MakeDocument(Tbl("日本の文化遺産").Replace("<w:tr>", "<w:tr><w:trPr><w:tblHeader/></w:trPr>"))
+        Assert.True(Grade(New Verifier5_2_5(), answer, answer))
+        Assert.False(Grade(New Verifier5_2_5(), MakeDocument(Tbl("日本の文化遺産")), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier5_3_1()
+        Dim text As String = "3～4時間程度（初心者はガイドブックの所要時間の約1.5倍を目安）に目的のコースを選び、"
+        Dim answer As String = MakeDocument(Para("", R(text), "<w:hyperlink w:anchor=""_参考：高山植物"">" & R("高山植物") & "</w:hyperlink>"))
+        Assert.True(Grade(New Verifier5_3_1(), answer, answer))
+        Assert.False(Grade(New Verifier5_3_1(), MakeDocument(Para("", R(text), R("高山植物"))), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier5_3_2()
+        Dim shape As String = Inline("波線 3", "microsoft.com/office/word/2010/wordprocessingShape",
+                                     "<wps:wsp><wps:cNvSpPr/><wps:spPr><a:ln w=""12700""><a:solidFill><a:srgbClr val=""000000""/></a:solidFill></a:ln></wps:spPr><wps:bodyPr/></wps:wsp>")
+        Dim answer As String = MakeDocument(shape)
+        Assert.True(Grade(New Verifier5_3_2(), answer, answer))
+        Assert.False(Grade(New Verifier5_3_2(), MakeDocument(shape.Replace("a:srgbClr", "a:schemeClr").Replace("000000", "accent1")), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier5_3_3()
+        Dim sectPr As String = "<w:sectPr w:rsidR=""00A"" w:rsidSect=""00A""/>"
+        Dim body As String = Para(sectPr, R("表紙")) & P("参考：高山植物") & sectPr.Replace("A", "B").Replace("/>", "><w:pgSz w:w=""16838"" w:h=""11906"" w:orient=""landscape""/></w:sectPr>")
+        Dim answer As String = MakeDocument(body)
+        Assert.True(Grade(New Verifier5_3_3(), answer, answer))
+        Assert.False(Grade(New Verifier5_3_3(), MakeDocument(body.Replace(" w:orient=""landscape""", "")), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier5_3_4()
+        Dim core = Function(creator As String) CType(Sub(m As MainDocumentPart) WritePart(CType(m.OpenXmlPackage, DocumentFormat.OpenXml.Packaging.WordprocessingDocument).AddCoreFilePropertiesPart(),
+            "<cp:coreProperties xmlns:cp=""http://schemas.openxmlformats.org/package/2006/metadata/core-properties"" xmlns:dc=""http://purl.org/dc/elements/1.1/""><dc:title>高山植物</dc:title>" & creator & "</cp:coreProperties>"), Action(Of MainDocumentPart))
+        Dim answer As String = MakeDocument(P("本文"), core(""))
+        Assert.True(Grade(New Verifier5_3_4(), answer, answer))
+        Assert.False(Grade(New Verifier5_3_4(), MakeDocument(P("本文"), core("<dc:creator>山田</dc:creator>")), answer))
+    End Sub
+
+End Class
