@@ -154,4 +154,90 @@ Public Class Verifier5Tests
         Assert.False(Grade(New Verifier5_3_4(), MakeDocument(P("本文"), core("<dc:creator>山田</dc:creator>")), answer))
     End Sub
 
+    <Fact>
+    Public Sub Verifier5_4_1()
+        Dim marks As String = "<w:rPr><w:sz w:val=""21""/><w:szCs w:val=""21""/></w:rPr>"
+        Dim body As String = Para("", R("このたびは、ビジネス")) & P("当日は、2Fで受付をお済ませいただき、教室にお入りください。") & Para(marks, R("申し込み確認書")) & Para(marks, R("■3F　ビジネス研修"))
+        Dim answer As String = MakeDocument(body)
+        Assert.True(Grade(New Verifier5_4_1(), answer, answer, TestMode.Quality))
+        Assert.False(Grade(New Verifier5_4_1(), MakeDocument(body.Replace("</w:rPr><w:t>この", "<w:b/></w:rPr><w:t>この")), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier5_4_5()
+        Dim font = Function(name As String) R("©和阿土ビジネススクール", "<w:rFonts w:ascii=""" & name & """ w:eastAsia=""" & name & """ w:hAnsi=""" & name & """/>")
+        Dim answer As String = MakeDocument(Para("", font("游ゴシック")))
+        Assert.True(Grade(New Verifier5_4_5(), answer, answer))
+        Assert.False(Grade(New Verifier5_4_5(), MakeDocument(Para("", font("游明朝"))), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier5_5_3()
+        Dim picture As String = Pic("図 1", "").Replace("wp:inline>", "wp:anchor>").Replace("<wp:extent cx=""1"" cy=""1""/>",
+            "<wp:positionH relativeFrom=""column""><wp:posOffset>4500000</wp:posOffset></wp:positionH><wp:positionV relativeFrom=""paragraph""><wp:posOffset>0</wp:posOffset></wp:positionV><wp:extent cx=""1000000"" cy=""1000000""/><wp:wrapNone/>")
+        Dim body As String = picture.Replace("</w:p>", "<w:r><w:t>その他こころがけたいこと</w:t></w:r></w:p>")
+        Dim answer As String = MakeDocument(body & P("おわり"))
+        Assert.True(Grade(New Verifier5_5_3(), answer, answer))
+        Assert.False(Grade(New Verifier5_5_3(), MakeDocument(P("その他こころがけたいこと") & picture), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier5_5_4()
+        Dim body As String = P("前") & Para("<w:jc w:val=""center""/><w:rPr><w:b/><w:sz w:val=""28""/></w:rPr>", R("標準体重×カロリー値＝一日に必要なカロリー")) & P("後")
+        Dim answer As String = MakeDocument(body)
+        Assert.True(Grade(New Verifier5_5_4(), answer, answer))
+        Assert.False(Grade(New Verifier5_5_4(), MakeDocument(P("前") & P("標準体重×カロリー値＝一日に必要なカロリー") & P("後")), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier5_5_5()
+        Dim body As String = P("食生活") & Para("", R("バランスのよい"), "<w:ins w:id=""1"" w:author=""a"">" & R("食事") & "</w:ins><w:del w:id=""2"" w:author=""a""><w:r><w:delText>献立</w:delText></w:r></w:del>")
+        Dim answer As String = MakeDocument(body, Part(Of DocumentSettingsPart)("<w:settings/>"))
+        Assert.True(Grade(New Verifier5_5_5(), answer, answer))
+        Assert.False(Grade(New Verifier5_5_5(), MakeDocument(body, Part(Of DocumentSettingsPart)("<w:settings><w:trackRevisions/></w:settings>")), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier5_6_1()
+        Dim first As String = P("無理のない範囲で楽しく活動できるPTAを目指しています。以下に各部、委員会の主な活動をご紹介します。保護者の皆様はご参加くださいますようお願い申し上げます。")
+        Dim answer As String = MakeDocument(first & P("学年部全体で部長、副部長、書記、会計を選出します。月一回程度の運営委員会に出席します。さまざまな保護者の方、担任の先生と接する機会が増えますので、クラス全体の様子また学校全体の様子がよく分かるようになります。"))
+        Assert.True(Grade(New Verifier5_6_1(), answer, answer))
+        Assert.False(Grade(New Verifier5_6_1(), MakeDocument(first), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier5_6_2()
+        Dim font As String = "<w:rFonts w:ascii=""HG丸ｺﾞｼｯｸM-PRO"" w:eastAsia=""HG丸ｺﾞｼｯｸM-PRO"" w:hAnsi=""HG丸ｺﾞｼｯｸM-PRO""/>"
+        Dim answer As String = MakeDocument(Para("<w:rPr>" & font & "</w:rPr>", R("PTA活動のご案内", font)))
+        Assert.True(Grade(New Verifier5_6_2(), answer, answer))
+        Assert.False(Grade(New Verifier5_6_2(), MakeDocument(Para("<w:rPr/>", R("PTA活動のご案内"))), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier5_7_1()
+        Dim diagram = Function(text As String) Part(Of DiagramPersistLayoutPart)("<dsp:drawing><dsp:spTree><dsp:sp><dsp:txBody><a:p><a:r><a:t>" & text & "</a:t></a:r></a:p></dsp:txBody></dsp:sp></dsp:spTree></dsp:drawing>")
+        Dim answer As String = MakeDocument(P("簿記の五大要素"), diagram("資産"))
+        Assert.True(Grade(New Verifier5_7_1(), answer, answer))
+        Assert.False(Grade(New Verifier5_7_1(), MakeDocument(P("簿記の五大要素"), diagram("テキスト")), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier5_7_2()
+        Dim margin As String = "<w:sectPr><w:pgMar w:top=""1134"" w:right=""1134"" w:bottom=""1134"" w:left=""1134"" w:header=""851"" w:footer=""992"" w:gutter=""0""/></w:sectPr>"
+        Dim answer As String = MakeDocument(P("簿記") & margin)
+        Assert.True(Grade(New Verifier5_7_2(), answer, answer))
+        Assert.False(Grade(New Verifier5_7_2(), MakeDocument(P("簿記") & margin.Replace("1134", "1701")), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier5_7_3()
+        Dim parts = Sub(m As MainDocumentPart)
+                        WritePart(m.AddNewPart(Of HeaderPart)(), "<w:hdr>" & Para("<w:jc w:val=""right""/>", R("作成日"), "<w:sdt><w:sdtContent>" & R("2020年4月1日") & "</w:sdtContent></w:sdt>") & "</w:hdr>")
+                        WritePart(m.AddNewPart(Of FooterPart)(), "<w:ftr>" & P("簿記") & "</w:ftr>")
+                    End Sub
+        Dim answer As String = MakeDocument(P("本文"), parts)
+        Assert.True(Grade(New Verifier5_7_3(), answer, answer, TestMode.Quality))
+        Assert.False(Grade(New Verifier5_7_3(), MakeDocument(P("本文"), Part(Of FooterPart)("<w:ftr>" & P("簿記") & "</w:ftr>")), answer))
+    End Sub
+
 End Class
