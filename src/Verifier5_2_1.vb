@@ -168,7 +168,7 @@ Public Class Verifier5_2_1
 		End If
 
 		' 複合文字の判定
-		If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of FontTypeHintValues))(workRunProperties.RunFonts.Hint, workRunProperties.RunFonts.Hint, Nothing) Then
+		If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of FontTypeHintValues))(workRunProperties.RunFonts.Hint, answerRunProperties.RunFonts.Hint, Nothing) Then
 			Return False
 		End If
 
