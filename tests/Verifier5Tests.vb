@@ -1,5 +1,3 @@
-Imports DocumentFormat.OpenXml.Packaging
-
 ''' <summary>
 ''' One test per grader of chapter 5: the model answer passes, a work with the exercise's mistake fails.
 ''' </summary>
@@ -147,8 +145,8 @@ Public Class Verifier5Tests
 
     <Fact>
     Public Sub Verifier5_3_4()
-        Dim core = Function(creator As String) CType(Sub(m As MainDocumentPart) WritePart(CType(m.OpenXmlPackage, DocumentFormat.OpenXml.Packaging.WordprocessingDocument).AddCoreFilePropertiesPart(),
-            "<cp:coreProperties xmlns:cp=""http://schemas.openxmlformats.org/package/2006/metadata/core-properties"" xmlns:dc=""http://purl.org/dc/elements/1.1/""><dc:title>高山植物</dc:title>" & creator & "</cp:coreProperties>"), Action(Of MainDocumentPart))
+        Dim core = Function(creator As String) New Action(Of MainDocumentPart)(Sub(m) WritePart(CType(m.OpenXmlPackage, Packaging.WordprocessingDocument).AddCoreFilePropertiesPart(),
+            "<cp:coreProperties xmlns:cp=""http://schemas.openxmlformats.org/package/2006/metadata/core-properties"" xmlns:dc=""http://purl.org/dc/elements/1.1/""><dc:title>高山植物</dc:title>" & creator & "</cp:coreProperties>"))
         Dim answer As String = MakeDocument(P("本文"), core(""))
         Assert.True(Grade(New Verifier5_3_4(), answer, answer))
         Assert.False(Grade(New Verifier5_3_4(), MakeDocument(P("本文"), core("<dc:creator>山田</dc:creator>")), answer))
@@ -156,6 +154,7 @@ Public Class Verifier5Tests
 
     <Fact>
     Public Sub Verifier5_4_1()
+        ' The headings are set B's, which the real-data check looks up in the answer.
         Dim marks As String = "<w:rPr><w:sz w:val=""21""/><w:szCs w:val=""21""/></w:rPr>"
         Dim body As String = Para("", R("このたびは、ビジネス")) & P("当日は、2Fで受付をお済ませいただき、教室にお入りください。") & Para(marks, R("申し込み確認書")) & Para(marks, R("■3F　ビジネス研修"))
         Dim answer As String = MakeDocument(body)
