@@ -83,11 +83,11 @@ Public Class Verifier4_7_4
         End If
         ' The second child of the svg root must carry the same stroke and stroke-width
         ' attribute values as the answer.
-        If Not workSVG(0).ChildNodes(1).Attributes().Item("stroke").Value.Equals(answerSVG(0).ChildNodes(1).Attributes().Item("stroke").Value) Then
+        If Not workSVG(0).ChildNodes(1).Attributes().ItemOf("stroke").Value.Equals(answerSVG(0).ChildNodes(1).Attributes().ItemOf("stroke").Value) Then
             Return False
         End If
 
-        If Not workSVG(0).ChildNodes(1).Attributes().Item("stroke-width").Value.Equals(answerSVG(0).ChildNodes(1).Attributes().Item("stroke-width").Value) Then
+        If Not workSVG(0).ChildNodes(1).Attributes().ItemOf("stroke-width").Value.Equals(answerSVG(0).ChildNodes(1).Attributes().ItemOf("stroke-width").Value) Then
             Return False
         End If
         Return True
@@ -140,11 +140,11 @@ Public Class Verifier4_7_4
         If Not workSVG(0).ChildNodes(0).InnerText.Contains(MeanSVGEffect) Then
             Return False
         End If
-        If Not workSVG(0).ChildNodes(1).Attributes().Item("stroke").Value.Equals(answerSVG(0).ChildNodes(1).Attributes().Item("stroke").Value) Then
+        If Not workSVG(0).ChildNodes(1).Attributes().ItemOf("stroke").Value.Equals(answerSVG(0).ChildNodes(1).Attributes().ItemOf("stroke").Value) Then
             Return False
         End If
 
-        If Not workSVG(0).ChildNodes(1).Attributes().Item("stroke-width").Value.Equals(answerSVG(0).ChildNodes(1).Attributes().Item("stroke-width").Value) Then
+        If Not workSVG(0).ChildNodes(1).Attributes().ItemOf("stroke-width").Value.Equals(answerSVG(0).ChildNodes(1).Attributes().ItemOf("stroke-width").Value) Then
             Return False
         End If
 
