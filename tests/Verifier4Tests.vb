@@ -16,13 +16,17 @@ Public Class Verifier4Tests
                uri & """>" & data & "</a:graphicData></a:graphic></wp:anchor></w:drawing>"
     End Function
 
-    ''' <summary>A text box holding text, wrapped by wrap, with the VML fallback shape.</summary>
-    Private Function TextBox(text As String, wrap As String, Optional positions As String = "") As String
-        Return "<w:p><w:r><mc:AlternateContent><mc:Choice Requires=""wps"">" &
+    ''' <summary>A run holding a text box of text, wrapped by wrap, with the VML fallback shape.</summary>
+    Private Function TextBox(text As String, wrap As String, Optional positions As String = "", Optional style As String = "") As String
+        Return "<w:r><mc:AlternateContent><mc:Choice Requires=""wps"">" &
                Anchor("テキスト ボックス 1", wrap, "http://schemas.microsoft.com/office/word/2010/wordprocessingShape",
                       "<wps:wsp><wps:txbx><w:txbxContent>" & P(text) & "</w:txbxContent></wps:txbx></wps:wsp>", positions) &
-               "</mc:Choice><mc:Fallback><w:pict><v:shape id=""s1""/></w:pict></mc:Fallback></mc:AlternateContent></w:r></w:p>"
+               "</mc:Choice><mc:Fallback><w:pict><v:shape id=""s1"" style=""" & style & """/></w:pict></mc:Fallback></mc:AlternateContent></w:r>"
     End Function
+
+    ''' <summary>Positions by alignment to the right of the margin and inside the line.</summary>
+    Private Const Aligned As String = "<wp:positionH relativeFrom=""margin""><wp:align>right</wp:align></wp:positionH>" &
+        "<wp:positionV relativeFrom=""line""><wp:align>inside</wp:align></wp:positionV>"
 
     ''' <summary>An inline picture named name with a preset shape.</summary>
     Private Function Picture(name As String, preset As String) As String
@@ -34,6 +38,17 @@ Public Class Verifier4Tests
     ''' <summary>A section break held by an empty paragraph.</summary>
     Private Function Break(sectionProperties As String) As String
         Return "<w:p><w:pPr><w:sectPr>" & sectionProperties & "</w:sectPr></w:pPr></w:p>"
+    End Function
+
+    ''' <summary>The parts of a SmartArt graphic: its style, one drawn shape, and 23 data points.</summary>
+    Private Function Diagram(style As String) As Action(Of MainDocumentPart)
+        Return Sub(m)
+                   WritePart(m.AddNewPart(Of DiagramStylePart)(), "<dgm:styleDef uniqueId=""" & style & """/>")
+                   WritePart(m.AddNewPart(Of DiagramPersistLayoutPart)(),
+                             "<dsp:drawing><dsp:spTree><dsp:sp><dsp:txBody><a:p><a:r><a:t>A</a:t></a:r></a:p></dsp:txBody></dsp:sp></dsp:spTree></dsp:drawing>")
+                   WritePart(m.AddNewPart(Of DiagramDataPart)(), "<dgm:dataModel><dgm:ptLst>" & String.Concat(Enumerable.Repeat("<dgm:pt/>", 22)) &
+                             "<dgm:pt><dgm:prSet><dgm:presLayoutVars><dgm:dir/></dgm:presLayoutVars></dgm:prSet></dgm:pt></dgm:ptLst></dgm:dataModel>")
+               End Sub
     End Function
 #End Region
 
@@ -84,9 +99,7 @@ Public Class Verifier4Tests
 
     <Fact>
     Public Sub Verifier4_2_1()
-        Dim work As Func(Of String, String) = Function(wrap) MakeDocument(TextBox("入場無料！", wrap,
-            "<wp:positionH relativeFrom=""margin""><wp:align>right</wp:align></wp:positionH>" &
-            "<wp:positionV relativeFrom=""line""><wp:align>inside</wp:align></wp:positionV>"))
+        Dim work As Func(Of String, String) = Function(wrap) MakeDocument("<w:p>" & TextBox("入場無料！", wrap, Aligned) & "</w:p>")
         Dim answer As String = work("<wp:wrapSquare wrapText=""bothSides""/>")
         Assert.True(Grade(New Verifier4_2_1(), answer, answer))
         Assert.False(Grade(New Verifier4_2_1(), work("<wp:wrapTopAndBottom/>"), answer))
@@ -124,6 +137,145 @@ Public Class Verifier4Tests
             "<w:document><w:background w:color=""FFE599"" w:themeColor=""accent4"" w:themeTint=""66""/><w:body/></w:document>"))
         Assert.True(Grade(New Verifier4_2_5(), answer, answer))
         Assert.False(Grade(New Verifier4_2_5(), MakeDocument(P("")), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_3_1()
+        Dim work As Func(Of String, String) = Function(range) MakeDocument(
+            P("自己管理できているか、下の項目をチェックしてみましょう。") & range & P("規則正しい睡眠と休息を！"))
+        Dim answer As String = work("<w:p><w:r><w:t>A</w:t></w:r><w:r><w:tab/><w:t>B</w:t></w:r></w:p>")
+        Assert.True(Grade(New Verifier4_3_1(), answer, answer))
+        Assert.False(Grade(New Verifier4_3_1(), work("<w:tbl><w:tr><w:tc>" & P("A") & "</w:tc><w:tc>" & P("B") & "</w:tc></w:tr></w:tbl>"), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_3_2()
+        Dim answer As String = MakeDocument("<w:p><w:r><w:t>血圧の測り方</w:t></w:r><w:sdt><w:sdtContent><w:r><w:t>2019年4月1日</w:t></w:r></w:sdtContent></w:sdt></w:p>")
+        Assert.True(Grade(New Verifier4_3_2(), answer, answer))
+        Assert.False(Grade(New Verifier4_3_2(), MakeDocument(P("血圧の測り方")), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_3_3()
+        Dim work As Func(Of String, String) = Function(format) MakeDocument("<w:p><w:r><w:footnoteReference w:id=""1""/></w:r></w:p>" &
+            "<w:sectPr><w:footnotePr><w:numFmt w:val=""" & format & """/></w:footnotePr></w:sectPr>")
+        Dim answer As String = work("upperRoman")
+        Assert.True(Grade(New Verifier4_3_3(), answer, answer))
+        Assert.False(Grade(New Verifier4_3_3(), work("decimal"), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_3_4()
+        Const Hint As String = "<w:rFonts w:hint=""eastAsia""/>"
+        Dim work As Func(Of String, String) = Function(effect) MakeDocument(P("規則正しい睡眠と休息を！", Hint & effect) &
+            P("ストレスは溜め込まないようにしている", Hint) & P("国民皆保険制度のもと", Hint))
+        Dim answer As String = work("<w:color w:val=""FF0000""/><w:sz w:val=""28""/>")
+        Assert.True(Grade(New Verifier4_3_4(), answer, answer) AndAlso Grade(New Verifier4_3_4(), answer, answer, TestMode.Quality))
+        Assert.False(Grade(New Verifier4_3_4(), work(""), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_3_5()
+        Dim work As Func(Of String, String) = Function(wrap) MakeDocument("<w:p>" & TextBox("A", wrap,
+            "<wp:positionV relativeFrom=""paragraph""><wp:posOffset>0</wp:posOffset></wp:positionV>") & "</w:p>")
+        Dim answer As String = work("<wp:wrapSquare wrapText=""bothSides""/>")
+        Assert.True(Grade(New Verifier4_3_5(), answer, answer))
+        Assert.False(Grade(New Verifier4_3_5(), work("<wp:wrapTopAndBottom/>"), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_4_1()
+        Const Text As String = "の生産地の土地の気候や土壌によって左右されるため、指定地域の優良ワインか、日常的に飲むテーブルワイン"
+        Dim answer As String = MakeDocument("<w:p><w:r><w:t>" & Text & "</w:t></w:r><w:r><w:footnoteReference w:id=""1""/></w:r></w:p>",
+            Sub(m) WritePart(m.AddNewPart(Of FootnotesPart)(), "<w:footnotes><w:footnote w:id=""1"">" & P("価格が安く日常的に楽しめるワイン") & "</w:footnote></w:footnotes>"))
+        Assert.True(Grade(New Verifier4_4_1(), answer, answer))
+        Assert.False(Grade(New Verifier4_4_1(), MakeDocument(P(Text)), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_4_2()
+        Dim work As Func(Of String, String) = Function(sdt) MakeDocument(P(""), Sub(m) WritePart(m.AddNewPart(Of HeaderPart)(),
+            "<w:hdr><w:p>" & TextBox("A", "<wp:wrapNone/>", Aligned) & sdt & "</w:p></w:hdr>"))
+        Dim answer As String = work("<w:sdt><w:sdtPr><w:rPr><w:color w:val=""FF0000""/></w:rPr></w:sdtPr><w:sdtContent><w:r><w:t>2019/4/1</w:t></w:r></w:sdtContent></w:sdt>")
+        Assert.True(Grade(New Verifier4_4_2(), answer, answer) AndAlso Grade(New Verifier4_4_2(), answer, answer, TestMode.Quality))
+        Assert.False(Grade(New Verifier4_4_2(), work(""), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_4_3()
+        Dim work As Func(Of String, String) = Function(style) MakeDocument("<w:p>" & TextBox("ワインについての豆知識", "<wp:wrapNone/>", style:=style) & "</w:p>")
+        Dim answer As String = work("position:absolute;z-index:-1")
+        Assert.True(Grade(New Verifier4_4_3(), answer, answer))
+        Assert.False(Grade(New Verifier4_4_3(), work("position:absolute;z-index:1"), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_4_5()
+        Dim work As Func(Of String, String) = Function(spacing) MakeDocument("<w:tbl><w:tblPr>" & spacing &
+            "<w:tblCellMar><w:left w:w=""99"" w:type=""dxa""/><w:right w:w=""99"" w:type=""dxa""/></w:tblCellMar></w:tblPr><w:tr><w:trPr>" & spacing &
+            "</w:trPr><w:tc><w:tcPr><w:tcW w:w=""0"" w:type=""auto""/></w:tcPr><w:p/></w:tc></w:tr></w:tbl>")
+        Dim answer As String = work("<w:tblCellSpacing w:w=""20"" w:type=""dxa""/>")
+        Assert.True(Grade(New Verifier4_4_5(), answer, answer))
+        Assert.False(Grade(New Verifier4_4_5(), work(""), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_5_1()
+        Dim work As Func(Of Integer, String) = Function(numId) MakeDocument(
+            PP("<w:numPr><w:ilvl w:val=""0""/><w:numId w:val=""1""/></w:numPr>", "とじ針、まち針") &
+            PP("<w:numPr><w:ilvl w:val=""0""/><w:numId w:val=""" & numId & """/></w:numPr>", "ほつれ止め"),
+            Sub(m) WritePart(m.AddNewPart(Of NumberingDefinitionsPart)(), "<w:numbering><w:abstractNum w:abstractNumId=""0""><w:lvl w:ilvl=""0"">" &
+                "<w:numFmt w:val=""decimal""/><w:lvlText w:val=""%1.""/><w:pPr><w:ind w:left=""420"" w:hanging=""420""/></w:pPr></w:lvl></w:abstractNum>" &
+                "<w:num w:numId=""1""><w:abstractNumId w:val=""0""/></w:num><w:num w:numId=""2""><w:abstractNumId w:val=""0""/></w:num></w:numbering>"))
+        Dim answer As String = work(2)
+        Assert.True(Grade(New Verifier4_5_1(), answer, answer))
+        Assert.False(Grade(New Verifier4_5_1(), work(1), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_5_2()
+        Dim work As Func(Of String, String) = Function(style) MakeDocument("<w:p><w:r><w:drawing><wp:inline><a:graphic>" &
+            "<a:graphicData uri=""http://schemas.openxmlformats.org/drawingml/2006/diagram""/></a:graphic></wp:inline></w:drawing></w:r></w:p>", Diagram(style))
+        Dim answer As String = work("urn:microsoft.com/office/officeart/2005/8/quickstyle/3d1")
+        Assert.True(Grade(New Verifier4_5_2(), answer, answer))
+        Assert.False(Grade(New Verifier4_5_2(), work("urn:microsoft.com/office/officeart/2005/8/quickstyle/simple1"), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_5_3()
+        Dim work As Func(Of String, String) = Function(wrap) MakeDocument("<w:tbl><w:tblGrid/><w:tr><w:tc>" & P("適している編み物") & "</w:tc></w:tr></w:tbl>" &
+            "<w:p><w:r>" & Anchor("図表 1", "", "", "") & Anchor("図 3", "", "", "") & Anchor("テキスト ボックス 2", "", "", "").Replace("wp:anchor", wrap) &
+            "</w:r></w:p>", Diagram("simple1"))
+        Dim answer As String = work("wp:anchor")
+        Assert.True(Grade(New Verifier4_5_3(), answer, answer) AndAlso Grade(New Verifier4_5_3(), answer, answer, TestMode.Quality))
+        Assert.False(Grade(New Verifier4_5_3(), work("wp:inline"), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_7_2()
+        Dim work As Func(Of String, String) = Function(spacing) MakeDocument(
+            PP(spacing & "<w:ind w:left=""420""/>", "「九月二十日のころ、…月見るけしきなり。」"))
+        Dim answer As String = work("<w:spacing w:line=""360"" w:lineRule=""auto""/>")
+        Assert.True(Grade(New Verifier4_7_2(), answer, answer))
+        Assert.False(Grade(New Verifier4_7_2(), work(""), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_7_3()
+        Dim answer As String = MakeDocument(P("京都の寺"))
+        Assert.True(Grade(New Verifier4_7_3(), answer, answer))
+        Assert.False(Grade(New Verifier4_7_3(), MakeDocument(P("古都の寺")), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_7_4()
+        Dim work As Func(Of String, String) = Function(stroke) MakeDocument(P("◇月の美しさ") & "<w:p><w:r><w:drawing><wp:inline><a:graphic><a:graphicData " &
+            "uri=""http://schemas.openxmlformats.org/drawingml/2006/picture""><pic:pic><pic:nvPicPr><pic:cNvPr id=""1"" name=""月""/></pic:nvPicPr></pic:pic>" &
+            "</a:graphicData></a:graphic></wp:inline></w:drawing></w:r></w:p>", Sub(m) WritePart(m.AddImagePart("image/svg+xml"),
+            "<svg><style>.MsftOfcThm_" & stroke & "_Stroke{}</style><path stroke=""#" & stroke & """ stroke-width=""2""/></svg>"))
+        Dim answer As String = work("Accent4_lumMod_60_lumOff_40")
+        Assert.True(Grade(New Verifier4_7_4(), answer, answer))
+        Assert.False(Grade(New Verifier4_7_4(), work("Text1"), answer))
     End Sub
 
 End Class
