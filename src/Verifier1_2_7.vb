@@ -236,7 +236,8 @@ Public Class Verifier1_2_7
 
                 If propInfo Is Nothing = False Then
 
-                    Dim value As Object = propInfo.GetValue(pImagePart)
+                    ' Open XML SDK 3 wraps the package part; its Part is the ZipPackagePart.
+                    Dim value As Object = propInfo.GetValue(pImagePart).Part
 
                     If value Is Nothing = False Then
 

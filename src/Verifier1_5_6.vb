@@ -100,9 +100,9 @@ Public Class Verifier1_5_6
                     If SFCount1 <> SFCount2 Then Return False
 
                     For j As Integer = 0 To SFCount2 - 1
-                        If Shape1SF(i) IsNot Nothing And Shape2SF(i) IsNot Nothing Then
-                            Dim Shape1Color As Dml.SchemeColor = Shape1SF(i).Descendants(Of Dml.SchemeColor).FirstOrDefault
-                            Dim Shape2Color As Dml.SchemeColor = Shape2SF(i).Descendants(Of Dml.SchemeColor).FirstOrDefault
+                        If Shape1SF(j) IsNot Nothing And Shape2SF(j) IsNot Nothing Then
+                            Dim Shape1Color As Dml.SchemeColor = Shape1SF(j).Descendants(Of Dml.SchemeColor).FirstOrDefault
+                            Dim Shape2Color As Dml.SchemeColor = Shape2SF(j).Descendants(Of Dml.SchemeColor).FirstOrDefault
                             If Not Shape2Color.Val.Value.Equals(Shape1Color.Val.Value) Then Return False
                         End If
                     Next
@@ -111,10 +111,10 @@ Public Class Verifier1_5_6
                     Dim Shape1ShapeStyles = Slide1Shapes(i).Descendants(Of Dsp.ShapeStyle)
                     Dim Shape2ShapeStyles = Slide2Shapes(i).Descendants(Of Dsp.ShapeStyle)
                     For j As Integer = 0 To Shape2ShapeStyles.Count - 1
-                        If Shape2ShapeStyles(i) IsNot Nothing Then
+                        If Shape2ShapeStyles(j) IsNot Nothing Then
                             ' Line and effect style reference indexes must equal the answer's.
-                            If Not Shape2ShapeStyles(i).LineReference.Index.Value = Shape1ShapeStyles(i).LineReference.Index.Value Then Return False
-                            If Not Shape2ShapeStyles(i).EffectReference.Index.Value = Shape1ShapeStyles(i).EffectReference.Index.Value Then Return False
+                            If Not Shape2ShapeStyles(j).LineReference.Index.Value = Shape1ShapeStyles(j).LineReference.Index.Value Then Return False
+                            If Not Shape2ShapeStyles(j).EffectReference.Index.Value = Shape1ShapeStyles(j).EffectReference.Index.Value Then Return False
                         End If
                     Next
                 Next

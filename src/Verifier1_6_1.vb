@@ -187,7 +187,7 @@ Public Class Verifier1_6_1
         Dim answerRunProperties As RunProperties = answerRun.Elements(Of RunProperties).FirstOrDefault()
         If (workRunProperties Is Nothing) Xor (answerRunProperties Is Nothing) Then Return False
 
-        If Not IsSameVal_OpenXmlSimpleType(workRunProperties.RunFonts.Hint, workRunProperties.RunFonts.Hint, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(workRunProperties.RunFonts.Hint, answerRunProperties.RunFonts.Hint, Nothing) Then
             Return False
         End If
 
@@ -255,8 +255,8 @@ Public Class Verifier1_6_1
     End Function
 
     ''' <summary>
-    ''' Passes only when the work run has none of colour, sizes, outline or 3D. Bold is the one
-    ''' property still compared with the answer.
+    ''' Passes only when the work run has none of colour, sizes, outline or 3D. The font hint and
+    ''' bold are still compared with the answer.
     ''' </summary>
     Private Function IsSameRunMistake(ByVal workRun As Run, ByVal answerRun As Run) As Boolean
 
@@ -264,7 +264,7 @@ Public Class Verifier1_6_1
         Dim answerRunProperties As RunProperties = answerRun.Elements(Of RunProperties).FirstOrDefault()
         If (workRunProperties Is Nothing) Xor (answerRunProperties Is Nothing) Then Return False
 
-        If Not IsSameVal_OpenXmlSimpleType(workRunProperties.RunFonts.Hint, workRunProperties.RunFonts.Hint, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(workRunProperties.RunFonts.Hint, answerRunProperties.RunFonts.Hint, Nothing) Then
             Return False
         End If
 
