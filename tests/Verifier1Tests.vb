@@ -39,11 +39,12 @@ Public Class Verifier1Tests
     Public Sub Verifier1_1_1()
         Dim label As String = "<dgm:fillClrLst><a:schemeClr val=""accent1""/></dgm:fillClrLst></dgm:styleLbl>"
         Dim answer As String = MakeDocument(P(""), Sub(m)
-                                                        AddSmartArt(m, Said("資産"))
-                                                        WritePart(m.AddNewPart(Of DiagramColorsPart)(), "<dgm:colorsDef><dgm:catLst><dgm:cat type=""accent1"" pri=""11200""/></dgm:catLst>" &
-                                                                  "<dgm:styleLbl name=""node0"">" & label & "<dgm:styleLbl name=""node1"">" & label & "</dgm:colorsDef>")
-                                                    End Sub)
+            AddSmartArt(m, Said("資産"))
+            WritePart(m.AddNewPart(Of DiagramColorsPart)(), "<dgm:colorsDef><dgm:catLst><dgm:cat type=""accent1"" pri=""11200""/></dgm:catLst>" &
+                      "<dgm:styleLbl name=""node0"">" & label & "<dgm:styleLbl name=""node1"">" & label & "</dgm:colorsDef>")
+        End Sub)
         Assert.True(Grade(New Verifier1_1_1(), answer, answer))
+        ' No SmartArt inserted
         Assert.False(Grade(New Verifier1_1_1(), MakeDocument(P("")), answer))
     End Sub
 
@@ -55,19 +56,21 @@ Public Class Verifier1Tests
             "<v:textpath style=""font-family:&quot;ＭＳ 明朝&quot;;font-size:1pt"" string=""複製を禁ず""/></v:shape></w:pict></w:r></w:p></w:sdtContent></w:sdt></w:hdr>"))
         Assert.True(Grade(New Verifier1_1_2(), answer, answer))
         Assert.True(Grade(New Verifier1_1_2(), answer, answer, TestMode.Quality))
+        ' No watermark inserted
         Assert.False(Grade(New Verifier1_1_2(), MakeDocument(P("")), answer, TestMode.Quality))
     End Sub
 
     <Fact>
     Public Sub Verifier1_1_5()
         Dim make = Function(header As String) MakeDocument(P(""), Sub(m)
-                                                                       WritePart(m.AddNewPart(Of DocumentSettingsPart)(), "<w:settings/>")
-                                                                       WritePart(m.AddNewPart(Of HeaderPart)(), "<w:hdr>" & header & "</w:hdr>")
-                                                                       WritePart(m.AddNewPart(Of FooterPart)(), "<w:ftr>" & P("1") & "</w:ftr>")
-                                                                   End Sub)
+            WritePart(m.AddNewPart(Of DocumentSettingsPart)(), "<w:settings/>")
+            WritePart(m.AddNewPart(Of HeaderPart)(), "<w:hdr>" & header & "</w:hdr>")
+            WritePart(m.AddNewPart(Of FooterPart)(), "<w:ftr>" & P("1") & "</w:ftr>")
+        End Sub)
         Dim answer As String = make("<w:p/>")
         Assert.True(Grade(New Verifier1_1_5(), answer, answer))
         Assert.True(Grade(New Verifier1_1_5(), answer, answer, TestMode.Quality))
+        ' The header's text left in place
         Assert.False(Grade(New Verifier1_1_5(), make(P("会報")), answer))
     End Sub
 
@@ -75,6 +78,7 @@ Public Class Verifier1Tests
     Public Sub Verifier1_2_6()
         Dim answer As String = MakeDocument("<w:sdt><w:sdtContent>" & P("参照文献") & "<w:sdt><w:sdtContent>" & P("文献") & "<w:p/><w:p/></w:sdtContent></w:sdt></w:sdtContent></w:sdt>")
         Assert.True(Grade(New Verifier1_2_6(), answer, answer))
+        ' No bibliography inserted
         Assert.False(Grade(New Verifier1_2_6(), MakeDocument(P("")), answer))
     End Sub
 
@@ -86,6 +90,7 @@ Public Class Verifier1Tests
             Sub(m) m.AddImagePart(ImagePartType.Png, "rIdImage").FeedData(New MemoryStream(New Byte(9) {})))
         Dim answer As String = make("bothSides")
         Assert.True(Grade(New Verifier1_2_7(), answer, answer))
+        ' Another wrapping than the answer's
         Assert.False(Grade(New Verifier1_2_7(), make("largest"), answer))
     End Sub
 
@@ -93,6 +98,7 @@ Public Class Verifier1Tests
     Public Sub Verifier1_3_1()
         Dim answer As String = MakeDocument(P("合同作品展"))
         Assert.True(Grade(New Verifier1_3_1(), answer, answer))
+        ' The word left unreplaced
         Assert.False(Grade(New Verifier1_3_1(), MakeDocument(P("共同作品展")), answer))
         Try
             File.WriteAllLines(ExportPath, ExportLines)
@@ -110,6 +116,7 @@ Public Class Verifier1Tests
             Assert.True(Grade(New Verifier1_3_2(), answer, answer))
             File.WriteAllLines(ExportPath, ExportLines)
             Assert.True(Grade(New Verifier1_3_2(), answer, answer, TestMode.Quality))
+            ' No export (the grader deleted the one it passed)
             Assert.False(Grade(New Verifier1_3_2(), answer, answer))
         Finally
             File.Delete(ExportPath)
@@ -120,6 +127,7 @@ Public Class Verifier1Tests
     Public Sub Verifier1_4_1()
         Dim answer As String = MakeDocument(P(""), Sub(m) AddSmartArt(m, Said("資産"), Said("負債")))
         Assert.True(Grade(New Verifier1_4_1(), answer, answer))
+        ' A shape's text left unchanged
         Assert.False(Grade(New Verifier1_4_1(), MakeDocument(P(""), Sub(m) AddSmartArt(m, Said("資産"), Said("テキスト"))), answer))
     End Sub
 
@@ -128,6 +136,7 @@ Public Class Verifier1Tests
         Dim make = Function(columns As String) MakeDocument("<w:p><w:pPr><w:sectPr><w:docGrid w:linePitch=""360""/></w:sectPr></w:pPr></w:p>" & P("目は膨らみます。") & "<w:sectPr>" & columns & "</w:sectPr>")
         Dim answer As String = make("<w:cols w:num=""2"" w:sep=""1""/>")
         Assert.True(Grade(New Verifier1_4_2(), answer, answer))
+        ' No columns set
         Assert.False(Grade(New Verifier1_4_2(), make(""), answer))
     End Sub
 
@@ -139,6 +148,7 @@ Public Class Verifier1Tests
             "<wps:spPr><a:prstGeom prst=""rect""><a:avLst/></a:prstGeom><a:noFill/></wps:spPr></wps:wsp></a:graphicData></a:graphic></wp:anchor></w:drawing></mc:Choice>" &
             "<mc:Fallback><w:pict><v:shapetype/><v:shape filled=""f"" stroked=""f""/></w:pict></mc:Fallback></mc:AlternateContent></w:r></w:p>")
         Assert.True(Grade(New Verifier1_4_3(), answer, answer))
+        ' No text box inserted
         Assert.False(Grade(New Verifier1_4_3(), MakeDocument(P("猫の生態について")), answer))
     End Sub
 
@@ -147,6 +157,7 @@ Public Class Verifier1Tests
         Dim body As String = P("果物などで、食物繊維やビタミンを摂取します。") & "<w:p><w:r><w:drawing><wp:inline/></w:drawing></w:r></w:p>" & P("3つの栄養素")
         Dim answer As String = MakeDocument(body, Sub(m) AddSmartArt(m, Said("炭水化物")))
         Assert.True(Grade(New Verifier1_5_1(), answer, answer))
+        ' No SmartArt inserted
         Assert.False(Grade(New Verifier1_5_1(), MakeDocument(body), answer))
     End Sub
 
@@ -155,6 +166,7 @@ Public Class Verifier1Tests
         Dim text As String = "わざわざスポーツジムに行かなくても、"
         Dim answer As String = MakeDocument(P(text, "<w:b/>"))
         Assert.True(Grade(New Verifier1_5_2(), answer, answer))
+        ' The text left hidden
         Assert.False(Grade(New Verifier1_5_2(), MakeDocument(P(text, "<w:vanish/>")), answer))
     End Sub
 
@@ -163,6 +175,7 @@ Public Class Verifier1Tests
         Dim make = Function(after As String) MakeDocument(P("前") & P("生活面でも次の項目をこころがけましょう。", "<w:u w:val=""single""/>") & P("後", after))
         Dim answer As String = make("")
         Assert.True(Grade(New Verifier1_5_5(), answer, answer))
+        ' The underline also on the next paragraph (VerifyInnerMistake)
         Assert.False(Grade(New Verifier1_5_5(), make("<w:u w:val=""single""/>"), answer))
     End Sub
 
@@ -173,23 +186,27 @@ Public Class Verifier1Tests
             Floating("図表 3") & Floating("図表 1") & Floating("四角形: メモ 2") & "</w:p>"
         Dim answer As String = MakeDocument(body, Sub(m) AddSmartArt(m, fill("accent1"), fill("accent1")))
         Assert.True(Grade(New Verifier1_5_6(), answer, answer))
+        ' The second SmartArt shape's colour changed
         Assert.False(Grade(New Verifier1_5_6(), MakeDocument(body, Sub(m) AddSmartArt(m, fill("accent1"), fill("accent2"))), answer))
     End Sub
 
     <Fact>
     Public Sub Verifier1_6_1()
         Dim effect As String = "<w:rFonts w:hint=""eastAsia""/><w:color w:val=""FF0000""/><w:sz w:val=""40""/><w:szCs w:val=""40""/><w14:textOutline><w14:prstDash w14:val=""solid""/></w14:textOutline>"
-        Dim make = Function(mistake As String) MakeDocument(String.Concat({"ザックリと日本の歴史", "旧石器時代から古墳時代"}.Select(Function(t) "<w:p><w:pPr><w:jc w:val=""center""/></w:pPr>" & P(t, effect).Substring(5))) &
-            "<w:p><w:pPr>" & mistake & "</w:pPr>" & P("私たち日本人の祖先は、", "<w:rFonts w:hint=""eastAsia""/>").Substring(5))
-        Dim answer As String = make("")
+        Dim centered As String = "<w:p><w:pPr><w:jc w:val=""center""/></w:pPr>"
+        Dim make = Function(body As String) MakeDocument(String.Concat({"ザックリと日本の歴史", "旧石器時代から古墳時代"}.Select(Function(t) P(t, effect).Replace("<w:p>", centered))) &
+            P("私たち日本人の祖先は、", "<w:rFonts w:hint=""eastAsia""/>").Replace("<w:p>", body))
+        Dim answer As String = make("<w:p><w:pPr/>")
         Assert.True(Grade(New Verifier1_6_1(), answer, answer))
-        Assert.False(Grade(New Verifier1_6_1(), make("<w:jc w:val=""center""/>"), answer))
+        ' The body text also centred
+        Assert.False(Grade(New Verifier1_6_1(), make(centered), answer))
     End Sub
 
     <Fact>
     Public Sub Verifier1_6_2()
         Dim answer As String = MakeDocument("<w:tbl><w:tr><w:tc><w:tcPr><w:tcW w:w=""2000"" w:type=""dxa""/></w:tcPr>" & P("時代") & "</w:tc></w:tr></w:tbl>")
         Assert.True(Grade(New Verifier1_6_2(), answer, answer))
+        ' No table made
         Assert.False(Grade(New Verifier1_6_2(), MakeDocument(P("時代")), answer))
     End Sub
 
