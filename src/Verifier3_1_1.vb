@@ -5,7 +5,8 @@ Imports Zalrovan.Mos.Mos2019.Core
 
 ''' <summary>
 ''' Passes when the final section starts at the right paragraph, has the expected paragraph
-''' count, keeps the answer's grid and orientation, and every other section stays landscape.
+''' count, keeps the answer's margins, grid and orientation, and every other section stays
+''' landscape.
 ''' </summary>
 Public Class Verifier3_1_1
     Inherits AbstractWordprocessingDocumentVerifier
@@ -52,10 +53,10 @@ Public Class Verifier3_1_1
         Dim answerLastSectionProperties = AnswerDocument.Body.Descendants(Of SectionProperties)().LastOrDefault
         Dim answerDocGrid = answerLastSectionProperties.Descendants(Of DocGrid).FirstOrDefault
         Dim answerPageSize = answerLastSectionProperties.Elements(Of PageSize).FirstOrDefault
-        Dim answerWorkPageMargin = answerLastSectionProperties.Elements(Of PageMargin).FirstOrDefault
+        Dim workPageMargin = workLastSectionProperties.Elements(Of PageMargin).FirstOrDefault
         Dim answerPageMargin = answerLastSectionProperties.Elements(Of PageMargin).FirstOrDefault
 
-        If Not ComparePageMargin(answerWorkPageMargin, answerPageMargin, 0, 0, 0, 0) Then
+        If Not ComparePageMargin(workPageMargin, answerPageMargin, 0, 0, 0, 0) Then
             Return False
         End If
 
