@@ -10,10 +10,15 @@ Public Class Verifier3Tests
         Return Sub(m) Array.ForEach(rootXml, Sub(x) WritePart(m.AddNewPart(Of T)(), x))
     End Function
 
-    ''' <summary>A paragraph of one drawing: inline > graphic > graphicData; inlineXml goes before the graphic.</summary>
+    ''' <summary>A paragraph of one run holding runXml.</summary>
+    Private Function PR(runXml As String) As String
+        Return "<w:p><w:r>" & runXml & "</w:r></w:p>"
+    End Function
+
+    ''' <summary>A drawing: inline > graphic > graphicData; inlineXml goes before the graphic.</summary>
     Private Function Drawing(graphicData As String, Optional uri As String = "", Optional inlineXml As String = "") As String
-        Return "<w:p><w:r><w:drawing><wp:inline>" & inlineXml & "<a:graphic><a:graphicData uri=""" & uri & """>" &
-               graphicData & "</a:graphicData></a:graphic></wp:inline></w:drawing></w:r></w:p>"
+        Return "<w:drawing><wp:inline>" & inlineXml & "<a:graphic><a:graphicData uri=""" & uri & """>" &
+               graphicData & "</a:graphicData></a:graphic></wp:inline></w:drawing>"
     End Function
 
     Private ReadOnly Modes As TestMode() = {TestMode.Edit, TestMode.Quality}
@@ -61,16 +66,14 @@ Public Class Verifier3Tests
     <Fact>
     Public Sub Verifier3_1_5()
         ' 3D モデルの向きを変える。誤り: 回転なし
-        Dim make = Function(rotation As String) MakeDocument(P("a") &
-            Drawing("<am3d:model3d><am3d:camera><am3d:pos x=""0"" y=""0"" z=""1""/><am3d:up dx=""0"" dy=""1"" dz=""0""/>" &
+        Dim make = Function(rotation As String) MakeDocument(P("a") & PR("<mc:AlternateContent xmlns:am3d=""http://schemas.microsoft.com/office/drawing/2017/model3d"">" &
+            "<mc:Choice Requires=""am3d"">" & Drawing("<am3d:model3d><am3d:camera><am3d:pos x=""0"" y=""0"" z=""1""/><am3d:up dx=""0"" dy=""1"" dz=""0""/>" &
                 "<am3d:lookAt x=""0"" y=""0"" z=""0""/><am3d:perspective fov=""1""/></am3d:camera><am3d:trans>" &
                 "<am3d:meterPerModelUnit n=""1"" d=""1""/><am3d:preTrans dx=""0"" dy=""0"" dz=""0""/><am3d:scale>" &
                 "<am3d:sx n=""1"" d=""1""/><am3d:sy n=""1"" d=""1""/><am3d:sz n=""1"" d=""1""/></am3d:scale>" &
                 "<am3d:rot ax=""" & rotation & """/><am3d:postTrans dx=""0"" dy=""0"" dz=""0""/></am3d:trans>" &
                 "<am3d:ambientLight><am3d:clr/><am3d:illuminance n=""1"" d=""1""/></am3d:ambientLight></am3d:model3d>",
-                "http://schemas.microsoft.com/office/drawing/2017/model3d").Replace("<w:drawing>",
-                "<mc:AlternateContent xmlns:am3d=""http://schemas.microsoft.com/office/drawing/2017/model3d""><mc:Choice Requires=""am3d""><w:drawing>").Replace(
-                "</w:drawing>", "</w:drawing></mc:Choice></mc:AlternateContent>"))
+                "http://schemas.microsoft.com/office/drawing/2017/model3d") & "</mc:Choice></mc:AlternateContent>"))
         Dim answer As String = make("1800000")
         Assert.True(Grade(New Verifier3_1_5(), answer, answer))
         Assert.False(Grade(New Verifier3_1_5(), make("0"), answer))
@@ -110,9 +113,9 @@ Public Class Verifier3Tests
     <Fact>
     Public Sub Verifier3_2_4()
         ' 図に光彩（18pt）を付ける。誤り: 大きさが違う
-        Dim make = Function(radius As String) MakeDocument(Drawing(
+        Dim make = Function(radius As String) MakeDocument(PR(Drawing(
             "<pic:pic><pic:nvPicPr><pic:cNvPr id=""1"" name=""じょうろ.png""/></pic:nvPicPr><pic:spPr><a:effectLst><a:glow rad=""" & radius & """>" &
-            "<a:schemeClr val=""accent4""><a:satMod val=""175000""/><a:alpha val=""40000""/></a:schemeClr></a:glow></a:effectLst></pic:spPr></pic:pic>"))
+            "<a:schemeClr val=""accent4""><a:satMod val=""175000""/><a:alpha val=""40000""/></a:schemeClr></a:glow></a:effectLst></pic:spPr></pic:pic>")))
         Dim answer As String = make("228600")
         Assert.True(Grade(New Verifier3_2_4(), answer, answer))
         Assert.False(Grade(New Verifier3_2_4(), make("127000"), answer))
@@ -121,7 +124,7 @@ Public Class Verifier3Tests
     <Fact>
     Public Sub Verifier3_2_5()
         ' 図を行内に置く。誤り: 浮動のまま
-        Dim make = Function(placement As String) MakeDocument(P("害虫") & "<w:p><w:r><w:drawing><wp:" & placement & "/></w:drawing></w:r></w:p>")
+        Dim make = Function(placement As String) MakeDocument(P("害虫") & PR("<w:drawing><wp:" & placement & "/></w:drawing>"))
         Dim answer As String = make("inline")
         For Each mode In Modes
             Assert.True(Grade(New Verifier3_2_5(), answer, answer, mode))
@@ -180,7 +183,7 @@ Public Class Verifier3Tests
     <Fact>
     Public Sub Verifier3_5_1()
         ' SmartArt のスタイルを変える。誤り: 元のスタイルのまま
-        Dim make = Function(style As String) MakeDocument(Drawing("", "http://schemas.openxmlformats.org/drawingml/2006/diagram"),
+        Dim make = Function(style As String) MakeDocument(PR(Drawing("", "http://schemas.openxmlformats.org/drawingml/2006/diagram")),
             Sub(m)
                 Add(Of DiagramPersistLayoutPart)("<dsp:drawing><dsp:spTree/></dsp:drawing>")(m)
                 Add(Of DiagramStylePart)("<dgm:styleDef uniqueId=""urn:microsoft.com/office/officeart/2005/8/quickstyle/" & style & """/>")(m)
@@ -212,6 +215,7 @@ Public Class Verifier3Tests
 
     <Fact>
     Public Sub Verifier3_5_5()
+        ' サブタイトル（件名）を入れる。誤り: 入れない
         Dim make = Function(subject As String) MakeDocument(P("a"), Sub(m) m.OpenXmlPackage.PackageProperties.Subject = subject)
         Dim answer As String = make("俳句教室")
         Assert.True(Grade(New Verifier3_5_5(), answer, answer))
@@ -233,9 +237,9 @@ Public Class Verifier3Tests
     <Fact>
     Public Sub Verifier3_5_7()
         ' 図形の文字を中央揃えに。誤り: 左揃えのまま
-        Dim make = Function(justification As String) MakeDocument(Drawing(
+        Dim make = Function(justification As String) MakeDocument(PR(Drawing(
             "<wps:wsp><wps:txbx><w:txbxContent>" & PP("中央町カルチャー教室", "<w:jc w:val=""" & justification & """/>").Replace("<w:r>", "<w:r><w:rPr><w:sz w:val=""40""/></w:rPr>") &
-            "</w:txbxContent></wps:txbx></wps:wsp>", "", "<wp:docPr id=""5"" name=""四角形: 角を丸くする 5""/>"))
+            "</w:txbxContent></wps:txbx></wps:wsp>", "", "<wp:docPr id=""5"" name=""四角形: 角を丸くする 5""/>")))
         Dim answer As String = make("center")
         Assert.True(Grade(New Verifier3_5_7(), answer, answer))
         Assert.False(Grade(New Verifier3_5_7(), make("left"), answer))
