@@ -403,9 +403,9 @@ Public Class Verifier4_5_3
                 Return False
             End If
             For idx2 = 0 To answerSolidFillLength - 1
-                If ((workSolidFill.ElementAtOrDefault(idx) IsNot Nothing) And (answerSolidFill.ElementAtOrDefault(idx) IsNot Nothing)) Then
-                    Dim WorkSchemeClr As A.SchemeColor = workSolidFill.ElementAtOrDefault(idx).Descendants(Of A.SchemeColor).FirstOrDefault()
-                    Dim anserSchemeClr As A.SchemeColor = answerSolidFill.ElementAtOrDefault(idx).Descendants(Of A.SchemeColor).FirstOrDefault()
+                If ((workSolidFill.ElementAtOrDefault(idx2) IsNot Nothing) And (answerSolidFill.ElementAtOrDefault(idx2) IsNot Nothing)) Then
+                    Dim WorkSchemeClr As A.SchemeColor = workSolidFill.ElementAtOrDefault(idx2).Descendants(Of A.SchemeColor).FirstOrDefault()
+                    Dim anserSchemeClr As A.SchemeColor = answerSolidFill.ElementAtOrDefault(idx2).Descendants(Of A.SchemeColor).FirstOrDefault()
 
                     '色の比較
                     If Not (anserSchemeClr.Val.Value.Equals(WorkSchemeClr.Val.Value)) Then
@@ -420,11 +420,11 @@ Public Class Verifier4_5_3
             For idx3 = 0 To answerShapeStyles.Count - 1
                 If (answerShapeStyles.ElementAtOrDefault(idx3) IsNot Nothing) Then
                     '図形：図形の枠の色
-                    If Not (answerShapeStyles(idx).LineReference.Index.Value = workShapeStyles(idx).LineReference.Index.Value) Then
+                    If Not (answerShapeStyles(idx3).LineReference.Index.Value = workShapeStyles(idx3).LineReference.Index.Value) Then
                         Return False
                     End If
                     '図形：図形の効果
-                    If Not (answerShapeStyles(idx).EffectReference.Index.Value = workShapeStyles(idx).EffectReference.Index.Value) Then
+                    If Not (answerShapeStyles(idx3).EffectReference.Index.Value = workShapeStyles(idx3).EffectReference.Index.Value) Then
                         Return False
                     End If
 

@@ -45,7 +45,7 @@ Public Class Verifier4Tests
         Return Sub(m)
                    WritePart(m.AddNewPart(Of DiagramStylePart)(), "<dgm:styleDef uniqueId=""" & style & """/>")
                    WritePart(m.AddNewPart(Of DiagramPersistLayoutPart)(),
-                             "<dsp:drawing><dsp:spTree><dsp:sp><dsp:txBody><a:p><a:r><a:t>A</a:t></a:r></a:p></dsp:txBody></dsp:sp></dsp:spTree></dsp:drawing>")
+                             "<dsp:drawing><dsp:spTree>" & String.Concat(Enumerable.Repeat("<dsp:sp><dsp:style><a:lnRef idx=""2""/><a:fillRef idx=""1""/><a:effectRef idx=""0""/><a:fontRef idx=""minor""/></dsp:style></dsp:sp>", 2)) & "</dsp:spTree></dsp:drawing>")
                    WritePart(m.AddNewPart(Of DiagramDataPart)(), "<dgm:dataModel><dgm:ptLst>" & String.Concat(Enumerable.Repeat("<dgm:pt/>", 22)) &
                              "<dgm:pt><dgm:prSet><dgm:presLayoutVars><dgm:dir/></dgm:presLayoutVars></dgm:prSet></dgm:pt></dgm:ptLst></dgm:dataModel>")
                End Sub
