@@ -167,7 +167,8 @@ Public Class Verifier2_3_5
                 ' result is Nothing if that property is absent or is not a ZipPackagePart.
                 Dim pi As System.Reflection.PropertyInfo = ip.GetType().GetProperty("PackagePart", System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance)
                 If Not pi Is Nothing Then
-                    Dim pc As Object = pi.GetValue(ip)
+                    ' Open XML SDK 3 wraps the package part; its Part is the ZipPackagePart.
+                    Dim pc As Object = pi.GetValue(ip).Part
                     If Not pc Is Nothing AndAlso TypeOf pc Is System.IO.Packaging.ZipPackagePart Then
                         Return CType(pc, System.IO.Packaging.ZipPackagePart)
                     End If

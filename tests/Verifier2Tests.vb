@@ -81,10 +81,13 @@ Public Class Verifier2Tests
     <Fact>
     Public Sub Verifier2_3_5()
         Dim text As String = P("美味しいワインを手ごろな値段で楽しんでいただけるレストランです")
-        Dim photo As String = Picture("フィットチーネ_bp.jpg")
-        Dim answer As String = MakeDocument(TextBox(text & photo))
-        Assert.True(Grade(New Verifier2_3_5(), MakeDocument(TextBox(text & photo)), answer))
-        Assert.False(Grade(New Verifier2_3_5(), MakeDocument(TextBox(text) & photo), answer))
+        Dim photo = Function(name As String) Picture(name).Replace("<a:blip>", "<a:blip r:embed=""rIdPhoto"">")
+        Dim image As Action(Of MainDocumentPart) = Sub(m) m.AddImagePart("image/jpeg", "rIdPhoto").FeedData(New IO.MemoryStream({1, 2, 3}))
+        Dim answer As String = MakeDocument(TextBox(text & photo("フィットチーネ_bp.jpg")), image)
+        Assert.True(Grade(New Verifier2_3_5(), MakeDocument(TextBox(text & photo("フィットチーネ_bp.jpg")), image), answer))
+        ' Word's own name for the picture: the image itself is compared with the answer's
+        Assert.True(Grade(New Verifier2_3_5(), MakeDocument(TextBox(text & photo("図 1")), image), answer))
+        Assert.False(Grade(New Verifier2_3_5(), MakeDocument(TextBox(text) & photo("図 1"), image), answer))
     End Sub
 
     <Fact>
