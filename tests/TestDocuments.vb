@@ -59,6 +59,16 @@ Public Module TestDocuments
                "<w:t xml:space=""preserve"">" & text & "</w:t></w:r></w:p>"
     End Function
 
+    ''' <summary>A paragraph of one run, with paragraph properties.</summary>
+    Public Function PP(paragraphProperties As String, text As String, Optional runProperties As String = "") As String
+        Return P(text, runProperties).Insert(5, "<w:pPr>" & paragraphProperties & "</w:pPr>")
+    End Function
+
+    ''' <summary>Adds a part of type T to the main part, written from its root element's XML.</summary>
+    Public Function Part(Of T As {OpenXmlPart, IFixedContentTypePart})(rootXml As String) As Action(Of MainDocumentPart)
+        Return Sub(m) WritePart(m.AddNewPart(Of T)(), rootXml)
+    End Function
+
     ''' <summary>Grades work against answer in the given test mode, through the public call.</summary>
     Public Function Grade(verifier As AbstractWordprocessingDocumentVerifier, work As String, answer As String, Optional mode As TestMode = TestMode.Edit) As Boolean
         TestManager.Instance.CurrentTestContent.TestMode = mode

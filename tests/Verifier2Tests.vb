@@ -7,11 +7,6 @@ Imports System.IO
 Public Class Verifier2Tests
 
 #Region "Snippets"
-    ''' <summary>A paragraph of one run with paragraph properties.</summary>
-    Private Shared Function PP(paragraphProperties As String, text As String) As String
-        Return "<w:p><w:pPr>" & paragraphProperties & "</w:pPr><w:r><w:t>" & text & "</w:t></w:r></w:p>"
-    End Function
-
     ''' <summary>An inline drawing whose graphic data holds graphicXml.</summary>
     Private Shared Function Drawing(graphicXml As String) As String
         Return "<w:drawing><wp:inline><a:graphic><a:graphicData>" & graphicXml & "</a:graphicData></a:graphic></wp:inline></w:drawing>"

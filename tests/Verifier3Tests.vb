@@ -1,15 +1,5 @@
 Public Class Verifier3Tests
 
-    ''' <summary>A paragraph of one run with paragraph properties.</summary>
-    Private Function PP(text As String, paragraphProperties As String) As String
-        Return "<w:p><w:pPr>" & paragraphProperties & "</w:pPr><w:r><w:t>" & text & "</w:t></w:r></w:p>"
-    End Function
-
-    ''' <summary>Adds one part of type T per root XML to the main part.</summary>
-    Private Function Add(Of T As {OpenXmlPart, IFixedContentTypePart})(ParamArray rootXml As String()) As Action(Of MainDocumentPart)
-        Return Sub(m) Array.ForEach(rootXml, Sub(x) WritePart(m.AddNewPart(Of T)(), x))
-    End Function
-
     ''' <summary>A paragraph of one run holding runXml.</summary>
     Private Function PR(runXml As String) As String
         Return "<w:p><w:r>" & runXml & "</w:r></w:p>"
@@ -83,14 +73,14 @@ Public Class Verifier3Tests
     Public Sub Verifier3_1_6()
         ' フッターはスタイル付きの段落を持つコンテンツコントロールだけ。誤り: ヘッダーを残す（実データの採点でも誤り）
         Dim footer As String = "<w:ftr><w:sdt><w:sdtPr><w:placeholder><w:docPart w:val=""x""/></w:placeholder><w:dataBinding w:xpath=""/x""/></w:sdtPr>" &
-            "<w:sdtContent>" & PP("ハンドメイド教室「セーターの編み方」", "<w:pStyle w:val=""F""/>") & "</w:sdtContent></w:sdt></w:ftr>"
+            "<w:sdtContent>" & PP("<w:pStyle w:val=""F""/>", "ハンドメイド教室「セーターの編み方」") & "</w:sdtContent></w:sdt></w:ftr>"
         Dim parts As Action(Of MainDocumentPart) =
             Sub(m)
-                Add(Of FooterPart)(footer)(m)
-                Add(Of StyleDefinitionsPart)("<w:styles><w:style w:styleId=""F""><w:name w:val=""footer""/></w:style></w:styles>")(m)
+                Part(Of FooterPart)(footer)(m)
+                Part(Of StyleDefinitionsPart)("<w:styles><w:style w:styleId=""F""><w:name w:val=""footer""/></w:style></w:styles>")(m)
             End Sub
         Dim answer As String = MakeDocument(P("a"), parts)
-        Dim mistake As String = MakeDocument(P("a"), [Delegate].Combine(parts, Add(Of HeaderPart)("<w:hdr/>")))
+        Dim mistake As String = MakeDocument(P("a"), [Delegate].Combine(parts, Part(Of HeaderPart)("<w:hdr/>")))
         Assert.True(Grade(New Verifier3_1_6(), answer, answer))
         Assert.False(Grade(New Verifier3_1_6(), mistake, answer, TestMode.Quality))
     End Sub
@@ -100,10 +90,10 @@ Public Class Verifier3Tests
         ' SmartArt の配色を変える。誤り: 元の配色のまま
         Dim make = Function(category As String) MakeDocument(P("a"),
             Sub(m)
-                Add(Of DiagramColorsPart)("<dgm:colorsDef><dgm:catLst><dgm:cat type=""" & category & """/></dgm:catLst>" &
+                Part(Of DiagramColorsPart)("<dgm:colorsDef><dgm:catLst><dgm:cat type=""" & category & """/></dgm:catLst>" &
                     "<dgm:styleLbl name=""node0""><dgm:fillClrLst><a:schemeClr val=""accent3""/></dgm:fillClrLst></dgm:styleLbl>" &
                     "<dgm:styleLbl name=""node1""><dgm:fillClrLst><a:schemeClr val=""accent4""/></dgm:fillClrLst></dgm:styleLbl></dgm:colorsDef>")(m)
-                Add(Of DiagramDataPart)("<dgm:dataModel><dgm:ptLst/></dgm:dataModel>")(m)
+                Part(Of DiagramDataPart)("<dgm:dataModel><dgm:ptLst/></dgm:dataModel>")(m)
             End Sub)
         Dim answer As String = make("colorful")
         Assert.True(Grade(New Verifier3_2_3(), answer, answer))
@@ -145,8 +135,8 @@ Public Class Verifier3Tests
     Public Sub Verifier3_4_2()
         ' 見出しの次の段落に「参照2」。誤り: 見出しにも付ける（実データの採点でも誤り）
         Dim r As String = "<w:rPr><w:rStyle w:val=""R""/></w:rPr>"
-        Dim make = Function(heading As String) MakeDocument(PP("猫の習性", heading) & PP("毛繕い", r) & PP("猫の身体", "") & PP("足", r),
-            Add(Of StyleDefinitionsPart)("<w:styles><w:style w:type=""character"" w:styleId=""R""><w:name w:val=""Intense Reference""/></w:style></w:styles>"))
+        Dim make = Function(heading As String) MakeDocument(PP(heading, "猫の習性") & PP(r, "毛繕い") & PP("", "猫の身体") & PP(r, "足"),
+            Part(Of StyleDefinitionsPart)("<w:styles><w:style w:type=""character"" w:styleId=""R""><w:name w:val=""Intense Reference""/></w:style></w:styles>"))
         Dim answer As String = make("")
         For Each mode In Modes
             Assert.True(Grade(New Verifier3_4_2(), answer, answer, mode))
@@ -157,10 +147,10 @@ Public Class Verifier3Tests
     <Fact>
     Public Sub Verifier3_4_3()
         ' フッターに右揃えのページ番号。誤り: ヘッダーにも入れる（実データの採点でも誤り）
-        Dim footer = Add(Of FooterPart)("<w:ftr><w:sdt><w:sdtContent><w:p><w:pPr><w:jc w:val=""right""/></w:pPr><w:r><w:t>p.</w:t></w:r>" &
+        Dim footer = Part(Of FooterPart)("<w:ftr><w:sdt><w:sdtContent><w:p><w:pPr><w:jc w:val=""right""/></w:pPr><w:r><w:t>p.</w:t></w:r>" &
             "<w:r><w:instrText xml:space=""preserve""> PAGE    \* MERGEFORMAT </w:instrText></w:r></w:p></w:sdtContent></w:sdt></w:ftr>")
         Dim answer As String = MakeDocument(P("a"), footer)
-        Dim mistake As String = MakeDocument(P("a"), [Delegate].Combine(footer, Add(Of HeaderPart)("<w:hdr>" & P("p.") & "</w:hdr>")))
+        Dim mistake As String = MakeDocument(P("a"), [Delegate].Combine(footer, Part(Of HeaderPart)("<w:hdr>" & P("p.") & "</w:hdr>")))
         For Each mode In Modes
             Assert.True(Grade(New Verifier3_4_3(), answer, answer, mode))
             Assert.False(Grade(New Verifier3_4_3(), mistake, answer, mode))
@@ -185,8 +175,8 @@ Public Class Verifier3Tests
         ' SmartArt のスタイルを変える。誤り: 元のスタイルのまま
         Dim make = Function(style As String) MakeDocument(PR(Drawing("", "http://schemas.openxmlformats.org/drawingml/2006/diagram")),
             Sub(m)
-                Add(Of DiagramPersistLayoutPart)("<dsp:drawing><dsp:spTree/></dsp:drawing>")(m)
-                Add(Of DiagramStylePart)("<dgm:styleDef uniqueId=""urn:microsoft.com/office/officeart/2005/8/quickstyle/" & style & """/>")(m)
+                Part(Of DiagramPersistLayoutPart)("<dsp:drawing><dsp:spTree/></dsp:drawing>")(m)
+                Part(Of DiagramStylePart)("<dgm:styleDef uniqueId=""urn:microsoft.com/office/officeart/2005/8/quickstyle/" & style & """/>")(m)
             End Sub)
         Dim answer As String = make("3d4")
         Assert.True(Grade(New Verifier3_5_1(), answer, answer))
@@ -226,11 +216,11 @@ Public Class Verifier3Tests
     Public Sub Verifier3_5_6()
         ' 範囲の段落のインデントと行間。誤り: 別の段落にもインデント（実データの採点でも誤り）
         Dim format As String = "<w:spacing w:line=""360"" w:lineRule=""auto""/><w:ind w:left=""420""/>"
-        Dim make = Function(more As String) MakeDocument(more & PP("秋の中央渓谷は", format) & PP("皆さまのお申し込みをお待ちしています。", format))
+        Dim make = Function(more As String) MakeDocument(more & PP(format, "秋の中央渓谷は") & PP(format, "皆さまのお申し込みをお待ちしています。"))
         Dim answer As String = make("")
         For Each mode In Modes
             Assert.True(Grade(New Verifier3_5_6(), answer, answer, mode))
-            Assert.False(Grade(New Verifier3_5_6(), make(PP("□準備するもの", format)), answer, mode))
+            Assert.False(Grade(New Verifier3_5_6(), make(PP(format, "□準備するもの")), answer, mode))
         Next
     End Sub
 
@@ -238,7 +228,7 @@ Public Class Verifier3Tests
     Public Sub Verifier3_5_7()
         ' 図形の文字を中央揃えに。誤り: 左揃えのまま
         Dim make = Function(justification As String) MakeDocument(PR(Drawing(
-            "<wps:wsp><wps:txbx><w:txbxContent>" & PP("中央町カルチャー教室", "<w:jc w:val=""" & justification & """/>").Replace("<w:r>", "<w:r><w:rPr><w:sz w:val=""40""/></w:rPr>") &
+            "<wps:wsp><wps:txbx><w:txbxContent>" & PP("<w:jc w:val=""" & justification & """/>", "中央町カルチャー教室").Replace("<w:r>", "<w:r><w:rPr><w:sz w:val=""40""/></w:rPr>") &
             "</w:txbxContent></wps:txbx></wps:wsp>", "", "<wp:docPr id=""5"" name=""四角形: 角を丸くする 5""/>")))
         Dim answer As String = make("center")
         Assert.True(Grade(New Verifier3_5_7(), answer, answer))
@@ -264,7 +254,7 @@ Public Class Verifier3Tests
         ' ヘッダーの内容を削除する。誤り: 残す
         Dim author As Action(Of MainDocumentPart) = Sub(m) m.OpenXmlPackage.PackageProperties.LastModifiedBy = "森田"
         Dim answer As String = MakeDocument(P("a"), author)
-        Dim mistake As String = MakeDocument(P("a"), [Delegate].Combine(author, Add(Of HeaderPart)("<w:hdr>" & P("案内") & "</w:hdr>")))
+        Dim mistake As String = MakeDocument(P("a"), [Delegate].Combine(author, Part(Of HeaderPart)("<w:hdr>" & P("案内") & "</w:hdr>")))
         For Each mode In Modes
             Assert.True(Grade(New Verifier3_7_2(), answer, answer, mode))
             Assert.False(Grade(New Verifier3_7_2(), mistake, answer, mode))

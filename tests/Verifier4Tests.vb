@@ -4,11 +4,6 @@
 Public Class Verifier4Tests
 
 #Region "XML"
-    ''' <summary>A paragraph of one run with paragraph properties.</summary>
-    Private Function PP(paragraphProperties As String, text As String, Optional runProperties As String = "") As String
-        Return P(text, runProperties).Insert(5, "<w:pPr>" & paragraphProperties & "</w:pPr>")
-    End Function
-
     ''' <summary>A floating drawing named name, with wrap, holding graphicData of uri.</summary>
     Private Function Anchor(name As String, wrap As String, uri As String, data As String, Optional positions As String = "") As String
         Return "<w:drawing><wp:anchor behindDoc=""0""><wp:simplePos x=""0"" y=""0""/>" & positions &

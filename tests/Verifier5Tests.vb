@@ -3,11 +3,6 @@
 ''' </summary>
 Public Class Verifier5Tests
 
-    ''' <summary>A part of type T under the main part, written from XML.</summary>
-    Private Function Part(Of T As {OpenXmlPart, IFixedContentTypePart})(xml As String) As Action(Of MainDocumentPart)
-        Return Sub(m) WritePart(m.AddNewPart(Of T)(), xml)
-    End Function
-
     ''' <summary>A paragraph holding one inline drawing named name, whose graphic data of uri holds graphic.</summary>
     Private Function Inline(name As String, uri As String, graphic As String) As String
         Return "<w:p><w:r><w:drawing><wp:inline><wp:extent cx=""1"" cy=""1""/><wp:docPr id=""1"" name=""" & name &
