@@ -180,8 +180,6 @@ Namespace Core
             ElseIf TypeOf element Is RunStyle Then
                 styleId = CType(element, RunStyle).Val
                 styleType = StyleValues.Character
-            ElseIf TypeOf element Is ParagraphStyleId Then
-                styleId = CType(element, ParagraphStyleId).Val
             Else
                 Return String.Empty
             End If
