@@ -23,12 +23,12 @@ Public Class Verifier1_5_1
         Dim workTargetParagraph As Paragraph = Me.GetTargetParagraphList(
             Me.WorkDocument, TargetBeforeText, TargetAfeterText).FirstOrDefault(
                 Function(t)
-                    Return t.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing)() IsNot Nothing
+                    Return t.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing)().Any()
                 End Function)
         Dim answerTargetParagraph As Paragraph = Me.GetTargetParagraphList(
             Me.AnswerDocument, TargetBeforeText, TargetAfeterText).FirstOrDefault(
                 Function(t)
-                    Return t.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing)() IsNot Nothing
+                    Return t.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing)().Any()
                 End Function)
 
         ' Nothing between the markers means the diagram is not placed where required.

@@ -40,7 +40,7 @@ Public Class Verifier4_1_3
     Dim answerIndex As Integer = AnswerDocument.GetParagraphs.IndexOf(answerParagraph)
 
     '上の行のSpacing Before
-    If workIndex < WorkDocument.GetParagraphs.Count - 1 Then
+    If workIndex > 0 Then
       ' All four spacing values of the paragraph above are compared, not only Before.
       If Not IsSameSpacingBetweenLines(workIndex - 1, answerIndex - 1) Then Return False
     End If

@@ -301,8 +301,8 @@ Public Class Verifier4_4_2
             Return False
         End If
 
-        Dim workSdtAlies = workSdtRunProperties.Elements(Of SdtAlias).FirstOrDefault
-        Dim answerSdtAlies = answerSdtRunProperties.Elements(Of SdtAlias).FirstOrDefault
+        Dim workSdtAlies = workSdtProperties.Elements(Of SdtAlias).FirstOrDefault
+        Dim answerSdtAlies = answerSdtProperties.Elements(Of SdtAlias).FirstOrDefault
         If workSdtAlies Is Nothing Xor answerSdtAlies Is Nothing Then
             Return False
         ElseIf workSdtAlies IsNot Nothing AndAlso answerSdtAlies IsNot Nothing Then

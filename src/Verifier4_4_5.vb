@@ -38,8 +38,8 @@ Public Class Verifier4_4_5
         End If
         Dim answerTableProperties As TableProperties = answerTable.Descendants(Of TableProperties).FirstOrDefault()
 
-        ' 下余白が標準の状態を満たさない場合
-        If workTableProperties.TableCellMarginDefault.BottomMargin IsNot Nothing Then
+        ' 上余白が標準の状態を満たさない場合
+        If workTableProperties.TableCellMarginDefault.TopMargin IsNot Nothing Then
             Return False
         End If
 

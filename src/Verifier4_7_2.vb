@@ -34,14 +34,11 @@ Public Class Verifier4_7_2
             Dim workSpacingBetweenLines As SpacingBetweenLines = workPara.ParagraphProperties.SpacingBetweenLines
             Dim ansSpacingBetweenLines As SpacingBetweenLines = anserPara.ParagraphProperties.SpacingBetweenLines
 
-            ' Fails when only one side sets spacing. When neither side does, Continue For
-            ' moves to the next paragraph, so the indent check below is also skipped for this
-            ' one.
+            ' Fails when only one side sets spacing. When neither side does, only the spacing
+            ' comparison is skipped; the indent check below still runs.
             If (workSpacingBetweenLines Is Nothing) Xor (ansSpacingBetweenLines Is Nothing) = True Then
                 Return False
-            ElseIf workSpacingBetweenLines Is Nothing AndAlso ansSpacingBetweenLines Is Nothing Then
-                Continue For
-            Else
+            ElseIf workSpacingBetweenLines IsNot Nothing Then
                 ' Line and LineRule must both match. With the Auto rule, Line is in 240ths of
                 ' a line, so "360" means 1.5 lines.
                 If IsSameVal_OpenXmlSimpleType(Of StringValue)(workSpacingBetweenLines.Line, ansSpacingBetweenLines.Line, Nothing) = False Then

@@ -14,10 +14,10 @@ Public Class Verifier5_1_1
     Inherits AbstractWordprocessingDocumentVerifier
 
     ''' <summary>
-    ''' Built with the same argument order as the marquee rectangle below, so it occupies X
-    ''' 10000–20000 and Y 90000–180000.
+    ''' The default marquee, built from its edges like the marquee rectangle below: left and
+    ''' top 10000, right and bottom 90000.
     ''' </summary>
-    Private Shared OuterRectangle As Rectangle = New Rectangle(10000, 90000, 10000, 90000)
+    Private Shared OuterRectangle As Rectangle = Rectangle.FromLTRB(10000, 10000, 90000, 90000)
     ''' <summary>
     ''' Shared by all instances and filled on first use, so the outline is built only once per
     ''' process.
@@ -158,14 +158,14 @@ Public Class Verifier5_1_1
         If wkBackgroundRemoval Is Nothing Then
             Return False
         End If
-        ' Top, Bottom, Left and Right fill Rectangle's X, Y, Width and Height in that order.
-        Dim wkRectangle As Rectangle = New Rectangle( _
-            wkBackgroundRemoval.MarqueeTop.Value, _
-            wkBackgroundRemoval.MarqueeBottom.Value, _
+        ' The marquee's Left, Top, Right and Bottom are its edges.
+        Dim wkRectangle As Rectangle = Rectangle.FromLTRB( _
             wkBackgroundRemoval.MarqueeLeft.Value, _
-            wkBackgroundRemoval.MarqueeRight.Value)
-        ' Contains requires Top <= 10000, Bottom <= 90000, Top + Left >= 20000 and Bottom +
-        ' Right >= 180000. For example, top 0, bottom 90000, left 20000 and right 90000 pass.
+            wkBackgroundRemoval.MarqueeTop.Value, _
+            wkBackgroundRemoval.MarqueeRight.Value, _
+            wkBackgroundRemoval.MarqueeBottom.Value)
+        ' Contains requires Left and Top <= 10000 and Right and Bottom >= 90000. For example,
+        ' top 0, bottom 100000, left 0 and right 100000 pass.
         If Not wkRectangle.Contains(OuterRectangle) Then
             Return False
         End If

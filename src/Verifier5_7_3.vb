@@ -259,8 +259,8 @@ Public Class Verifier5_7_3
         If Not IsSameVal_OpenXmlSimpleType(workRunProp.Color.Val, answerRunProp.Color.Val, Nothing) Then Return False
 
         'エイリアス
-        Dim wsdtAlias = workRunProp.Elements(Of SdtAlias)().FirstOrDefault()
-        Dim asdtAlias = answerRunProp.Elements(Of SdtAlias)().FirstOrDefault()
+        Dim wsdtAlias = workProp.Elements(Of SdtAlias)().FirstOrDefault()
+        Dim asdtAlias = answerProp.Elements(Of SdtAlias)().FirstOrDefault()
 
         If (wsdtAlias Is Nothing) Xor (asdtAlias Is Nothing) Then
             Return False

@@ -94,12 +94,10 @@ Public Class Verifier1_4_3
             End If
 
             Dim workExtent As DW.Extent = workDrawing.Descendants(Of DW.Extent).FirstOrDefault
-            ' The Or lets this pass whenever the width is at least MinMean.ExtentCx (1628775 EMU);
-            ' the height check below works the same way.
-            If ((MinMean.ExtentCx <= workExtent.Cx.Value) Or (workExtent.Cx.Value >= MaxMean.ExtentCx)) = False Then
+            If ((MinMean.ExtentCx <= workExtent.Cx.Value) And (workExtent.Cx.Value <= MaxMean.ExtentCx)) = False Then
                 Return Nothing
             End If
-            If ((MinMean.ExtentCy <= workExtent.Cy.Value) Or (workExtent.Cy.Value >= MaxMean.ExtentCy)) = False Then
+            If ((MinMean.ExtentCy <= workExtent.Cy.Value) And (workExtent.Cy.Value <= MaxMean.ExtentCy)) = False Then
                 Return Nothing
             End If
             ''図形を含むコンテンツの右下座標計算

@@ -142,14 +142,17 @@ Public Class Verifier1Tests
 
     <Fact>
     Public Sub Verifier1_4_3()
-        Dim answer As String = MakeDocument("<w:p><w:r><w:t>猫の生態について</w:t></w:r><w:r><mc:AlternateContent><mc:Choice Requires=""wps""><w:drawing><wp:anchor>" &
+        Dim make = Function(cx As String) MakeDocument("<w:p><w:r><w:t>猫の生態について</w:t></w:r><w:r><mc:AlternateContent><mc:Choice Requires=""wps""><w:drawing><wp:anchor>" &
             "<wp:positionH relativeFrom=""column""><wp:posOffset>0</wp:posOffset></wp:positionH><wp:positionV relativeFrom=""paragraph""><wp:posOffset>0</wp:posOffset></wp:positionV>" &
-            "<wp:extent cx=""3600000"" cy=""600000""/><wp:effectExtent l=""0"" t=""0"" r=""0"" b=""0""/><a:graphic><a:graphicData><wps:wsp><wps:cNvSpPr txBox=""1""/>" &
+            "<wp:extent cx=""" & cx & """ cy=""600000""/><wp:effectExtent l=""0"" t=""0"" r=""0"" b=""0""/><a:graphic><a:graphicData><wps:wsp><wps:cNvSpPr txBox=""1""/>" &
             "<wps:spPr><a:prstGeom prst=""rect""><a:avLst/></a:prstGeom><a:noFill/></wps:spPr></wps:wsp></a:graphicData></a:graphic></wp:anchor></w:drawing></mc:Choice>" &
             "<mc:Fallback><w:pict><v:shapetype/><v:shape filled=""f"" stroked=""f""/></w:pict></mc:Fallback></mc:AlternateContent></w:r></w:p>")
+        Dim answer As String = make("3600000")
         Assert.True(Grade(New Verifier1_4_3(), answer, answer))
         ' No text box inserted
         Assert.False(Grade(New Verifier1_4_3(), MakeDocument(P("猫の生態について")), answer))
+        ' A text box wider than the maximum (25 cm)
+        Assert.False(Grade(New Verifier1_4_3(), make("9000000"), answer))
     End Sub
 
     <Fact>
@@ -159,6 +162,9 @@ Public Class Verifier1Tests
         Assert.True(Grade(New Verifier1_5_1(), answer, answer))
         ' No SmartArt inserted
         Assert.False(Grade(New Verifier1_5_1(), MakeDocument(body), answer))
+        ' An empty paragraph before the SmartArt's paragraph
+        Dim work As String = MakeDocument(body.Replace("</w:p><w:p><w:r><w:drawing>", "</w:p><w:p/><w:p><w:r><w:drawing>"), Sub(m) AddSmartArt(m, Said("炭水化物")))
+        Assert.True(Grade(New Verifier1_5_1(), work, answer))
     End Sub
 
     <Fact>

@@ -64,6 +64,9 @@ Public Class Verifier4Tests
         Dim answer As String = work("<w:spacing w:before=""240""/>")
         Assert.True(Grade(New Verifier4_1_3(), answer, answer) AndAlso Grade(New Verifier4_1_3(), answer, answer, TestMode.Quality))
         Assert.False(Grade(New Verifier4_1_3(), work(""), answer))
+        ' The target last, and the paragraph above it also spaced
+        Dim last As Func(Of String, String) = Function(above) MakeDocument(PP(above, "前") & PP("<w:spacing w:before=""240""/>", "参加・不参加"))
+        Assert.False(Grade(New Verifier4_1_3(), last("<w:spacing w:before=""240""/>"), last("")))
     End Sub
 
     <Fact>
@@ -191,9 +194,13 @@ Public Class Verifier4Tests
     Public Sub Verifier4_4_2()
         Dim work As Func(Of String, String) = Function(sdt) MakeDocument(P(""), Sub(m) WritePart(m.AddNewPart(Of HeaderPart)(),
             "<w:hdr><w:p>" & TextBox("A", "<wp:wrapNone/>", Aligned) & sdt & "</w:p></w:hdr>"))
-        Dim answer As String = work("<w:sdt><w:sdtPr><w:rPr><w:color w:val=""FF0000""/></w:rPr></w:sdtPr><w:sdtContent><w:r><w:t>2019/4/1</w:t></w:r></w:sdtContent></w:sdt>")
+        Dim control As Func(Of String, String) = Function(name) "<w:sdt><w:sdtPr><w:rPr><w:color w:val=""FF0000""/></w:rPr><w:alias w:val=""" & name & """/></w:sdtPr>" &
+            "<w:sdtContent><w:r><w:t>2019/4/1</w:t></w:r></w:sdtContent></w:sdt>"
+        Dim answer As String = work(control("日付"))
         Assert.True(Grade(New Verifier4_4_2(), answer, answer) AndAlso Grade(New Verifier4_4_2(), answer, answer, TestMode.Quality))
         Assert.False(Grade(New Verifier4_4_2(), work(""), answer))
+        ' The date control under another alias
+        Assert.False(Grade(New Verifier4_4_2(), work(control("発行日")), answer))
     End Sub
 
     <Fact>
@@ -206,12 +213,15 @@ Public Class Verifier4Tests
 
     <Fact>
     Public Sub Verifier4_4_5()
-        Dim work As Func(Of String, String) = Function(spacing) MakeDocument("<w:tbl><w:tblPr>" & spacing &
-            "<w:tblCellMar><w:left w:w=""99"" w:type=""dxa""/><w:right w:w=""99"" w:type=""dxa""/></w:tblCellMar></w:tblPr><w:tr><w:trPr>" & spacing &
+        Dim work As Func(Of String, String, String) = Function(spacing, top) MakeDocument("<w:tbl><w:tblPr>" & spacing &
+            "<w:tblCellMar>" & top & "<w:left w:w=""99"" w:type=""dxa""/><w:right w:w=""99"" w:type=""dxa""/></w:tblCellMar></w:tblPr><w:tr><w:trPr>" & spacing &
             "</w:trPr><w:tc><w:tcPr><w:tcW w:w=""0"" w:type=""auto""/></w:tcPr><w:p/></w:tc></w:tr></w:tbl>")
-        Dim answer As String = work("<w:tblCellSpacing w:w=""20"" w:type=""dxa""/>")
+        Dim cellSpacing As String = "<w:tblCellSpacing w:w=""20"" w:type=""dxa""/>"
+        Dim answer As String = work(cellSpacing, "")
         Assert.True(Grade(New Verifier4_4_5(), answer, answer))
-        Assert.False(Grade(New Verifier4_4_5(), work(""), answer))
+        Assert.False(Grade(New Verifier4_4_5(), work("", ""), answer))
+        ' A top cell margin set
+        Assert.False(Grade(New Verifier4_4_5(), work(cellSpacing, "<w:top w:w=""57"" w:type=""dxa""/>"), answer))
     End Sub
 
     <Fact>
@@ -248,11 +258,14 @@ Public Class Verifier4Tests
 
     <Fact>
     Public Sub Verifier4_7_2()
-        Dim work As Func(Of String, String) = Function(spacing) MakeDocument(
-            PP(spacing & "<w:ind w:left=""420""/>", "「九月二十日のころ、…月見るけしきなり。」"))
-        Dim answer As String = work("<w:spacing w:line=""360"" w:lineRule=""auto""/>")
+        Dim work As Func(Of String, String, String) = Function(spacing, after) MakeDocument(PP("", "前") &
+            PP(spacing & "<w:ind w:left=""420""/>", "「九月二十日のころ、…月見るけしきなり。」") & PP(after, "後"))
+        Dim line As String = "<w:spacing w:line=""360"" w:lineRule=""auto""/>"
+        Dim answer As String = work(line, "")
         Assert.True(Grade(New Verifier4_7_2(), answer, answer))
-        Assert.False(Grade(New Verifier4_7_2(), work(""), answer))
+        Assert.False(Grade(New Verifier4_7_2(), work("", ""), answer))
+        ' The paragraph after the quote also indented
+        Assert.False(Grade(New Verifier4_7_2(), work(line, "<w:ind w:leftChars=""200"" w:left=""420""/>"), answer))
     End Sub
 
     <Fact>

@@ -39,10 +39,12 @@ Public Class Verifier5Tests
 
     <Fact>
     Public Sub Verifier5_1_1()
-        Dim removal As String = "<a14:backgroundRemoval t=""0"" b=""90000"" l=""20000"" r=""90000""><a14:foregroundMark x1=""30000"" y1=""35000"" x2=""40000"" y2=""40000""/></a14:backgroundRemoval>"
-        Dim answer As String = MakeDocument(Pic("Picture 3", removal))
+        Dim removal As Func(Of String, String) = Function(marquee) "<a14:backgroundRemoval " & marquee & "><a14:foregroundMark x1=""30000"" y1=""35000"" x2=""40000"" y2=""40000""/></a14:backgroundRemoval>"
+        Dim answer As String = MakeDocument(Pic("Picture 3", removal("t=""0"" b=""100000"" l=""0"" r=""100000""")))
         Assert.True(Grade(New Verifier5_1_1(), answer, answer))
         Assert.False(Grade(New Verifier5_1_1(), MakeDocument(Pic("Picture 3", "")), answer))
+        ' The marquee's left edge pulled in to 50%
+        Assert.False(Grade(New Verifier5_1_1(), MakeDocument(Pic("Picture 3", removal("t=""10000"" b=""90000"" l=""50000"" r=""90000"""))), answer))
     End Sub
 
     <Fact>
@@ -225,13 +227,19 @@ Public Class Verifier5Tests
 
     <Fact>
     Public Sub Verifier5_7_3()
-        Dim parts = Sub(m As MainDocumentPart)
-                        WritePart(m.AddNewPart(Of HeaderPart)(), "<w:hdr>" & Para("<w:jc w:val=""right""/>", R("作成日"), "<w:sdt><w:sdtContent>" & R("2020年4月1日") & "</w:sdtContent></w:sdt>") & "</w:hdr>")
-                        WritePart(m.AddNewPart(Of FooterPart)(), "<w:ftr>" & P("簿記") & "</w:ftr>")
-                    End Sub
-        Dim answer As String = MakeDocument(P("本文"), parts)
+        Dim parts As Func(Of String, Action(Of MainDocumentPart)) =
+            Function(name)
+                Return Sub(m)
+                           WritePart(m.AddNewPart(Of HeaderPart)(), "<w:hdr>" & Para("<w:jc w:val=""right""/>", R("作成日"), "<w:sdt><w:sdtPr><w:rPr><w:color w:val=""000000""/></w:rPr>" &
+                               "<w:alias w:val=""" & name & """/></w:sdtPr><w:sdtContent>" & R("2020年4月1日") & "</w:sdtContent></w:sdt>") & "</w:hdr>")
+                           WritePart(m.AddNewPart(Of FooterPart)(), "<w:ftr>" & P("簿記") & "</w:ftr>")
+                       End Sub
+            End Function
+        Dim answer As String = MakeDocument(P("本文"), parts("日付"))
         Assert.True(Grade(New Verifier5_7_3(), answer, answer, TestMode.Quality))
         Assert.False(Grade(New Verifier5_7_3(), MakeDocument(P("本文"), Part(Of FooterPart)("<w:ftr>" & P("簿記") & "</w:ftr>")), answer))
+        ' The date control under another alias
+        Assert.False(Grade(New Verifier5_7_3(), MakeDocument(P("本文"), parts("発行日")), answer))
     End Sub
 
 End Class
