@@ -75,4 +75,22 @@ Public Module TestDocuments
         Return verifier.Verify(work, answer)
     End Function
 
+    ''' <summary>
+    ''' Grades as Grade does, and fails the test when a check threw: Verify counts a throw as a
+    ''' fail and traces it, so only the trace tells a crash from a clean False.
+    ''' </summary>
+    Public Function GradeWithoutThrowing(verifier As AbstractWordprocessingDocumentVerifier, work As String, answer As String, Optional mode As TestMode = TestMode.Edit) As Boolean
+        Dim traced As New StringWriter()
+        Dim listener As New TextWriterTraceListener(traced)
+        Trace.Listeners.Add(listener)
+        Try
+            Dim result As Boolean = Grade(verifier, work, answer, mode)
+            listener.Flush()
+            Assert.True(traced.ToString() = "", traced.ToString())
+            Return result
+        Finally
+            Trace.Listeners.Remove(listener)
+        End Try
+    End Function
+
 End Module
