@@ -122,8 +122,8 @@ Public Class Verifier1_1_5
     ''' </summary>
     Private Function IsSameFooter(workFooterPart As FooterPart, answerFooterPart As FooterPart) As Boolean
 
-        Dim _workFooter As Footer = workFooterPart.Footer
-        Dim _answerFooter As Footer = answerFooterPart.Footer
+        Dim _workFooter As Footer = workFooterPart?.Footer
+        Dim _answerFooter As Footer = answerFooterPart?.Footer
 
         ' 文書にヘッダー／フッタがない場合の特殊対応。
         ' 処理中にNULL参照が発生するので、
@@ -200,6 +200,8 @@ Public Class Verifier1_1_5
                 Dim _workRow As TableRow = _workTableRow.ElementAtOrDefault(i)
                 Dim _answerRow As TableRow = _answerTableRow.ElementAtOrDefault(i)
 
+                ' 解答対象の表の行が足りない場合
+                If _workRow Is Nothing Then Return False
                 If Not IsSameTableRow(_workRow, _answerRow) Then Return False
             Next
 
@@ -388,6 +390,8 @@ Public Class Verifier1_1_5
             ' Cells are paired by index up to the answer row's cell count. Only the first SdtBlock
             ' directly inside each cell is looked at.
             For i As Integer = 0 To _answerSdtBlocks.Count - 1
+                ' 解答対象の行のセルが足りない場合
+                If _workSdtBlocks.ElementAtOrDefault(i) Is Nothing Then Return False
                 Dim _workSdtBlock As SdtBlock = _workSdtBlocks.ElementAtOrDefault(i).Elements(Of SdtBlock)().FirstOrDefault()
                 Dim _answerSdtBlock As SdtBlock = _answerSdtBlocks.ElementAtOrDefault(i).Elements(Of SdtBlock)().FirstOrDefault()
                 ' And evaluates both sides. A pair is compared only when both cells hold a content
@@ -426,9 +430,9 @@ Public Class Verifier1_1_5
 
         ' Caps is checked for presence only, not for its value. Colour must match on both the
         ' theme colour and the explicit value.
-        If _workRunProp.Caps Is Nothing Xor _answerRunProp.Caps Is Nothing Then Return False
-        If Not IsSameVal_OpenXmlSimpleType(_workRunProp.Color.ThemeColor, _answerRunProp.Color.ThemeColor, Nothing) Then Return False
-        If Not IsSameVal_OpenXmlSimpleType(_workRunProp.Color.Val, _answerRunProp.Color.Val, Nothing) Then Return False
+        If _workRunProp?.Caps Is Nothing Xor _answerRunProp?.Caps Is Nothing Then Return False
+        If Not IsSameVal_OpenXmlSimpleType(_workRunProp?.Color?.ThemeColor, _answerRunProp?.Color?.ThemeColor, Nothing) Then Return False
+        If Not IsSameVal_OpenXmlSimpleType(_workRunProp?.Color?.Val, _answerRunProp?.Color?.Val, Nothing) Then Return False
 
         Dim _workSdtAlias As SdtAlias = _workSdtProp.Elements(Of SdtAlias)().FirstOrDefault() 'タグ情報が設定されていたら取得
         Dim _answerSdtAlias As SdtAlias = _answerSdtProp.Elements(Of SdtAlias)().FirstOrDefault()

@@ -62,6 +62,10 @@ Public Class Verifier1_2_7
         Dim work_anchor As DW.Anchor = work_drawing.Anchor
         Dim answer_anchor As DW.Anchor = answer_drawing.Anchor
 
+        If work_anchor Is Nothing Then
+            Return False
+        End If
+
         ' Square wrapping only needs the same WrapText as the answer. Otherwise the picture must
         ' use no wrapping and must not lie behind the text.
         Dim work_wrapSquare As DW.WrapSquare = work_anchor.Elements(Of DW.WrapSquare).FirstOrDefault
@@ -127,8 +131,12 @@ Public Class Verifier1_2_7
 
         ' Takes the last drawing in the paragraph found by AfterParagraphText, so with several
         ' pictures there, the last one is the one checked.
-        Dim work_drawing As Drawing = WorkDocument.GetParagraph(sTargetText, False, True, True).Descendants(Of Drawing).LastOrDefault
+        Dim work_drawing As Drawing = WorkDocument.GetParagraph(sTargetText, False, True, True)?.Descendants(Of Drawing).LastOrDefault
         Dim answer_drawing As Drawing = AnswerDocument.GetDrawing(TargetText)
+
+        If work_drawing Is Nothing Then
+            Return False
+        End If
 
         '段落位置の検査
         Dim w_srcPara As Paragraph = work_drawing.Ancestors(Of DocumentFormat.OpenXml.Wordprocessing.Paragraph).FirstOrDefault

@@ -58,7 +58,7 @@ Public Class Verifier1_4_2
                 Return False
             End If
 
-            If 2 <> aColumns.ColumnCount.Value Then
+            If aColumns.ColumnCount Is Nothing OrElse 2 <> aColumns.ColumnCount.Value Then
                 Return False
             End If
         Else
@@ -74,7 +74,7 @@ Public Class Verifier1_4_2
                 Return False
             End If
 
-            If 2 <> aColumns.ColumnCount.Value Then
+            If aColumns.ColumnCount Is Nothing OrElse 2 <> aColumns.ColumnCount.Value Then
                 Return False
             End If
         End If

@@ -94,11 +94,11 @@ Public Class Verifier1_5_1
     Private Function GetTargetParagraphList(ByVal document As WordprocessingDocument, ByVal beforeText As String, ByVal afterText As String) As IEnumerable(Of Paragraph)
 
         Dim beforeParagraph As Paragraph = document.GetParagraph(beforeText, True, False, True)
-        If beforeParagraph Is Nothing Then Return Nothing
+        If beforeParagraph Is Nothing Then Return Enumerable.Empty(Of Paragraph)()
         Dim beforeParagraphIndex As Integer = document.GetParagraphs().IndexOf(beforeParagraph)
 
         Dim afterParagraph As Paragraph = document.GetParagraph(afterText, True, False, True)
-        If afterParagraph Is Nothing Then Return Nothing
+        If afterParagraph Is Nothing Then Return Enumerable.Empty(Of Paragraph)()
         Dim afterParagraphIndex As Integer = document.GetParagraphs().IndexOf(afterParagraph)
 
         ' Only paragraphs strictly between the markers qualify. If the after marker comes first,

@@ -72,6 +72,24 @@ Public Class Verifier1Tests
         Assert.True(Grade(New Verifier1_1_5(), answer, answer, TestMode.Quality))
         ' The header's text left in place
         Assert.False(Grade(New Verifier1_1_5(), make(P("会報")), answer))
+        ' Footers of a table whose first cell holds a coloured content control
+        Dim sdt As String = "<w:tc><w:sdt><w:sdtPr><w:rPr><w:color w:val=""FF0000""/></w:rPr></w:sdtPr><w:sdtContent><w:p/></w:sdtContent></w:sdt></w:tc>"
+        Dim row As String = "<w:tr>" & sdt & "<w:tc><w:p/></w:tc></w:tr>"
+        Dim footers = Function(count As Integer, rows As String) MakeDocument(P(""), Sub(m)
+            WritePart(m.AddNewPart(Of DocumentSettingsPart)(), "<w:settings/>")
+            WritePart(m.AddNewPart(Of HeaderPart)(), "<w:hdr><w:p/></w:hdr>")
+            For i As Integer = 1 To count
+                WritePart(m.AddNewPart(Of FooterPart)(), "<w:ftr><w:tbl><w:tblGrid/>" & rows & "</w:tbl></w:ftr>")
+            Next
+        End Sub)
+        Dim tables As String = footers(3, row & row)
+        Assert.True(Grade(New Verifier1_1_5(), tables, tables, TestMode.Quality))
+        ' One footer where the answer has three (real data)
+        Assert.False(GradeWithoutThrowing(New Verifier1_1_5(), footers(1, row & row), tables, TestMode.Quality))
+        ' A row fewer; a row of one cell; a content control without run properties
+        For Each rows As String In {row, "<w:tr>" & sdt & "</w:tr>" & row, row.Replace("<w:rPr><w:color w:val=""FF0000""/></w:rPr>", "") & row}
+            Assert.False(GradeWithoutThrowing(New Verifier1_1_5(), footers(3, rows), tables))
+        Next
     End Sub
 
     <Fact>
@@ -84,14 +102,18 @@ Public Class Verifier1Tests
 
     <Fact>
     Public Sub Verifier1_2_7()
-        Dim make = Function(wrap As String) MakeDocument("<w:p><w:r><w:t>和食器の名称</w:t></w:r><w:r><w:drawing><wp:anchor><wp:positionH relativeFrom=""margin""><wp:align>right</wp:align></wp:positionH>" &
-            "<wp:positionV relativeFrom=""paragraph""><wp:align>top</wp:align></wp:positionV><wp:wrapSquare wrapText=""" & wrap & """/><wp:docPr id=""1"" name=""陶器_bp.png""/>" &
-            "<a:graphic><a:graphicData><pic:pic><pic:blipFill><a:blip r:embed=""rIdImage""/></pic:blipFill></pic:pic></a:graphicData></a:graphic></wp:anchor></w:drawing></w:r></w:p>",
-            Sub(m) m.AddImagePart(ImagePartType.Png, "rIdImage").FeedData(New MemoryStream(New Byte(9) {})))
-        Dim answer As String = make("bothSides")
+        Dim body As String = "<w:p><w:r><w:t>和食器の名称</w:t></w:r><w:r><w:drawing><wp:anchor><wp:positionH relativeFrom=""margin""><wp:align>right</wp:align></wp:positionH>" &
+            "<wp:positionV relativeFrom=""paragraph""><wp:align>top</wp:align></wp:positionV><wp:wrapSquare wrapText=""bothSides""/><wp:docPr id=""1"" name=""陶器_bp.png""/>" &
+            "<a:graphic><a:graphicData><pic:pic><pic:blipFill><a:blip r:embed=""rIdImage""/></pic:blipFill></pic:pic></a:graphicData></a:graphic></wp:anchor></w:drawing></w:r></w:p>"
+        Dim make = Function(xml As String) MakeDocument(xml, Sub(m) m.AddImagePart(ImagePartType.Png, "rIdImage").FeedData(New MemoryStream(New Byte(9) {})))
+        Dim answer As String = make(body)
         Assert.True(Grade(New Verifier1_2_7(), answer, answer))
         ' Another wrapping than the answer's
-        Assert.False(Grade(New Verifier1_2_7(), make("largest"), answer))
+        Assert.False(Grade(New Verifier1_2_7(), make(body.Replace("bothSides", "largest")), answer))
+        ' More text in the picture's paragraph (pattern A)
+        Assert.True(Grade(New Verifier1_2_7(), make(body.Replace("名称<", "名称と用途<")), answer))
+        ' The picture inline with text
+        Assert.False(GradeWithoutThrowing(New Verifier1_2_7(), make(body.Replace("wp:anchor", "wp:inline")), answer))
     End Sub
 
     <Fact>
@@ -138,6 +160,8 @@ Public Class Verifier1Tests
         Assert.True(Grade(New Verifier1_4_2(), answer, answer))
         ' No columns set
         Assert.False(Grade(New Verifier1_4_2(), make(""), answer))
+        ' One column as Word writes it: a spacing and no count
+        Assert.False(GradeWithoutThrowing(New Verifier1_4_2(), make("<w:cols w:space=""425""/>"), answer))
     End Sub
 
     <Fact>
@@ -165,6 +189,8 @@ Public Class Verifier1Tests
         ' An empty paragraph before the SmartArt's paragraph
         Dim work As String = MakeDocument(body.Replace("</w:p><w:p><w:r><w:drawing>", "</w:p><w:p/><w:p><w:r><w:drawing>"), Sub(m) AddSmartArt(m, Said("炭水化物")))
         Assert.True(Grade(New Verifier1_5_1(), work, answer))
+        ' No marker paragraph after the SmartArt
+        Assert.False(GradeWithoutThrowing(New Verifier1_5_1(), MakeDocument(body.Replace(P("3つの栄養素"), ""), Sub(m) AddSmartArt(m, Said("炭水化物"))), answer))
     End Sub
 
     <Fact>
@@ -174,6 +200,12 @@ Public Class Verifier1Tests
         Assert.True(Grade(New Verifier1_5_2(), answer, answer))
         ' The text left hidden
         Assert.False(Grade(New Verifier1_5_2(), MakeDocument(P(text, "<w:vanish/>")), answer))
+        ' The phrase without run properties; a tab's run before the phrase in both documents
+        Assert.True(Grade(New Verifier1_5_2(), MakeDocument(P(text)), answer))
+        Dim tabbed As String = MakeDocument("<w:p><w:r><w:tab/></w:r>" & P(text).Substring(5))
+        Assert.True(Grade(New Verifier1_5_2(), tabbed, tabbed))
+        ' The phrase split across two runs
+        Assert.False(GradeWithoutThrowing(New Verifier1_5_2(), MakeDocument("<w:p><w:r><w:t>わざわざ</w:t></w:r>" & P("スポーツジムに行かなくても、").Substring(5)), answer))
     End Sub
 
     <Fact>
