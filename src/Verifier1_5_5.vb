@@ -11,7 +11,9 @@ Public Class Verifier1_5_5
     Private Const TargetText As String = "生活面でも次の項目をこころがけましょう。"
 
     Protected Overrides Function VerifyInner() As Boolean
-        With WorkDocument.GetParagraph(TargetText, True, False, True)
+        Dim target As Paragraph = WorkDocument.GetParagraph(TargetText, True, False, True)
+        If target Is Nothing Then Return False
+        With target
             ' Runs holding only whitespace are skipped, so formatting on spaces alone does not
             ' affect the result.
             For Each textRun In .Elements(Of Run).Where(Function(r) Not String.IsNullOrWhiteSpace(r.InnerText))
@@ -20,7 +22,7 @@ Public Class Verifier1_5_5
                     Return False
                 End If
                 '斜体・太字・二重線が設定されていない
-                If Not textRun.RunProperties.Underline.Val = UnderlineValues.Single Then
+                If textRun.RunProperties.Underline Is Nothing OrElse Not textRun.RunProperties.Underline.Val = UnderlineValues.Single Then
                     Return False
                 End If
                 'w:i要素がない
@@ -46,6 +48,7 @@ Public Class Verifier1_5_5
     End Function
     Protected Overrides Function VerifyInnerMistake() As Boolean
         Dim target As Paragraph = WorkDocument.GetParagraph(TargetText, True, False, True)
+        If target Is Nothing Then Return False
         ' Neighbours are found by position in the paragraph list, one before and one after the
         ' target.
         Dim index = WorkDocument.GetParagraphs.IndexOf(target)

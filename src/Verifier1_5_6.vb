@@ -62,6 +62,7 @@ Public Class Verifier1_5_6
     ''' </summary>
     Private Function IsSame_Drawing(ByVal strDrawingName As String) As Boolean
         Dim Dw As Drawing = GetDrawingbyName(WorkDocument, strDrawingName)
+        If Dw Is Nothing Then Return False
         Dim InlineNameProps As DocProperties = Dw.Descendants(Of DocProperties)().FirstOrDefault
 
         '図表 3は代替テキスト未設定状態
@@ -103,7 +104,7 @@ Public Class Verifier1_5_6
                         If Shape1SF(j) IsNot Nothing And Shape2SF(j) IsNot Nothing Then
                             Dim Shape1Color As Dml.SchemeColor = Shape1SF(j).Descendants(Of Dml.SchemeColor).FirstOrDefault
                             Dim Shape2Color As Dml.SchemeColor = Shape2SF(j).Descendants(Of Dml.SchemeColor).FirstOrDefault
-                            If Not Shape2Color.Val.Value.Equals(Shape1Color.Val.Value) Then Return False
+                            If Not IsSameVal_OpenXmlSimpleType(Shape1Color?.Val, Shape2Color?.Val) Then Return False
                         End If
                     Next
 

@@ -53,21 +53,22 @@ Public Class Verifier1_6_1
     Private Function IsSameTextEffect(ByVal workParagraph As Paragraph, ByVal answerParagraph As Paragraph,
                              ByVal targetText As String) As Boolean
 
-        ' Requires ParagraphProperties and Justification on both paragraphs. Only the
-        ' alignment value is compared, e.g. center against center.
-        If Not workParagraph.ParagraphProperties.Justification.Val.Value.Equals(answerParagraph.ParagraphProperties _
-          .Justification.Val.Value) Then
+        ' A paragraph without Justification (the default alignment) matches only another without
+        ' it. Only the alignment value is compared, e.g. center against center.
+        If Not IsSameVal_OpenXmlSimpleType(workParagraph.ParagraphProperties?.Justification?.Val,
+                                           answerParagraph.ParagraphProperties?.Justification?.Val) Then
             Return False
         End If
 
 
         ' A run matches only if its first Text element equals the whole target text. If the
-        ' heading is split across runs, no run matches and the result is Nothing.
+        ' heading is split across runs, no run matches and the check fails.
         Dim workRun As Run = workParagraph.Elements(Of Run)().FirstOrDefault(Function(t) _
-                              t.Elements(Of Text)().FirstOrDefault().InnerText = targetText)
+                              t.Elements(Of Text)().FirstOrDefault()?.InnerText = targetText)
         Dim answerRun As Run = answerParagraph.Elements(Of Run)().FirstOrDefault(Function(t) _
-                              t.Elements(Of Text)().FirstOrDefault().InnerText = targetText)
+                              t.Elements(Of Text)().FirstOrDefault()?.InnerText = targetText)
 
+        If workRun Is Nothing Then Return False
         If Not IsSameRun(workRun, answerRun) Then
             Return False
         End If
@@ -82,7 +83,7 @@ Public Class Verifier1_6_1
                              ByVal targetText As String) As Boolean
 
         ' Any explicit alignment fails, even one equal to the default.
-        If workParagraph.ParagraphProperties.Justification IsNot Nothing Then
+        If workParagraph.ParagraphProperties?.Justification IsNot Nothing Then
             Return False
         End If
 
@@ -187,7 +188,7 @@ Public Class Verifier1_6_1
         Dim answerRunProperties As RunProperties = answerRun.Elements(Of RunProperties).FirstOrDefault()
         If (workRunProperties Is Nothing) Xor (answerRunProperties Is Nothing) Then Return False
 
-        If Not IsSameVal_OpenXmlSimpleType(workRunProperties.RunFonts.Hint, answerRunProperties.RunFonts.Hint, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(workRunProperties.RunFonts?.Hint, answerRunProperties.RunFonts?.Hint, Nothing) Then
             Return False
         End If
 
@@ -263,8 +264,10 @@ Public Class Verifier1_6_1
         Dim workRunProperties As RunProperties = workRun.Elements(Of RunProperties).FirstOrDefault()
         Dim answerRunProperties As RunProperties = answerRun.Elements(Of RunProperties).FirstOrDefault()
         If (workRunProperties Is Nothing) Xor (answerRunProperties Is Nothing) Then Return False
+        ' Neither run has properties: the plain state.
+        If workRunProperties Is Nothing Then Return True
 
-        If Not IsSameVal_OpenXmlSimpleType(workRunProperties.RunFonts.Hint, answerRunProperties.RunFonts.Hint, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(workRunProperties.RunFonts?.Hint, answerRunProperties.RunFonts?.Hint, Nothing) Then
             Return False
         End If
 

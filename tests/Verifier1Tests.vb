@@ -183,6 +183,9 @@ Public Class Verifier1Tests
         Assert.True(Grade(New Verifier1_5_5(), answer, answer))
         ' The underline also on the next paragraph (VerifyInnerMistake)
         Assert.False(Grade(New Verifier1_5_5(), make("<w:u w:val=""single""/>"), answer))
+        ' The sentence only bold; the sentence edited away
+        Assert.False(GradeWithoutThrowing(New Verifier1_5_5(), MakeDocument(P("前") & P("生活面でも次の項目をこころがけましょう。", "<w:b/>") & P("後")), answer))
+        Assert.False(GradeWithoutThrowing(New Verifier1_5_5(), MakeDocument(P("前") & P("生活面", "<w:u w:val=""single""/>") & P("後")), answer))
     End Sub
 
     <Fact>
@@ -194,18 +197,32 @@ Public Class Verifier1Tests
         Assert.True(Grade(New Verifier1_5_6(), answer, answer))
         ' The second SmartArt shape's colour changed
         Assert.False(Grade(New Verifier1_5_6(), MakeDocument(body, Sub(m) AddSmartArt(m, fill("accent1"), fill("accent2"))), answer))
+        ' 図表 3 renamed; a SmartArt shape filled with an RGB colour
+        Assert.False(GradeWithoutThrowing(New Verifier1_5_6(), MakeDocument(body.Replace("図表 3", "図表 9"), Sub(m) AddSmartArt(m, fill("accent1"), fill("accent1"))), answer))
+        Assert.False(GradeWithoutThrowing(New Verifier1_5_6(), MakeDocument(body, Sub(m) AddSmartArt(m, fill("accent1"), fill("accent1").Replace("schemeClr", "srgbClr"))), answer))
     End Sub
 
     <Fact>
     Public Sub Verifier1_6_1()
         Dim effect As String = "<w:rFonts w:hint=""eastAsia""/><w:color w:val=""FF0000""/><w:sz w:val=""40""/><w:szCs w:val=""40""/><w14:textOutline><w14:prstDash w14:val=""solid""/></w14:textOutline>"
         Dim centered As String = "<w:p><w:pPr><w:jc w:val=""center""/></w:pPr>"
-        Dim make = Function(body As String) MakeDocument(String.Concat({"ザックリと日本の歴史", "旧石器時代から古墳時代"}.Select(Function(t) P(t, effect).Replace("<w:p>", centered))) &
-            P("私たち日本人の祖先は、", "<w:rFonts w:hint=""eastAsia""/>").Replace("<w:p>", body))
-        Dim answer As String = make("<w:p><w:pPr/>")
+        Dim xml As String = String.Concat({"ザックリと日本の歴史", "旧石器時代から古墳時代"}.Select(Function(t) P(t, effect).Replace("<w:p>", centered))) &
+            P("私たち日本人の祖先は、", "<w:rFonts w:hint=""eastAsia""/>").Replace("<w:p>", "<w:p><w:pPr/>")
+        Dim make = Function(this As String, that As String) MakeDocument(xml.Replace(this, that))
+        Dim answer As String = MakeDocument(xml)
         Assert.True(Grade(New Verifier1_6_1(), answer, answer))
         ' The body text also centred
-        Assert.False(Grade(New Verifier1_6_1(), make(centered), answer))
+        Assert.False(Grade(New Verifier1_6_1(), make("<w:p><w:pPr/>", centered), answer))
+        ' The body text without paragraph properties; a tab run before each heading's text
+        Assert.True(GradeWithoutThrowing(New Verifier1_6_1(), make("<w:pPr/>", ""), answer))
+        Assert.True(GradeWithoutThrowing(New Verifier1_6_1(), make("</w:pPr><w:r>", "</w:pPr><w:r><w:tab/></w:r><w:r>"), answer))
+        ' The body text's run with no properties, or with no fonts anywhere, in both
+        For Each plain In {make("<w:rPr><w:rFonts w:hint=""eastAsia""/></w:rPr>", ""), make("w:rFonts w:hint=""eastAsia""", "w:lang w:val=""ja-JP""")}
+            Assert.True(GradeWithoutThrowing(New Verifier1_6_1(), plain, plain))
+        Next
+        ' The headings left aligned; a heading split in two runs
+        Assert.False(GradeWithoutThrowing(New Verifier1_6_1(), make("<w:jc w:val=""center""/>", ""), answer))
+        Assert.False(GradeWithoutThrowing(New Verifier1_6_1(), make("史</w:t>", "</w:t></w:r><w:r><w:t>史</w:t>"), answer))
     End Sub
 
     <Fact>
