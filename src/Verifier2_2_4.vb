@@ -23,6 +23,7 @@ Public Class Verifier2_2_4
         ' Only the first Office 2010 text box under the paragraph is compared.
         Dim workTextBoxInfo = workParagraph.Descendants(Of DocumentFormat.OpenXml.Office2010.Word.DrawingShape.TextBoxInfo2)().FirstOrDefault()
         Dim answerTextBoxInfo = answerParagraph.Descendants(Of DocumentFormat.OpenXml.Office2010.Word.DrawingShape.TextBoxInfo2)().FirstOrDefault()
+        If workTextBoxInfo Is Nothing Then Return False
 
         Dim workTextBoxContent = workTextBoxInfo.Elements(Of TextBoxContent)().FirstOrDefault()
         Dim answerTextBoxContent = answerTextBoxInfo.Elements(Of TextBoxContent)().FirstOrDefault()

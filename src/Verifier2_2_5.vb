@@ -19,6 +19,7 @@ Public Class Verifier2_2_5
         Dim workTable = Me.WorkDocument.GetTables().FirstOrDefault(Function(t) t.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Text)().Where(Function(u) u.Text.Equals(TargetTableText)).Count() > 0)
         Dim answerTable = AnswerDocument.GetTables().FirstOrDefault(Function(t) t.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Text)().Where(Function(u) u.Text.Equals(TargetTableText)).Count() > 0)
 
+        If workTable Is Nothing Then Return False
         Dim workTableRows = workTable.Elements(Of TableRow)()
         Dim answerTableRows = answerTable.Elements(Of TableRow)()
 

@@ -39,7 +39,7 @@ Public Class Verifier2_3_5
         Dim drawing As Drawing = GetDrawingByParagraphText(WorkDocument, sTargetText)
         Dim drawingAnswer As Drawing = GetDrawingByParagraphText(AnswerDocument, TargetText)
         'ボックス内の段落を比較する。
-        Dim textBoxContent As TextBoxContent = drawing.Descendants(Of TextBoxContent)().FirstOrDefault
+        Dim textBoxContent As TextBoxContent = drawing?.Descendants(Of TextBoxContent)().FirstOrDefault
         If textBoxContent Is Nothing Then
             Return False
         End If
@@ -78,7 +78,7 @@ Public Class Verifier2_3_5
         Dim drawingAnswer As Drawing = GetDrawingByParagraphText(AnswerDocument, TargetText)
 
         'ボックス内の段落を比較する。
-        Dim textBoxContent As TextBoxContent = drawing.Descendants(Of TextBoxContent)().FirstOrDefault
+        Dim textBoxContent As TextBoxContent = drawing?.Descendants(Of TextBoxContent)().FirstOrDefault
         If textBoxContent Is Nothing Then
             Return False
         End If

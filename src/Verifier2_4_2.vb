@@ -155,7 +155,7 @@ Public Class Verifier2_4_2
             ' Only a run whose first text element equals the whole term counts. A term split
             ' across runs, or sharing a run with other text, gives Nothing and fails the
             ' check.
-            Dim targetRun = para.Elements(Of Run).FirstOrDefault(Function(t) t.Descendants(Of Text).FirstOrDefault.Text.Equals(searchText))
+            Dim targetRun = para.Elements(Of Run).FirstOrDefault(Function(t) t.Descendants(Of Text).FirstOrDefault?.Text = searchText)
 
             If targetRun Is Nothing Then
                 Return Nothing

@@ -13,7 +13,7 @@ Public Class Verifier2_7_3
 
     Protected Overrides Function VerifyInner() As Boolean
         ' Only the work start paragraph is checked for Nothing.
-        Dim workStartParagraph = WorkDocument.GetParagraph(MokujiStartText, False, False, True).NextSibling(Of Paragraph)
+        Dim workStartParagraph = WorkDocument.GetParagraph(MokujiStartText, False, False, True)?.NextSibling(Of Paragraph)
         Dim answerStartParagraph = AnswerDocument.GetParagraph(MokujiStartText, False, False, True).NextSibling(Of Paragraph)
 
         If workStartParagraph Is Nothing Then
@@ -55,7 +55,7 @@ Public Class Verifier2_7_3
     ''' </summary>
     ''' <returns></returns>
     Protected Overrides Function VerifyRealInner() As Boolean
-        Dim workStartParagraph = WorkDocument.GetParagraph(MokujiStartText, False, False, True).NextSibling(Of Paragraph)
+        Dim workStartParagraph = WorkDocument.GetParagraph(MokujiStartText, False, False, True)?.NextSibling(Of Paragraph)
         Dim answerStartParagraph = AnswerDocument.GetParagraph(MokujiStartText, False, False, True).NextSibling(Of Paragraph)
 
         If workStartParagraph Is Nothing Then

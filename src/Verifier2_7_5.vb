@@ -30,7 +30,7 @@ Public Class Verifier2_7_5
             Dim workParagraph = WorkDocument.GetParagraph(targetText, True, False, True)
             Dim answerParagraph = AnswerDocument.GetParagraph(targetText, True, False, True)
 
-            If Not IsSameFootnote(workParagraph, answerParagraph, targetText) Then
+            If workParagraph Is Nothing OrElse Not IsSameFootnote(workParagraph, answerParagraph, targetText) Then
                 Return False
             End If
         Next
@@ -72,7 +72,7 @@ Public Class Verifier2_7_5
             Else
                 Dim workFootnoteRun = workWithBeginFootNoteTextRuns(workRunIndex + 1)
                 Dim workFootnoteReference = workFootnoteRun.Elements(Of EndnoteReference).FirstOrDefault
-                If workFootnoteRun Is Nothing Then
+                If workFootnoteReference Is Nothing Then
                     Return False
                 Else
                     Dim answerFootnoteRun = answerWithBeginFootNoteTextRuns(answerRunIndex + 1)

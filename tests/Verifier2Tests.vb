@@ -47,6 +47,8 @@ Public Class Verifier2Tests
         Dim answer As String = MakeDocument(TextBox("<w:p><w:r><w:sym w:font=""Wingdings"" w:char=""F02A""/></w:r>" & Mail & "</w:p>"))
         Assert.True(Grade(New Verifier2_2_4(), MakeDocument(TextBox("<w:p><w:r><w:sym w:font=""Wingdings"" w:char=""F02A""/></w:r>" & Mail & "</w:p>")), answer))
         Assert.False(Grade(New Verifier2_2_4(), MakeDocument(TextBox("<w:p>" & Mail & "</w:p>")), answer))
+        ' The contact line typed in the body, with no text box
+        Assert.False(GradeWithoutThrowing(New Verifier2_2_4(), MakeDocument("<w:p>" & Mail & "</w:p>"), answer))
     End Sub
 
     <Fact>
@@ -56,6 +58,8 @@ Public Class Verifier2Tests
         Dim answer As String = MakeDocument(merged)
         Assert.True(Grade(New Verifier2_2_5(), MakeDocument(merged), answer))
         Assert.False(Grade(New Verifier2_2_5(), MakeDocument("<w:tbl><w:tr><w:tc>" & P(Text) & "</w:tc><w:tc><w:p/></w:tc></w:tr></w:tbl>"), answer))
+        ' The sentence outside any table
+        Assert.False(GradeWithoutThrowing(New Verifier2_2_5(), MakeDocument(P(Text)), answer))
     End Sub
 
     <Fact>
@@ -83,6 +87,8 @@ Public Class Verifier2Tests
         ' Word's own name for the picture: the image itself is compared with the answer's
         Assert.True(Grade(New Verifier2_3_5(), MakeDocument(TextBox(text & photo("図 1")), image), answer))
         Assert.False(Grade(New Verifier2_3_5(), MakeDocument(TextBox(text) & photo("図 1"), image), answer))
+        ' The text in the body, in no drawing
+        Assert.False(GradeWithoutThrowing(New Verifier2_3_5(), MakeDocument(text), answer))
     End Sub
 
     <Fact>
@@ -159,6 +165,8 @@ Public Class Verifier2Tests
         For Each mode In {TestMode.Edit, TestMode.Quality}
             Assert.True(Grade(New Verifier2_7_3(), contents("医食同源とは"), answer, mode))
             Assert.False(Grade(New Verifier2_7_3(), contents("医食同源"), answer, mode))
+            ' No contents heading
+            Assert.False(GradeWithoutThrowing(New Verifier2_7_3(), MakeDocument(P("本文")), answer, mode))
         Next
     End Sub
 
@@ -172,6 +180,9 @@ Public Class Verifier2Tests
         Assert.True(Grade(New Verifier2_7_5(), notes(""), answer, TestMode.Quality))
         ' 文末脚注に加えて脚注も挿入した作業は、実データの採点でも誤りのチェックで不合格
         Assert.False(Grade(New Verifier2_7_5(), notes("<w:p><w:r><w:footnoteReference w:id=""1""/></w:r></w:p>"), answer, TestMode.Quality))
+        ' No target paragraph; a target followed by plain text, not an endnote reference
+        Assert.False(GradeWithoutThrowing(New Verifier2_7_5(), MakeDocument(P("本文")), answer))
+        Assert.False(GradeWithoutThrowing(New Verifier2_7_5(), MakeDocument("<w:p><w:r><w:t>とき体に有害な物質があればそれを解毒</w:t></w:r><w:r><w:t>する</w:t></w:r></w:p>"), answer))
     End Sub
 
 End Class

@@ -32,6 +32,8 @@ Public Class Verifier4_1_1And2_4_2Tests
     Public Sub Verifier2_4_2()
         Dim answer As String = IceCream("<w:b/>")
         Assert.True(Grade(New Verifier2_4_2(), IceCream("<w:b/>"), answer))
+        ' A tab's run, with no text, before the term's
+        Assert.True(Grade(New Verifier2_4_2(), MakeDocument("<w:p><w:r><w:tab/></w:r><w:r><w:rPr><w:b/></w:rPr><w:t>アイスクリームミックス</w:t></w:r></w:p>"), answer))
         ' Real data: the learner's .doc in the Documents folder, read through Word
         Dim doc As String = IO.Path.Combine(DocumentsFolder, "w2-4_アイスクリーム_bp.doc")
         IO.Directory.CreateDirectory(DocumentsFolder)
