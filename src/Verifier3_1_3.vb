@@ -41,22 +41,23 @@ Public Class Verifier3_1_3
 
         Dim AnswerTableProp As TableProperties = AnswerTable.Descendants(Of TableProperties)().FirstOrDefault()
 
-        ' Both documents must define TableCellMarginDefault with top and bottom margins.
-        If Not IsSameVal_OpenXmlSimpleType(WorkTableProp.TableCellMarginDefault.TopMargin.Width, AnswerTableProp.TableCellMarginDefault.TopMargin.Width) Then
+        ' The top and bottom default cell margins must match the answer's; one missing on only
+        ' one side fails.
+        If Not IsSameVal_OpenXmlSimpleType(WorkTableProp.TableCellMarginDefault?.TopMargin?.Width, AnswerTableProp.TableCellMarginDefault?.TopMargin?.Width) Then
             Return False
         End If
 
-        If Not IsSameVal_OpenXmlSimpleType(WorkTableProp.TableCellMarginDefault.BottomMargin.Width, AnswerTableProp.TableCellMarginDefault.BottomMargin.Width) Then
+        If Not IsSameVal_OpenXmlSimpleType(WorkTableProp.TableCellMarginDefault?.BottomMargin?.Width, AnswerTableProp.TableCellMarginDefault?.BottomMargin?.Width) Then
             Return False
         End If
 
         ' Left and right default margins must be absent. Any explicit value fails, even one
         ' equal to the default.
-        If WorkTableProp.TableCellMarginDefault.TableCellLeftMargin IsNot Nothing Then
+        If WorkTableProp.TableCellMarginDefault?.TableCellLeftMargin IsNot Nothing Then
             Return False
         End If
 
-        If WorkTableProp.TableCellMarginDefault.TableCellRightMargin IsNot Nothing Then
+        If WorkTableProp.TableCellMarginDefault?.TableCellRightMargin IsNot Nothing Then
             Return False
         End If
 

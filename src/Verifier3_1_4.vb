@@ -62,13 +62,13 @@ Public Class Verifier3_1_4
             Return False
         End If
 
-        '列数 <cols num="2"> ２段
-        If sortCoulumn.ColumnCount.Value <> 2 Then
+        '列数 <cols num="2"> ２段（num がなければ１段）
+        If sortCoulumn.ColumnCount Is Nothing OrElse sortCoulumn.ColumnCount.Value <> 2 Then
             Return False
         End If
 
-        '等幅設定条件
-        If sortCoulumn.EqualWidth.Value = True Then
+        '等幅設定条件（equalWidth がなければ等幅）
+        If sortCoulumn.EqualWidth Is Nothing OrElse sortCoulumn.EqualWidth.Value = True Then
             Return False
         End If
 

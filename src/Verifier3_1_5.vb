@@ -305,9 +305,11 @@ Public Class Verifier3_1_5
             list_.Add(word3DObjectPtLight)
         Next
 
-        ' The loop runs over the answer's count. The work must have at least that many point
-        ' lights or list(i) throws. Work lights beyond that count are not compared: with 2 in the
-        ' answer and 3 in the work, the third is ignored.
+        ' The work must have as many point lights as the answer; with 2 in the answer and 3 in
+        ' the work, the model fails.
+        If list.Count <> list_.Count Then
+            Return False
+        End If
         For i As Integer = 0 To list_.Count - 1
             If Not list_(i).Am3d_PtLightClr.Equals(list(i).Am3d_PtLightClr) Then
                 Return False

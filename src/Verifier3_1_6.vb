@@ -162,8 +162,8 @@ Public Class Verifier3_1_6
                     Dim workStyleType = GetStyleByParagraph(WorkDocument, workParagraph)
                     'スタイルが設定されていない場合
                     If workStyleType Is Nothing Then
-                        ' Nothing comes back when the paragraph has no properties, or when no
-                        ' style's StyleId matches the paragraph's style id.
+                        ' Nothing comes back when no paragraph holds the target text, when it
+                        ' has no style id, or when no style's StyleId matches it.
                         Return False
                     Else
                         '段落に設定されているスタイルの型を取得
@@ -256,16 +256,16 @@ Public Class Verifier3_1_6
 
     ''' <summary>
     ''' Returns the first style whose StyleId equals the paragraph's ParagraphStyleId. Returns
-    ''' Nothing when the styles part has no Styles element, when the paragraph has no properties, or
-    ''' when no style matches.
+    ''' Nothing when the styles part has no Styles element, when there is no paragraph, when the
+    ''' paragraph has no properties or no style id, or when no style matches.
     ''' </summary>
     Public Function GetStyleByParagraph(document As WordprocessingDocument, paragraph As DocumentFormat.OpenXml.Wordprocessing.Paragraph) As DocumentFormat.OpenXml.Wordprocessing.Style
         Dim styles = document.StyleDefinitionsPart.Styles
         If styles Is Nothing Then
             Return Nothing
         Else
-            Dim paragraphProp = paragraph.ParagraphProperties
-            If paragraphProp Is Nothing Then
+            Dim paragraphProp = paragraph?.ParagraphProperties
+            If paragraphProp?.ParagraphStyleId Is Nothing Then
                 Return Nothing
             Else
                 Dim style = styles.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Style)() _

@@ -66,7 +66,11 @@ Public Class Verifier3_2_3
 
         Dim q As Integer
         ' Texts are compared by position with exact, case-sensitive equality, so their order must
-        ' match the answer's. Work texts beyond the answer's count are not compared.
+        ' match the answer's. Fewer work texts fail; work texts beyond the answer's count are not
+        ' compared.
+        If workArray.Count < answerArray.Count Then
+            Return False
+        End If
         For q = 0 To answerArray.Count - 1
             If workArray(q).InnerText.Equals(answerArray(q).InnerText) = False Then
                 Return False

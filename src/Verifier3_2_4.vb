@@ -75,7 +75,7 @@ Public Class Verifier3_2_4
 
         ' The glow colour must be a theme scheme colour equal to the answer's. Its saturation
         ' modulation and alpha below must also match.
-        If Not IsSameVal_OpenXmlSimpleType(pathGlow.SchemeColor.Val, pathGlowAns.SchemeColor.Val, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(pathGlow.SchemeColor?.Val, pathGlowAns.SchemeColor.Val, Nothing) Then
             Return False
         End If
 

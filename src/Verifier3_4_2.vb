@@ -26,10 +26,8 @@ Public Class Verifier3_4_2
 
     Protected Overrides Function VerifyInner() As Boolean
         For Each s In TargetTexts
-            ' The style is checked on the paragraph after the one holding the text, not on
-            ' that paragraph itself.
-            Dim workPara As Paragraph = WorkDocument.GetParagraph(s, False, False, True).NextSibling(Of Paragraph)()
-            Dim answerPara As Paragraph = AnswerDocument.GetParagraph(s, False, False, True).NextSibling(Of Paragraph)()
+            Dim workPara As Paragraph = WorkDocument.GetParagraph(s, False, False, True)
+            Dim answerPara As Paragraph = AnswerDocument.GetParagraph(s, False, False, True)
 
             Dim workParaStyleName As String = WorkDocument.GetStyleName(workPara)
             Dim answerParaStyleName As String = AnswerDocument.GetStyleName(answerPara)
@@ -39,10 +37,10 @@ Public Class Verifier3_4_2
             End If
 
             ' Only the first run style in the paragraph properties is compared, and it must
-            ' match the answer's.
-            Dim workRunStyle As RunStyle = workPara.ParagraphProperties.Descendants(Of RunStyle)().FirstOrDefault()
+            ' match the answer's. A paragraph without properties has no run style.
+            Dim workRunStyle As RunStyle = workPara.ParagraphProperties?.Descendants(Of RunStyle)().FirstOrDefault()
             Dim workRunStyleName As String = WorkDocument.GetStyleName(workRunStyle)
-            Dim answerRunStyle As RunStyle = answerPara.ParagraphProperties.Descendants(Of RunStyle)().FirstOrDefault()
+            Dim answerRunStyle As RunStyle = answerPara.ParagraphProperties?.Descendants(Of RunStyle)().FirstOrDefault()
             Dim answerRunStyleName As String = AnswerDocument.GetStyleName(answerRunStyle)
             If Not workRunStyleName.Equals(answerRunStyleName) Then
                 Return False
@@ -60,7 +58,7 @@ Public Class Verifier3_4_2
         ' The style is looked up by its English name, while the run style check below uses the
         ' Japanese display name.
         Dim targetStyle As Style = WorkDocument.GetStyleByName(TargetStyleName)
-        Dim workParaProps As IEnumerable(Of ParagraphProperties) = WorkDocument.Document.MainDocumentPart.Document.Descendants(Of ParagraphProperties)().Where(Function(p) p.ParagraphStyleId IsNot Nothing AndAlso p.ParagraphStyleId.Val IsNot Nothing AndAlso p.ParagraphStyleId.Val.Value = targetStyle.StyleId.Value)
+        Dim workParaProps As IEnumerable(Of ParagraphProperties) = WorkDocument.Document.MainDocumentPart.Document.Descendants(Of ParagraphProperties)().Where(Function(p) targetStyle IsNot Nothing AndAlso p.ParagraphStyleId IsNot Nothing AndAlso p.ParagraphStyleId.Val IsNot Nothing AndAlso p.ParagraphStyleId.Val.Value = targetStyle.StyleId.Value)
 
         For Each pProp As ParagraphProperties In workParaProps
             Dim para As OpenXmlElement = pProp.Parent
@@ -83,8 +81,8 @@ Public Class Verifier3_4_2
             End If
         Next
 
-        ' Unlike VerifyInner, this compares the paragraphs holding each text, including 毛繕い
-        ' and 足, so their styles must also match the answer.
+        ' Unlike VerifyInner, this also compares the paragraphs holding 毛繕い and 足, so their
+        ' styles must match the answer's too.
         For Each s As String In MistakeTexts
             Dim workPara As Paragraph = WorkDocument.GetParagraph(s, False, False, True)
             Dim answerPara As Paragraph = AnswerDocument.GetParagraph(s, False, False, True)
@@ -95,9 +93,9 @@ Public Class Verifier3_4_2
                 Return False
             End If
 
-            Dim workRunStyle As RunStyle = workPara.ParagraphProperties.Descendants(Of RunStyle)().FirstOrDefault()
+            Dim workRunStyle As RunStyle = workPara.ParagraphProperties?.Descendants(Of RunStyle)().FirstOrDefault()
             Dim workRunStyleName As String = WorkDocument.GetStyleName(workRunStyle)
-            Dim answerRunStyle As RunStyle = answerPara.ParagraphProperties.Descendants(Of RunStyle)().FirstOrDefault()
+            Dim answerRunStyle As RunStyle = answerPara.ParagraphProperties?.Descendants(Of RunStyle)().FirstOrDefault()
             Dim answerRunStyleName As String = AnswerDocument.GetStyleName(answerRunStyle)
             If Not workRunStyleName.Equals(answerRunStyleName) Then
                 Return False

@@ -3,6 +3,7 @@ Imports Zalrovan.Mos.Mos2019.Core
 Imports DocumentFormat.OpenXml.Bibliography
 Imports System.Reflection
 Imports System.Xml
+Imports System.Text.RegularExpressions
 
 ''' <summary>
 ''' 指定された文字列に「参考文献フィールド」が設置されていることを確認します。
@@ -18,9 +19,9 @@ Public Class Verifier3_4_4
 #Region "Verify処理"
     Protected Overrides Function VerifyInner() As Boolean
         ' 資料文献を取得
-        Dim srcs As IList(Of Source) = GetElementsByTagName(Of Source)(WorkDocument.Document.MainDocumentPart.CustomXmlParts.FirstOrDefault(), "b:Source")
-        ' Only the first custom XML part is searched, and the helper throws when there is
-        ' none. Exactly one source is allowed, so a second citation source fails.
+        Dim srcs As IList(Of Source) = WorkDocument.Document.MainDocumentPart.CustomXmlParts.SelectMany(Function(p) GetElementsByTagName(Of Source)(p, "b:Source")).ToList()
+        ' Every custom XML part is searched, so the bibliography part need not be the first.
+        ' Exactly one source is allowed, so a second citation source fails.
         If srcs.Count <> 1 Then
             Return False
         End If
@@ -52,6 +53,11 @@ Public Class Verifier3_4_4
             Return False
         End If
         If Not "ねずみ出版社".Equals(src.Publisher.Text) Then
+            Return False
+        End If
+        ' 指定された文字列の直後に参考文献フィールド（フィールドコードと表示文字列）があること
+        Dim paragraph = WorkDocument.GetParagraph(TargetText, True, False, True)
+        If paragraph Is Nothing OrElse Not Regex.IsMatch(paragraph.InnerText, TargetText & TextPattern) Then
             Return False
         End If
 

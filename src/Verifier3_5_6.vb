@@ -207,11 +207,11 @@ Public Class Verifier3_5_6
             Return False
         End If
 
-        If Not workPPr.SpacingBetweenLines.Line.Value.Equals(answerPPr.SpacingBetweenLines.Line.Value) Then
+        If Not IsSameVal_OpenXmlSimpleType(workPPr.SpacingBetweenLines.Line, answerPPr.SpacingBetweenLines.Line) Then
             Return False
         End If
 
-        If Not workPPr.SpacingBetweenLines.LineRule.Value.Equals(answerPPr.SpacingBetweenLines.LineRule.Value) Then
+        If Not IsSameVal_OpenXmlSimpleType(workPPr.SpacingBetweenLines.LineRule, answerPPr.SpacingBetweenLines.LineRule) Then
             Return False
         End If
 

@@ -40,33 +40,44 @@ Public Class Verifier3Tests
         Dim answer As String = make("<w:tblCellSpacing w:w=""20""/>")
         Assert.True(Grade(New Verifier3_1_3(), answer, answer))
         Assert.False(Grade(New Verifier3_1_3(), make(""), answer))
+        ' 表の既定のセル余白なし
+        Assert.False(GradeWithoutThrowing(New Verifier3_1_3(), MakeDocument("<w:tbl><w:tblPr><w:tblCellSpacing w:w=""20""/></w:tblPr><w:tr/></w:tbl>"), answer))
     End Sub
 
     <Fact>
     Public Sub Verifier3_1_4()
         ' 範囲を 2 段組み（2 段目が狭い）にする。誤り: 2 段目が広い
-        Dim make = Function(widths As String) MakeDocument(
-            "<w:p><w:pPr/></w:p>" & P("必要な道具と素材") & P("目数段数カウンター") &
-            "<w:p><w:pPr><w:sectPr><w:cols w:num=""2"" w:equalWidth=""0"">" & widths & "</w:cols></w:sectPr></w:pPr></w:p>")
+        Dim section = Function(columns As String) MakeDocument(
+            "<w:p><w:pPr/></w:p>" & P("必要な道具と素材") & P("目数段数カウンター") & "<w:p><w:pPr><w:sectPr>" & columns & "</w:sectPr></w:pPr></w:p>")
+        Dim make = Function(widths As String) section("<w:cols w:num=""2"" w:equalWidth=""0"">" & widths & "</w:cols>")
         Dim answer As String = make("<w:col w:w=""5000""/><w:col w:w=""3000""/>")
         Assert.True(Grade(New Verifier3_1_4(), answer, answer))
         Assert.False(Grade(New Verifier3_1_4(), make("<w:col w:w=""3000""/><w:col w:w=""5000""/>"), answer))
+        ' 等幅の 2 段（equalWidth なし）、1 段（num なし）
+        For Each columns In {"<w:cols w:num=""2"" w:space=""425""/>", "<w:cols w:space=""425""/>"}
+            Assert.False(GradeWithoutThrowing(New Verifier3_1_4(), section(columns), answer))
+        Next
     End Sub
 
     <Fact>
     Public Sub Verifier3_1_5()
         ' 3D モデルの向きを変える。誤り: 回転なし
-        Dim make = Function(rotation As String) MakeDocument(P("a") & PR("<mc:AlternateContent xmlns:am3d=""http://schemas.microsoft.com/office/drawing/2017/model3d"">" &
+        Dim model = Function(rotation As String, lights As String) MakeDocument(P("a") & PR("<mc:AlternateContent xmlns:am3d=""http://schemas.microsoft.com/office/drawing/2017/model3d"">" &
             "<mc:Choice Requires=""am3d"">" & Drawing("<am3d:model3d><am3d:camera><am3d:pos x=""0"" y=""0"" z=""1""/><am3d:up dx=""0"" dy=""1"" dz=""0""/>" &
                 "<am3d:lookAt x=""0"" y=""0"" z=""0""/><am3d:perspective fov=""1""/></am3d:camera><am3d:trans>" &
                 "<am3d:meterPerModelUnit n=""1"" d=""1""/><am3d:preTrans dx=""0"" dy=""0"" dz=""0""/><am3d:scale>" &
                 "<am3d:sx n=""1"" d=""1""/><am3d:sy n=""1"" d=""1""/><am3d:sz n=""1"" d=""1""/></am3d:scale>" &
                 "<am3d:rot ax=""" & rotation & """/><am3d:postTrans dx=""0"" dy=""0"" dz=""0""/></am3d:trans>" &
-                "<am3d:ambientLight><am3d:clr/><am3d:illuminance n=""1"" d=""1""/></am3d:ambientLight></am3d:model3d>",
+                "<am3d:ambientLight><am3d:clr/><am3d:illuminance n=""1"" d=""1""/></am3d:ambientLight>" & lights & "</am3d:model3d>",
                 "http://schemas.microsoft.com/office/drawing/2017/model3d") & "</mc:Choice></mc:AlternateContent>"))
+        Dim make = Function(rotation As String) model(rotation, "")
         Dim answer As String = make("1800000")
         Assert.True(Grade(New Verifier3_1_5(), answer, answer))
         Assert.False(Grade(New Verifier3_1_5(), make("0"), answer))
+        ' 点光源が解答より多い、少ない
+        Dim light As String = "<am3d:ptLight><am3d:clr/><am3d:intensity n=""1"" d=""1""/><am3d:pos x=""1"" y=""1"" z=""1""/></am3d:ptLight>"
+        Assert.False(Grade(New Verifier3_1_5(), model("1800000", light & light), model("1800000", light)))
+        Assert.False(GradeWithoutThrowing(New Verifier3_1_5(), answer, model("1800000", light)))
     End Sub
 
     <Fact>
@@ -74,41 +85,49 @@ Public Class Verifier3Tests
         ' フッターはスタイル付きの段落を持つコンテンツコントロールだけ。誤り: ヘッダーを残す（実データの採点でも誤り）
         Dim footer As String = "<w:ftr><w:sdt><w:sdtPr><w:placeholder><w:docPart w:val=""x""/></w:placeholder><w:dataBinding w:xpath=""/x""/></w:sdtPr>" &
             "<w:sdtContent>" & PP("<w:pStyle w:val=""F""/>", "ハンドメイド教室「セーターの編み方」") & "</w:sdtContent></w:sdt></w:ftr>"
-        Dim parts As Action(Of MainDocumentPart) =
-            Sub(m)
-                Part(Of FooterPart)(footer)(m)
-                Part(Of StyleDefinitionsPart)("<w:styles><w:style w:styleId=""F""><w:name w:val=""footer""/></w:style></w:styles>")(m)
-            End Sub
+        Dim withFooter = Function(ftr As String) [Delegate].Combine(Part(Of FooterPart)(ftr),
+            Part(Of StyleDefinitionsPart)("<w:styles><w:style w:styleId=""F""><w:name w:val=""footer""/></w:style></w:styles>"))
+        Dim parts As Action(Of MainDocumentPart) = withFooter(footer)
         Dim answer As String = MakeDocument(P("a"), parts)
         Dim mistake As String = MakeDocument(P("a"), [Delegate].Combine(parts, Part(Of HeaderPart)("<w:hdr/>")))
         Assert.True(Grade(New Verifier3_1_6(), answer, answer))
         Assert.False(Grade(New Verifier3_1_6(), mistake, answer, TestMode.Quality))
+        ' 対象の文字列の段落がない、段落にスタイル ID がない（配置だけ）
+        For Each changed In {footer.Replace("「セーターの編み方」", ""), footer.Replace("<w:pStyle w:val=""F""/>", "<w:jc w:val=""center""/>")}
+            Assert.False(GradeWithoutThrowing(New Verifier3_1_6(), MakeDocument(P("a"), withFooter(changed)), answer))
+        Next
     End Sub
 
     <Fact>
     Public Sub Verifier3_2_3()
         ' SmartArt の配色を変える。誤り: 元の配色のまま
-        Dim make = Function(category As String) MakeDocument(P("a"),
+        Dim diagram = Function(category As String, points As String) MakeDocument(P("a"),
             Sub(m)
                 Part(Of DiagramColorsPart)("<dgm:colorsDef><dgm:catLst><dgm:cat type=""" & category & """/></dgm:catLst>" &
                     "<dgm:styleLbl name=""node0""><dgm:fillClrLst><a:schemeClr val=""accent3""/></dgm:fillClrLst></dgm:styleLbl>" &
                     "<dgm:styleLbl name=""node1""><dgm:fillClrLst><a:schemeClr val=""accent4""/></dgm:fillClrLst></dgm:styleLbl></dgm:colorsDef>")(m)
-                Part(Of DiagramDataPart)("<dgm:dataModel><dgm:ptLst/></dgm:dataModel>")(m)
+                Part(Of DiagramDataPart)("<dgm:dataModel><dgm:ptLst>" & points & "</dgm:ptLst></dgm:dataModel>")(m)
             End Sub)
+        Dim make = Function(category As String) diagram(category, "")
         Dim answer As String = make("colorful")
         Assert.True(Grade(New Verifier3_2_3(), answer, answer))
         Assert.False(Grade(New Verifier3_2_3(), make("accent1"), answer))
+        ' 図形の文字を消す（図形の数は同じ）
+        Assert.False(GradeWithoutThrowing(New Verifier3_2_3(), diagram("colorful", "<dgm:pt><dgm:t><a:p/></dgm:t></dgm:pt>"),
+            diagram("colorful", "<dgm:pt><dgm:t><a:p><a:r><a:t>水やり</a:t></a:r></a:p></dgm:t></dgm:pt>")))
     End Sub
 
     <Fact>
     Public Sub Verifier3_2_4()
         ' 図に光彩（18pt）を付ける。誤り: 大きさが違う
-        Dim make = Function(radius As String) MakeDocument(PR(Drawing(
-            "<pic:pic><pic:nvPicPr><pic:cNvPr id=""1"" name=""じょうろ.png""/></pic:nvPicPr><pic:spPr><a:effectLst><a:glow rad=""" & radius & """>" &
-            "<a:schemeClr val=""accent4""><a:satMod val=""175000""/><a:alpha val=""40000""/></a:schemeClr></a:glow></a:effectLst></pic:spPr></pic:pic>")))
+        Dim glow = Function(radius As String, color As String) MakeDocument(PR(Drawing(
+            "<pic:pic><pic:nvPicPr><pic:cNvPr id=""1"" name=""じょうろ.png""/></pic:nvPicPr><pic:spPr><a:effectLst><a:glow rad=""" & radius & """>" & color & "</a:glow></a:effectLst></pic:spPr></pic:pic>")))
+        Dim make = Function(radius As String) glow(radius, "<a:schemeClr val=""accent4""><a:satMod val=""175000""/><a:alpha val=""40000""/></a:schemeClr>")
         Dim answer As String = make("228600")
         Assert.True(Grade(New Verifier3_2_4(), answer, answer))
         Assert.False(Grade(New Verifier3_2_4(), make("127000"), answer))
+        ' テーマにない色の光彩
+        Assert.False(GradeWithoutThrowing(New Verifier3_2_4(), glow("228600", "<a:srgbClr val=""FFC000""/>"), answer))
     End Sub
 
     <Fact>
@@ -133,15 +152,21 @@ Public Class Verifier3Tests
 
     <Fact>
     Public Sub Verifier3_4_2()
-        ' 見出しの次の段落に「参照2」。誤り: 見出しにも付ける（実データの採点でも誤り）
+        ' 「参照2」の段落が解答と同じ（ここでは見出しの次の段落）。誤り: 見出しにも付ける（実データの採点でも誤り）
         Dim r As String = "<w:rPr><w:rStyle w:val=""R""/></w:rPr>"
-        Dim make = Function(heading As String) MakeDocument(PP(heading, "猫の習性") & PP(r, "毛繕い") & PP("", "猫の身体") & PP(r, "足"),
-            Part(Of StyleDefinitionsPart)("<w:styles><w:style w:type=""character"" w:styleId=""R""><w:name w:val=""Intense Reference""/></w:style></w:styles>"))
+        Dim styles = Part(Of StyleDefinitionsPart)("<w:styles><w:style w:type=""character"" w:styleId=""R""><w:name w:val=""Intense Reference""/></w:style></w:styles>")
+        Dim make = Function(heading As String) MakeDocument(PP(heading, "猫の習性") & PP(r, "毛繕い") & PP("", "猫の身体") & PP(r, "足"), styles)
         Dim answer As String = make("")
         For Each mode In Modes
             Assert.True(Grade(New Verifier3_4_2(), answer, answer, mode))
             Assert.False(Grade(New Verifier3_4_2(), make(r), answer, mode))
         Next
+        ' 見出しに「参照2」、ほかは段落の書式なし、最後の段落が「猫の身体」
+        Dim headings As String = MakeDocument(PP(r, "猫の習性") & P("毛繕い") & P("足") & PP(r, "猫の身体"), styles)
+        Assert.True(Grade(New Verifier3_4_2(), headings, headings))
+        ' スタイルの部品に「参照2」がない文書（見出しには段落スタイル）
+        Dim plain As String = MakeDocument(PP("<w:pStyle w:val=""1""/>", "猫の習性") & P("毛繕い") & P("猫の身体") & P("足"), Part(Of StyleDefinitionsPart)("<w:styles/>"))
+        Assert.True(Grade(New Verifier3_4_2(), plain, plain))
     End Sub
 
     <Fact>
@@ -159,15 +184,23 @@ Public Class Verifier3Tests
 
     <Fact>
     Public Sub Verifier3_4_4()
-        ' 資料文献（書籍）を登録する。誤り: 市区町村も入れる
-        Dim make = Function(more As String) MakeDocument(P("a"),
-            Sub(m) WritePart(m.AddCustomXmlPart(CustomXmlPartType.Bibliography),
+        ' 資料文献（書籍）を登録し、文の後に引用を入れる。誤り: 市区町村も入れる
+        Dim cited As String = "<w:p><w:r><w:t>猫のひげは名残だそうです。</w:t></w:r><w:r><w:instrText xml:space=""preserve""> CITATION 山田太18 \l 1041 </w:instrText></w:r>" &
+            "<w:r><w:t xml:space=""preserve""> [山田太郎 2018]</w:t></w:r></w:p>"
+        Dim source = Function(more As String) New Action(Of MainDocumentPart)(Sub(m) WritePart(m.AddCustomXmlPart(CustomXmlPartType.Bibliography),
                 "<b:Sources xmlns:b=""http://schemas.openxmlformats.org/officeDocument/2006/bibliography""><b:Source><b:SourceType>Book</b:SourceType>" &
                 "<b:Author><b:Author><b:NameList><b:Person><b:Last>山田</b:Last><b:First>太郎</b:First></b:Person></b:NameList></b:Author></b:Author>" &
                 "<b:Title>猫の不思議</b:Title><b:Year>2018</b:Year>" & more & "<b:Publisher>ねずみ出版社</b:Publisher></b:Source></b:Sources>"))
+        Dim make = Function(more As String) MakeDocument(cited, source(more))
         Dim answer As String = make("")
         Assert.True(Grade(New Verifier3_4_4(), answer, answer))
         Assert.False(Grade(New Verifier3_4_4(), make("<b:City>東京</b:City>"), answer))
+        ' 引用を入れない
+        Assert.False(Grade(New Verifier3_4_4(), MakeDocument(P("猫のひげは名残だそうです。"), source("")), answer))
+        ' 資料文献が 2 つ目のカスタム XML、カスタム XML がない
+        Dim other As Action(Of MainDocumentPart) = Sub(m) WritePart(m.AddCustomXmlPart(CustomXmlPartType.CustomXml), "<x/>")
+        Assert.True(Grade(New Verifier3_4_4(), MakeDocument(cited, [Delegate].Combine(other, source(""))), answer))
+        Assert.False(GradeWithoutThrowing(New Verifier3_4_4(), MakeDocument(cited), answer))
     End Sub
 
     <Fact>
@@ -222,6 +255,9 @@ Public Class Verifier3Tests
             Assert.True(Grade(New Verifier3_5_6(), answer, answer, mode))
             Assert.False(Grade(New Verifier3_5_6(), make(PP(format, "□準備するもの")), answer, mode))
         Next
+        ' 行間なし（段落後の間隔だけ）
+        Dim after As String = MakeDocument(PP("<w:spacing w:after=""120""/><w:ind w:left=""420""/>", "秋の中央渓谷は") & PP(format, "皆さまのお申し込みをお待ちしています。"))
+        Assert.False(GradeWithoutThrowing(New Verifier3_5_6(), after, answer))
     End Sub
 
     <Fact>
