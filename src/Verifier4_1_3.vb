@@ -59,8 +59,8 @@ Public Class Verifier4_1_3
   ''' in hundredths of a line, so 100 is one line. Line spacing itself is not compared.
   ''' </summary>
   Private Function IsSameSpacingBetweenLines(workIndex As Integer, answerIndex As Integer) As Boolean
-    Dim wSpacingBetweenLines As SpacingBetweenLines = WorkDocument.GetParagraphs()(workIndex).ParagraphProperties.SpacingBetweenLines
-    Dim aSpacingBetweenLines As SpacingBetweenLines = AnswerDocument.GetParagraphs()(answerIndex).ParagraphProperties.SpacingBetweenLines
+    Dim wSpacingBetweenLines As SpacingBetweenLines = WorkDocument.GetParagraphs()(workIndex).ParagraphProperties?.SpacingBetweenLines
+    Dim aSpacingBetweenLines As SpacingBetweenLines = AnswerDocument.GetParagraphs()(answerIndex).ParagraphProperties?.SpacingBetweenLines
     If wSpacingBetweenLines Is Nothing Xor aSpacingBetweenLines Is Nothing Then Return False
     ' No spacing on either side counts as a match.
     If wSpacingBetweenLines Is Nothing And aSpacingBetweenLines Is Nothing Then Return True

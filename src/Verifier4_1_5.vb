@@ -23,6 +23,7 @@ Public Class Verifier4_1_5
 
         Dim wkTargetP As Paragraph = WorkDocument.GetParagraph(TargetText, True, True, True)
         Dim ansTargetP As Paragraph = AnswerDocument.GetParagraph(TargetText, True, True, True)
+        If wkTargetP Is Nothing Then Return False
 
         Dim wkRuns As IEnumerable(Of Run) = wkTargetP.Elements(Of Run)
         Dim ansRuns As IEnumerable(Of Run) = ansTargetP.Elements(Of Run)
@@ -41,13 +42,13 @@ Public Class Verifier4_1_5
             If wkRuns(i).RunProperties Is Nothing AndAlso ansRuns(i).RunProperties Is Nothing Then
                 Continue For
             End If
-            Dim wkHighlight As Highlight = wkRuns(i).RunProperties.Highlight
-            Dim ansHighlight As Highlight = ansRuns(i).RunProperties.Highlight
+            Dim wkHighlight As Highlight = wkRuns(i).RunProperties?.Highlight
+            Dim ansHighlight As Highlight = ansRuns(i).RunProperties?.Highlight
             ' Both runs having no highlight counts as a match. Otherwise the highlight values
             ' must agree.
             If wkHighlight Is Nothing AndAlso ansHighlight Is Nothing Then
                 Continue For
-            ElseIf Not IsSameVal_OpenXmlSimpleType(wkHighlight.Val, ansHighlight.Val, Nothing) Then
+            ElseIf Not IsSameVal_OpenXmlSimpleType(wkHighlight?.Val, ansHighlight?.Val, Nothing) Then
                 Return False
             End If
         Next

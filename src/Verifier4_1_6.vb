@@ -37,10 +37,10 @@ Public Class Verifier4_1_6
         '作業ファイルの設定された文字列の取得
         Dim workParagraph As W.Paragraph = WorkDocument.GetParagraph(TargetMistakeText, True, False, True)
         '太字に変更されているかを確認
-        Dim workRun As W.Run = workParagraph.Elements(Of W.Run)().FirstOrDefault(Function(t) t.Descendants(Of W.Text)().Where(Function(u) u.Text.Equals(TargetMistakeText)).Count() > 0)
+        Dim workRun As W.Run = workParagraph?.Elements(Of W.Run)().FirstOrDefault(Function(t) t.Descendants(Of W.Text)().Where(Function(u) u.Text.Equals(TargetMistakeText)).Count() > 0)
 
         '変更指定確認
-        If workRun.RunProperties.Bold Is Nothing Then Return False
+        If workRun?.RunProperties?.Bold Is Nothing Then Return False
 
         Return True
     End Function

@@ -35,6 +35,7 @@ Public Class Verifier4_2_3
         ' and answer files. The same text split into a different number of runs counts as a
         ' mistake.
         Dim workParagraph = WorkDocument.GetParagraph(TargetText, True, False, True)
+        If workParagraph Is Nothing Then Return False
         Dim wRuns = workParagraph.Descendants(Of Run)()
 
         Dim answerParagraph = AnswerDocument.GetParagraph(TargetText, True, False, True)
@@ -51,6 +52,7 @@ Public Class Verifier4_2_3
         '下線設定をしていないか
         '斜体設定をしていないか
         Dim runPropertiesList As IEnumerable(Of RunProperties) = Me.GetRunPropertiesList(targetText)
+        If runPropertiesList Is Nothing Then Return False
         ' Every run in the target paragraph must have bold and must carry neither underline
         ' nor italic. A run with no run properties fails. Bold is tested only for presence,
         ' not for its value.
@@ -100,10 +102,10 @@ Public Class Verifier4_2_3
         Dim paragraph = WorkDocument.GetParagraph(targetText, True, True, True)
         If paragraph Is Nothing Then Return Nothing
         'RunPropertiesが存在するとは限らないので、事前に確認する必要がある
-        Dim properties As RunProperties = paragraph.Elements(Of RunProperties)().FirstOrDefault()
+        Dim properties As RunProperties = paragraph.Descendants(Of RunProperties)().FirstOrDefault()
         If properties Is Nothing Then
             ' クリアされる可能性があります
-            Dim run As Run = paragraph.Elements(Of Run)().FirstOrDefault(Function(t) t.Descendants(Of Text)().FirstOrDefault().Text.Equals(targetText))
+            Dim run As Run = paragraph.Elements(Of Run)().FirstOrDefault(Function(t) t.Descendants(Of Text)().FirstOrDefault()?.Text = targetText)
             If run Is Nothing Then
                 Return Nothing
             End If

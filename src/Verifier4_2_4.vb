@@ -62,7 +62,7 @@ Public Class Verifier4_2_4
             If workColumns Is Nothing Then Return False
             ' The passage's section must have exactly two columns. ColumnCount must be
             ' present.
-            If CType(2, Short) <> workColumns.ColumnCount.Value Then Return False
+            If workColumns.ColumnCount Is Nothing OrElse CType(2, Short) <> workColumns.ColumnCount.Value Then Return False
             ' A separator line between columns fails only here. The final-section branch below
             ' does not test it.
             If workColumns.Separator IsNot Nothing Then Return False
@@ -75,7 +75,7 @@ Public Class Verifier4_2_4
             workColumns = workSectionProperty.Elements(Of Columns)().FirstOrDefault()
             '段数が2でない場合NG
             If workColumns Is Nothing Then Return False
-            If CType(2, Short) <> workColumns.ColumnCount.Value Then Return False
+            If workColumns.ColumnCount Is Nothing OrElse CType(2, Short) <> workColumns.ColumnCount.Value Then Return False
 
         End If
 

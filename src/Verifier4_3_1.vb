@@ -25,7 +25,7 @@ Public Class Verifier4_3_1
 
 
         Dim workParagraphs As IEnumerable(Of Paragraph) = GetTargetParagraphList(WorkDocument, TargetBeforeText, TargetAfeterText)
-        If workParagraphs.Count = 0 Then Return False
+        If workParagraphs Is Nothing OrElse workParagraphs.Count = 0 Then Return False
         Dim answerParagraphs As IEnumerable(Of Paragraph) = GetTargetParagraphList(AnswerDocument, TargetBeforeText, TargetAfeterText)
 
         'workParagrapshとanswerParagraphsの数が同じであること

@@ -28,9 +28,9 @@ Public Class Verifier4_3_3
         '脚注の番号書式が異なっていたらNG
         If workFootnoteProperties Is Nothing Then Return False
 
-        ' The footnote number format must match the answer. The NumberingFormat element is
-        ' read on both sides without a Nothing check.
-        If Not IsSameVal_OpenXmlSimpleType(workFootnoteProperties.NumberingFormat.Val, answerFootnoteProperties.NumberingFormat.Val, Nothing) Then Return False
+        ' The footnote number format must match the answer. A missing NumberingFormat element
+        ' (the default format) matches only a missing one.
+        If Not IsSameVal_OpenXmlSimpleType(workFootnoteProperties.NumberingFormat?.Val, answerFootnoteProperties.NumberingFormat?.Val, Nothing) Then Return False
 
         'work
         Dim wMainDocumentPart As MainDocumentPart = CType(WorkDocument.Document.MainDocumentPart, MainDocumentPart)

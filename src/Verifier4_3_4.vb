@@ -26,6 +26,7 @@ Public Class Verifier4_3_4
   Protected Overrides Function VerifyInner() As Boolean
     Dim workParagraph As Paragraph = WorkDocument.GetParagraph(targetText, True, True, True)
     Dim answerParagraph As Paragraph = AnswerDocument.GetParagraph(targetText, True, True, True)
+    If workParagraph Is Nothing Then Return False
     ' Runs are compared pairwise by position, so the trainee's paragraph must be split into runs
     ' the same way as the answer. The same text split differently fails even if it looks the same.
     If Not IsSameTextEffect(workParagraph, answerParagraph) Then Return False
@@ -38,12 +39,14 @@ Public Class Verifier4_3_4
     For Each s As String In MisstakeTexts
       Dim workParagraph As Paragraph = WorkDocument.GetParagraph(s, True, True, True)
       Dim answerParagraph As Paragraph = AnswerDocument.GetParagraph(s, True, True, True)
+      If workParagraph Is Nothing Then Return False
       Dim workRuns As IEnumerable(Of Run) = workParagraph.Elements(Of Run)()
       Dim answerRuns As IEnumerable(Of Run) = answerParagraph.Elements(Of Run)
       ' Only as many runs as the answer has are compared, so extra runs at the end of the work
       ' paragraph are never checked.
       For n = 0 To answerRuns.Count - 1
         Dim workRun As Run = workRuns(n)
+        If workRun Is Nothing Then Return False
         Dim answerRun As Run = answerRuns(n)
         If Not IsSameRun(workRun, answerRun) Then Return False
       Next
@@ -118,6 +121,7 @@ Public Class Verifier4_3_4
     Dim wProp As RunProperties = workRun.Elements(Of RunProperties).FirstOrDefault()
     Dim aProp As RunProperties = answerRun.Elements(Of RunProperties).FirstOrDefault()
     If wProp Is Nothing Xor aProp Is Nothing Then Return False
+    If wProp Is Nothing AndAlso aProp Is Nothing Then Return True
     ' The font hint is compared only when both sides have RunFonts, so fonts set on one side only
     ' still pass.
     If Not wProp.RunFonts Is Nothing AndAlso Not aProp.RunFonts Is Nothing Then

@@ -36,7 +36,7 @@ Public Class Verifier4_3_5
 
         'テキスト ボックス 1group
         '四角のタグを設定していない場合
-        Dim wWrapSquare = wAnchor.Elements(Of DW082DrawingObj.WrapSquare)().FirstOrDefault()
+        Dim wWrapSquare = wAnchor?.Elements(Of DW082DrawingObj.WrapSquare)().FirstOrDefault()
         ' Wrapping must be square. Then the side that text wraps on must equal the answer's.
         If wWrapSquare Is Nothing Then Return False
         Dim aWrapSquare = aAnchor.Elements(Of DW082DrawingObj.WrapSquare)().FirstOrDefault()

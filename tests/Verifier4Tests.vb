@@ -67,6 +67,9 @@ Public Class Verifier4Tests
         ' The target last, and the paragraph above it also spaced
         Dim last As Func(Of String, String) = Function(above) MakeDocument(PP(above, "前") & PP("<w:spacing w:before=""240""/>", "参加・不参加"))
         Assert.False(Grade(New Verifier4_1_3(), last("<w:spacing w:before=""240""/>"), last("")))
+        ' Neighbours without paragraph properties, as plain paragraphs are
+        Dim plain As String = MakeDocument(P("前") & PP("<w:spacing w:before=""240""/>", "参加・不参加") & P("後"))
+        Assert.True(Grade(New Verifier4_1_3(), plain, plain))
     End Sub
 
     <Fact>
@@ -84,6 +87,14 @@ Public Class Verifier4Tests
         Dim answer As String = MakeDocument(P("10月23日", "<w:highlight w:val=""yellow""/>"))
         Assert.True(Grade(New Verifier4_1_5(), answer, answer))
         Assert.False(Grade(New Verifier4_1_5(), MakeDocument(P("10月23日", "<w:b/>")), answer))
+        ' No highlight: a run without properties, or with others only; or the text altered
+        For Each work As String In {P("10月23日"), P("10月23日", "<w:b/>"), P("10月24日", "<w:highlight w:val=""yellow""/>")}
+            Assert.False(GradeWithoutThrowing(New Verifier4_1_5(), MakeDocument(work), answer))
+        Next
+        ' A second run without properties in the answer and with a font hint in the work
+        Dim two As Func(Of String, String) = Function(rPr) MakeDocument("<w:p><w:r><w:rPr><w:highlight w:val=""yellow""/></w:rPr>" &
+            "<w:t>10月23日</w:t></w:r><w:r>" & rPr & "<w:t>（土）</w:t></w:r></w:p>")
+        Assert.True(Grade(New Verifier4_1_5(), two("<w:rPr><w:rFonts w:hint=""eastAsia""/></w:rPr>"), two("")))
     End Sub
 
     <Fact>
@@ -93,6 +104,10 @@ Public Class Verifier4Tests
             "<w:p><w:ins w:id=""1"" w:author=""a""><w:r><w:t>ご家族でご参加ください。</w:t></w:r></w:ins></w:p>")
         Assert.True(Grade(New Verifier4_1_6(), answer, answer) AndAlso Grade(New Verifier4_1_6(), answer, answer, TestMode.Quality))
         Assert.False(Grade(New Verifier4_1_6(), work, answer))
+        ' The title's bold change rejected (a run without properties), the title lengthened, or altered
+        For Each title As String In {P("さつまいも掘り会"), P("さつまいも掘り会のご案内", "<w:b/>"), P("いも掘り会", "<w:b/>")}
+            Assert.False(GradeWithoutThrowing(New Verifier4_1_6(), MakeDocument(title & P("ご家族でご参加ください。")), answer))
+        Next
     End Sub
 
     <Fact>
@@ -117,6 +132,14 @@ Public Class Verifier4Tests
         Dim answer As String = MakeDocument(P(Text, "<w:b/>"))
         Assert.True(Grade(New Verifier4_2_3(), answer, answer) AndAlso Grade(New Verifier4_2_3(), answer, answer, TestMode.Quality))
         Assert.False(Grade(New Verifier4_2_3(), MakeDocument(P(Text)), answer))
+        ' The target text altered, so no paragraph holds it
+        Assert.False(GradeWithoutThrowing(New Verifier4_2_3(), MakeDocument(P("山北駅前の大通りを左に進み", "<w:b/>")), answer))
+        ' The paragraph goes on past the target text
+        Dim longer As String = MakeDocument(P(Text & "進みます。", "<w:b/>"))
+        Assert.True(Grade(New Verifier4_2_3(), longer, longer))
+        ' A text box anchored inside the target text, which the mistake check reads with it
+        Assert.False(GradeWithoutThrowing(New Verifier4_2_3(), MakeDocument(P(Text, "<w:b/>").Replace("、最初", "</w:t></w:r><w:r><w:rPr><w:b/></w:rPr>" &
+            "<w:pict><v:shape><v:textbox><w:txbxContent>" & P("X", "<w:b/>") & "</w:txbxContent></v:textbox></v:shape></w:pict></w:r><w:r><w:rPr><w:b/></w:rPr><w:t>、最初")), answer))
     End Sub
 
     <Fact>
@@ -127,6 +150,10 @@ Public Class Verifier4Tests
         Dim answer As String = work("2")
         Assert.True(Grade(New Verifier4_2_4(), answer, answer))
         Assert.False(Grade(New Verifier4_2_4(), work("1"), answer))
+        ' Columns without a count (one column), before the next break or in the last section
+        Dim passage As String = Break("<w:docGrid w:type=""lines"" w:linePitch=""360""/>") & P("プレストフラワーとは、") & P("素晴らしさをお近くでご覧ください。")
+        Assert.False(GradeWithoutThrowing(New Verifier4_2_4(), MakeDocument(passage & Break("<w:cols w:space=""425""/>")), answer))
+        Assert.False(GradeWithoutThrowing(New Verifier4_2_4(), MakeDocument(passage & "<w:sectPr><w:cols w:space=""425""/></w:sectPr>"), answer))
     End Sub
 
     <Fact>
@@ -144,6 +171,8 @@ Public Class Verifier4Tests
         Dim answer As String = work("<w:p><w:r><w:t>A</w:t></w:r><w:r><w:tab/><w:t>B</w:t></w:r></w:p>")
         Assert.True(Grade(New Verifier4_3_1(), answer, answer))
         Assert.False(Grade(New Verifier4_3_1(), work("<w:tbl><w:tr><w:tc>" & P("A") & "</w:tc><w:tc>" & P("B") & "</w:tc></w:tr></w:tbl>"), answer))
+        ' The marker paragraphs deleted
+        Assert.False(GradeWithoutThrowing(New Verifier4_3_1(), MakeDocument(P("A")), answer))
     End Sub
 
     <Fact>
@@ -160,6 +189,9 @@ Public Class Verifier4Tests
         Dim answer As String = work("upperRoman")
         Assert.True(Grade(New Verifier4_3_3(), answer, answer))
         Assert.False(Grade(New Verifier4_3_3(), work("decimal"), answer))
+        ' Footnote properties without a number format (the default one)
+        Assert.False(GradeWithoutThrowing(New Verifier4_3_3(), MakeDocument("<w:p><w:r><w:footnoteReference w:id=""1""/></w:r></w:p>" &
+            "<w:sectPr><w:footnotePr><w:numRestart w:val=""eachPage""/></w:footnotePr></w:sectPr>"), answer))
     End Sub
 
     <Fact>
@@ -170,6 +202,16 @@ Public Class Verifier4Tests
         Dim answer As String = work("<w:color w:val=""FF0000""/><w:sz w:val=""28""/>")
         Assert.True(Grade(New Verifier4_3_4(), answer, answer) AndAlso Grade(New Verifier4_3_4(), answer, answer, TestMode.Quality))
         Assert.False(Grade(New Verifier4_3_4(), work(""), answer))
+        ' Other paragraphs without run properties
+        Dim plain As Func(Of String, String, String) = Function(target, other) MakeDocument(P(target, Hint & "<w:color w:val=""FF0000""/><w:sz w:val=""28""/>") &
+            other & P("国民皆保険制度のもと"))
+        Dim plainAnswer As String = plain("規則正しい睡眠と休息を！", P("ストレスは溜め込まないようにしている"))
+        Assert.True(Grade(New Verifier4_3_4(), plainAnswer, plainAnswer))
+        ' Another paragraph in fewer runs than the answer, or altered; the target altered
+        Assert.False(GradeWithoutThrowing(New Verifier4_3_4(), plainAnswer,
+            plain("規則正しい睡眠と休息を！", "<w:p><w:r><w:t>ストレスは</w:t></w:r><w:r><w:t>溜め込まないようにしている</w:t></w:r></w:p>")))
+        Assert.False(GradeWithoutThrowing(New Verifier4_3_4(), plain("規則正しい睡眠と休息を！", P("ストレスは溜め込まない")), plainAnswer))
+        Assert.False(GradeWithoutThrowing(New Verifier4_3_4(), plain("規則正しい睡眠を！", P("ストレスは溜め込まないようにしている")), plainAnswer))
     End Sub
 
     <Fact>
@@ -179,6 +221,9 @@ Public Class Verifier4Tests
         Dim answer As String = work("<wp:wrapSquare wrapText=""bothSides""/>")
         Assert.True(Grade(New Verifier4_3_5(), answer, answer))
         Assert.False(Grade(New Verifier4_3_5(), work("<wp:wrapTopAndBottom/>"), answer))
+        ' The text box set in line with text: an inline drawing, without an anchor
+        Assert.False(GradeWithoutThrowing(New Verifier4_3_5(), MakeDocument("<w:p><w:r><w:drawing><wp:inline><wp:extent cx=""100"" cy=""50""/>" &
+            "<wp:docPr id=""1"" name=""テキスト ボックス 1""/></wp:inline></w:drawing></w:r></w:p>"), answer))
     End Sub
 
     <Fact>
