@@ -115,9 +115,12 @@ Public Class Verifier4_4_2
 
     ''' <summary>
     ''' Compares run colour, the floating drawing's horizontal and vertical placement, and the
-    ''' text of its text box. Both runs must contain a Drawing.
+    ''' text of its text box. A missing work run, or one without the anchored text box, fails.
     ''' </summary>
     Private Function IsSameParagraphRun(workRun As Run, answerRun As Run) As Boolean
+        If workRun Is Nothing Then
+            Return False
+        End If
         If workRun.RunProperties Is Nothing Xor
            answerRun.RunProperties Is Nothing Then
             Return False
@@ -145,8 +148,9 @@ Public Class Verifier4_4_2
         Dim workDrawing = workRun.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing).FirstOrDefault
         Dim answerDrawing = answerRun.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing).FirstOrDefault
         '図形描画プロパティ部分を比較しています
-        Dim wXAnchor = workDrawing.Elements(Of Anchor).FirstOrDefault
-        ' An inline picture has no Anchor, so it fails here instead of being compared.
+        Dim wXAnchor = workDrawing?.Elements(Of Anchor).FirstOrDefault
+        ' A run without a drawing, or an inline picture, has no Anchor, so it fails here instead
+        ' of being compared.
         If wXAnchor Is Nothing Then
             Return False
         End If
@@ -157,12 +161,12 @@ Public Class Verifier4_4_2
         End If
         Dim aHorizontal = aXAnchor.Elements(Of HorizontalPosition).FirstOrDefault
         ' Alignment is compared as element text, e.g. "center" against "center". Both
-        ' positions must use alignment rather than an offset.
+        ' positions must use alignment rather than an offset; a work offset fails.
         If IsSameVal_OpenXmlSimpleType(wHorizontal.RelativeFrom,
                  aHorizontal.RelativeFrom, Nothing) = False Then
             Return False
         ElseIf aHorizontal.HorizontalAlignment.InnerText.Equals(
-                                wHorizontal.HorizontalAlignment.InnerText) = False Then
+                                wHorizontal.HorizontalAlignment?.InnerText) = False Then
             Return False
         End If
 
@@ -175,7 +179,7 @@ Public Class Verifier4_4_2
                  aVertical.RelativeFrom, Nothing) = False Then
             Return False
         ElseIf aVertical.VerticalAlignment.InnerText.Equals(
-                  wVertical.VerticalAlignment.InnerText) = False Then
+                  wVertical.VerticalAlignment?.InnerText) = False Then
             Return False
 
         End If
@@ -189,6 +193,9 @@ Public Class Verifier4_4_2
 
         '図形描画内テキスト部分を比較しています
         Dim wTextBox = wXAnchor.Descendants(Of TextBoxContent).FirstOrDefault
+        If wTextBox Is Nothing Then
+            Return False
+        End If
         Dim aTextBox = aXAnchor.Descendants(Of TextBoxContent).FirstOrDefault
         ' Descendants counts runs at any depth in the text box, including those inside nested
         ' paragraphs.
@@ -291,13 +298,13 @@ Public Class Verifier4_4_2
 
         Dim workSdtRunProperties = workSdtProperties.Elements(Of RunProperties).FirstOrDefault
         Dim answerSdtRunProperties = answerSdtProperties.Elements(Of RunProperties).FirstOrDefault
-        ' The colour's theme value and hex value must both match, and the Color element is
-        ' expected in both documents.
-        If IsSameVal_OpenXmlSimpleType(workSdtRunProperties.Color.ThemeColor,
-                 answerSdtRunProperties.Color.ThemeColor, Nothing) = False Then
+        ' The colour's theme value and hex value must both match; a colour set on one side
+        ' only fails.
+        If IsSameVal_OpenXmlSimpleType(workSdtRunProperties?.Color?.ThemeColor,
+                 answerSdtRunProperties?.Color?.ThemeColor, Nothing) = False Then
             Return False
-        ElseIf IsSameVal_OpenXmlSimpleType(workSdtRunProperties.Color.Val,
-                answerSdtRunProperties.Color.Val, Nothing) = False Then
+        ElseIf IsSameVal_OpenXmlSimpleType(workSdtRunProperties?.Color?.Val,
+                answerSdtRunProperties?.Color?.Val, Nothing) = False Then
             Return False
         End If
 

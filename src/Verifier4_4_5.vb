@@ -39,22 +39,22 @@ Public Class Verifier4_4_5
         Dim answerTableProperties As TableProperties = answerTable.Descendants(Of TableProperties).FirstOrDefault()
 
         ' 上余白が標準の状態を満たさない場合
-        If workTableProperties.TableCellMarginDefault.TopMargin IsNot Nothing Then
+        If workTableProperties.TableCellMarginDefault?.TopMargin IsNot Nothing Then
             Return False
         End If
 
         ' 下余白が標準の状態を満たさない場合
-        If workTableProperties.TableCellMarginDefault.BottomMargin IsNot Nothing Then
+        If workTableProperties.TableCellMarginDefault?.BottomMargin IsNot Nothing Then
             Return False
         End If
 
         ' 左余白が適切でない場合
-        If IsSameVal_OpenXmlSimpleType(Of Int16Value)(workTableProperties.TableCellMarginDefault.TableCellLeftMargin.Width, answerTableProperties.TableCellMarginDefault.TableCellLeftMargin.Width, Nothing) = False Then
+        If IsSameVal_OpenXmlSimpleType(Of Int16Value)(workTableProperties.TableCellMarginDefault?.TableCellLeftMargin?.Width, answerTableProperties.TableCellMarginDefault?.TableCellLeftMargin?.Width, Nothing) = False Then
             Return False
         End If
 
         ' 右余白が適切でない場合
-        If IsSameVal_OpenXmlSimpleType(Of Int16Value)(workTableProperties.TableCellMarginDefault.TableCellRightMargin.Width, answerTableProperties.TableCellMarginDefault.TableCellRightMargin.Width, Nothing) = False Then
+        If IsSameVal_OpenXmlSimpleType(Of Int16Value)(workTableProperties.TableCellMarginDefault?.TableCellRightMargin?.Width, answerTableProperties.TableCellMarginDefault?.TableCellRightMargin?.Width, Nothing) = False Then
             Return False
         End If
 

@@ -79,10 +79,10 @@ Public Class Verifier4_5_1
 
                 '番号付けを開始するリストが不適切な場合に不正解
                 Dim targetNumberingProp As NumberingProperties =
-                    targetParagraph.ParagraphProperties.Elements(Of NumberingProperties).FirstOrDefault()
+                    targetParagraph.ParagraphProperties?.Elements(Of NumberingProperties).FirstOrDefault()
                 Dim beforeNumberingProp As NumberingProperties =
-                    beforeParagraph.ParagraphProperties.Elements(Of NumberingProperties).FirstOrDefault()
-                If IsSameVal_OpenXmlSimpleType(Of Int32Value)(targetNumberingProp.NumberingId.Val, beforeNumberingProp.NumberingId.Val, Nothing) = True Then
+                    beforeParagraph.ParagraphProperties?.Elements(Of NumberingProperties).FirstOrDefault()
+                If IsSameVal_OpenXmlSimpleType(Of Int32Value)(targetNumberingProp?.NumberingId?.Val, beforeNumberingProp?.NumberingId?.Val, Nothing) = True Then
                     Return False
                 End If
             Next
@@ -91,6 +91,11 @@ Public Class Verifier4_5_1
             ' whose index equals the paragraph's ilvl.
             Dim targetLevel As Level = GetLevel(WorkDocument, targetParagraph)
             Dim answerLevel As Level = GetLevel(AnswerDocument, answerParagraph)
+
+            '番号書式が設定されていない場合は不正解
+            If targetLevel Is Nothing Then
+                Return False
+            End If
 
             ' NumberingFormat is the number style, and LevelText is the pattern around the
             ' number. Both must equal the answer's.

@@ -69,10 +69,13 @@ Public Class Verifier4_5_2
         If workDiagData.DataModelRoot.PointList.Count <> answerDiagData.DataModelRoot.PointList.Count Then
             Return False
         End If
-        Dim dataModelProperty = workDiagData.DataModelRoot.PointList.ElementAtOrDefault(22).Elements(Of PropertySet).FirstOrDefault
-        Dim layoutVariable = dataModelProperty.Elements(Of PresentationLayoutVariables).FirstOrDefault
-        ' The task requires no layout direction, so any Direction value on this point fails.
-        If layoutVariable.Direction.Val IsNot Nothing Then
+        ' The point whose layout variables hold the diagram's direction, wherever it is stored.
+        Dim dataModelProperty = workDiagData.DataModelRoot.PointList.Descendants(Of PropertySet).FirstOrDefault(
+            Function(s) s.Elements(Of PresentationLayoutVariables).Any(Function(v) v.Direction IsNot Nothing))
+        Dim layoutVariable = dataModelProperty?.Elements(Of PresentationLayoutVariables).FirstOrDefault
+        ' The task requires no layout direction, so any Direction value on this point fails;
+        ' no Direction element at all is the default direction.
+        If layoutVariable?.Direction.Val IsNot Nothing Then
             Return False
         End If
 

@@ -55,6 +55,9 @@ Public Class Verifier4_5_3
                     End Function).Count() > 0
             End Function).FirstOrDefault()
 
+        If tblbase Is Nothing Then
+            Return False
+        End If
         If Not (IsSameTable(tblbase, tblresult)) Then
             Return False
         End If
@@ -357,7 +360,9 @@ Public Class Verifier4_5_3
     Private Function IsSame_Drawing(strDrawingName As String) As Boolean
         Dim drawingWork As Drawing = GetDrawingbyName(WorkDocument, strDrawingName)
         Dim drawingAnswer As Drawing = GetDrawingbyName(AnswerDocument, strDrawingName)
-
+        If drawingWork Is Nothing Then
+            Return False
+        End If
 
         Dim propWorkDoc As DocProperties = drawingWork.Descendants(Of DocProperties).FirstOrDefault()
         ' Only the learner's drawing is read here; passing requires both the Title and the
@@ -408,7 +413,7 @@ Public Class Verifier4_5_3
                     Dim anserSchemeClr As A.SchemeColor = answerSolidFill.ElementAtOrDefault(idx2).Descendants(Of A.SchemeColor).FirstOrDefault()
 
                     '色の比較
-                    If Not (anserSchemeClr.Val.Value.Equals(WorkSchemeClr.Val.Value)) Then
+                    If Not (IsSameVal_OpenXmlSimpleType(WorkSchemeClr?.Val, anserSchemeClr?.Val, Nothing)) Then
                         Return False
                     End If
 

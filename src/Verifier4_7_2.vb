@@ -31,8 +31,8 @@ Public Class Verifier4_7_2
             Dim anserPara As Paragraph = ansParagraphs(i)
 
             '行間の行数設定が不適切な場合は不正解
-            Dim workSpacingBetweenLines As SpacingBetweenLines = workPara.ParagraphProperties.SpacingBetweenLines
-            Dim ansSpacingBetweenLines As SpacingBetweenLines = anserPara.ParagraphProperties.SpacingBetweenLines
+            Dim workSpacingBetweenLines As SpacingBetweenLines = workPara.ParagraphProperties?.SpacingBetweenLines
+            Dim ansSpacingBetweenLines As SpacingBetweenLines = anserPara.ParagraphProperties?.SpacingBetweenLines
 
             ' Fails when only one side sets spacing. When neither side does, only the spacing
             ' comparison is skipped; the indent check below still runs.
@@ -50,8 +50,8 @@ Public Class Verifier4_7_2
             End If
 
             'インデントが不適切な場合は不正解
-            Dim workIndentation As Indentation = workPara.ParagraphProperties.Indentation
-            Dim ansIndentation As Indentation = anserPara.ParagraphProperties.Indentation
+            Dim workIndentation As Indentation = workPara.ParagraphProperties?.Indentation
+            Dim ansIndentation As Indentation = anserPara.ParagraphProperties?.Indentation
 
             If (workIndentation Is Nothing) Xor (ansIndentation Is Nothing) = True Then
                 Return False

@@ -35,14 +35,14 @@ Public Class Verifier4Tests
         Return "<w:p><w:pPr><w:sectPr>" & sectionProperties & "</w:sectPr></w:pPr></w:p>"
     End Function
 
-    ''' <summary>The parts of a SmartArt graphic: its style, one drawn shape, and 23 data points.</summary>
-    Private Function Diagram(style As String) As Action(Of MainDocumentPart)
+    ''' <summary>The parts of a SmartArt graphic: its style, two shapes of fill, and the data points (by default 23).</summary>
+    Private Function Diagram(style As String, Optional points As String = Nothing, Optional fill As String = "<a:schemeClr val=""accent1""/>") As Action(Of MainDocumentPart)
         Return Sub(m)
                    WritePart(m.AddNewPart(Of DiagramStylePart)(), "<dgm:styleDef uniqueId=""" & style & """/>")
                    WritePart(m.AddNewPart(Of DiagramPersistLayoutPart)(),
-                             "<dsp:drawing><dsp:spTree>" & String.Concat(Enumerable.Repeat("<dsp:sp><dsp:style><a:lnRef idx=""2""/><a:fillRef idx=""1""/><a:effectRef idx=""0""/><a:fontRef idx=""minor""/></dsp:style></dsp:sp>", 2)) & "</dsp:spTree></dsp:drawing>")
-                   WritePart(m.AddNewPart(Of DiagramDataPart)(), "<dgm:dataModel><dgm:ptLst>" & String.Concat(Enumerable.Repeat("<dgm:pt/>", 22)) &
-                             "<dgm:pt><dgm:prSet><dgm:presLayoutVars><dgm:dir/></dgm:presLayoutVars></dgm:prSet></dgm:pt></dgm:ptLst></dgm:dataModel>")
+                             "<dsp:drawing><dsp:spTree>" & String.Concat(Enumerable.Repeat("<dsp:sp><dsp:spPr><a:solidFill>" & fill & "</a:solidFill></dsp:spPr><dsp:style><a:lnRef idx=""2""/><a:fillRef idx=""1""/><a:effectRef idx=""0""/><a:fontRef idx=""minor""/></dsp:style></dsp:sp>", 2)) & "</dsp:spTree></dsp:drawing>")
+                   WritePart(m.AddNewPart(Of DiagramDataPart)(), "<dgm:dataModel><dgm:ptLst>" & If(points, String.Concat(Enumerable.Repeat("<dgm:pt/>", 22)) &
+                             "<dgm:pt><dgm:prSet><dgm:presLayoutVars><dgm:dir/></dgm:presLayoutVars></dgm:prSet></dgm:pt>") & "</dgm:ptLst></dgm:dataModel>")
                End Sub
     End Function
 #End Region
@@ -192,8 +192,9 @@ Public Class Verifier4Tests
 
     <Fact>
     Public Sub Verifier4_4_2()
-        Dim work As Func(Of String, String) = Function(sdt) MakeDocument(P(""), Sub(m) WritePart(m.AddNewPart(Of HeaderPart)(),
-            "<w:hdr><w:p>" & TextBox("A", "<wp:wrapNone/>", Aligned) & sdt & "</w:p></w:hdr>"))
+        Dim header As Func(Of String, String) = Function(content) MakeDocument(P(""), Sub(m) WritePart(m.AddNewPart(Of HeaderPart)(),
+            "<w:hdr><w:p>" & content & "</w:p></w:hdr>"))
+        Dim work As Func(Of String, String) = Function(sdt) header(TextBox("A", "<wp:wrapNone/>", Aligned) & sdt)
         Dim control As Func(Of String, String) = Function(name) "<w:sdt><w:sdtPr><w:rPr><w:color w:val=""FF0000""/></w:rPr><w:alias w:val=""" & name & """/></w:sdtPr>" &
             "<w:sdtContent><w:r><w:t>2019/4/1</w:t></w:r></w:sdtContent></w:sdt>"
         Dim answer As String = work(control("日付"))
@@ -201,6 +202,14 @@ Public Class Verifier4Tests
         Assert.False(Grade(New Verifier4_4_2(), work(""), answer))
         ' The date control under another alias
         Assert.False(Grade(New Verifier4_4_2(), work(control("発行日")), answer))
+        ' No plain run; a text run first; a picture without text box; an offset left or top; the date without colour
+        Dim dated As String = control("日付")
+        For Each content In {dated, "<w:r><w:t>A</w:t></w:r>" & dated, "<w:r>" & Anchor("図 1", "<wp:wrapNone/>", "", "", Aligned) & "</w:r>" & dated,
+                             TextBox("A", "<wp:wrapNone/>", Aligned.Replace("<wp:align>right</wp:align>", "<wp:posOffset>0</wp:posOffset>")) & dated,
+                             TextBox("A", "<wp:wrapNone/>", Aligned.Replace("<wp:align>inside</wp:align>", "<wp:posOffset>0</wp:posOffset>")) & dated,
+                             TextBox("A", "<wp:wrapNone/>", Aligned) & dated.Replace("<w:rPr><w:color w:val=""FF0000""/></w:rPr>", "")}
+            Assert.False(GradeWithoutThrowing(New Verifier4_4_2(), header(content), answer))
+        Next
     End Sub
 
     <Fact>
@@ -222,6 +231,11 @@ Public Class Verifier4Tests
         Assert.False(Grade(New Verifier4_4_5(), work("", ""), answer))
         ' A top cell margin set
         Assert.False(Grade(New Verifier4_4_5(), work(cellSpacing, "<w:top w:w=""57"" w:type=""dxa""/>"), answer))
+        ' No default cell margins: the answer's left and right margins unset, and passing against itself
+        Dim bare As String = MakeDocument("<w:tbl><w:tblPr>" & cellSpacing & "</w:tblPr><w:tr><w:trPr>" & cellSpacing &
+            "</w:trPr><w:tc><w:tcPr><w:tcW w:w=""0"" w:type=""auto""/></w:tcPr><w:p/></w:tc></w:tr></w:tbl>")
+        Assert.False(GradeWithoutThrowing(New Verifier4_4_5(), bare, answer))
+        Assert.True(Grade(New Verifier4_4_5(), bare, bare))
     End Sub
 
     <Fact>
@@ -235,25 +249,41 @@ Public Class Verifier4Tests
         Dim answer As String = work(2)
         Assert.True(Grade(New Verifier4_5_1(), answer, answer))
         Assert.False(Grade(New Verifier4_5_1(), work(1), answer))
+        ' The target without numbering
+        Assert.False(GradeWithoutThrowing(New Verifier4_5_1(), MakeDocument(
+            PP("<w:numPr><w:ilvl w:val=""0""/><w:numId w:val=""1""/></w:numPr>", "とじ針、まち針") & P("ほつれ止め")), answer))
     End Sub
 
     <Fact>
     Public Sub Verifier4_5_2()
-        Dim work As Func(Of String, String) = Function(style) MakeDocument("<w:p><w:r><w:drawing><wp:inline><a:graphic>" &
-            "<a:graphicData uri=""http://schemas.openxmlformats.org/drawingml/2006/diagram""/></a:graphic></wp:inline></w:drawing></w:r></w:p>", Diagram(style))
-        Dim answer As String = work("urn:microsoft.com/office/officeart/2005/8/quickstyle/3d1")
+        Const Graphic As String = "<w:p><w:r><w:drawing><wp:inline><a:graphic>" &
+            "<a:graphicData uri=""http://schemas.openxmlformats.org/drawingml/2006/diagram""/></a:graphic></wp:inline></w:drawing></w:r></w:p>"
+        Const Quick3D As String = "urn:microsoft.com/office/officeart/2005/8/quickstyle/3d1"
+        Dim work As Func(Of String, String) = Function(s) MakeDocument(Graphic, Diagram(s))
+        Dim answer As String = work(Quick3D)
         Assert.True(Grade(New Verifier4_5_2(), answer, answer))
         Assert.False(Grade(New Verifier4_5_2(), work("urn:microsoft.com/office/officeart/2005/8/quickstyle/simple1"), answer))
+        ' No layout variables at all (the default direction); the reversed direction stored first
+        Assert.True(Grade(New Verifier4_5_2(), MakeDocument(Graphic, Diagram(Quick3D, String.Concat(Enumerable.Repeat("<dgm:pt/>", 23)))), answer))
+        Assert.False(GradeWithoutThrowing(New Verifier4_5_2(), MakeDocument(Graphic, Diagram(Quick3D,
+            "<dgm:pt><dgm:prSet><dgm:presLayoutVars><dgm:dir val=""rev""/></dgm:presLayoutVars></dgm:prSet></dgm:pt>" & String.Concat(Enumerable.Repeat("<dgm:pt/>", 22)))), answer))
     End Sub
 
     <Fact>
     Public Sub Verifier4_5_3()
-        Dim work As Func(Of String, String) = Function(wrap) MakeDocument("<w:tbl><w:tblGrid/><w:tr><w:tc>" & P("適している編み物") & "</w:tc></w:tr></w:tbl>" &
+        Dim body As Func(Of String, String) = Function(wrap) "<w:tbl><w:tblGrid/><w:tr><w:tc>" & P("適している編み物") & "</w:tc></w:tr></w:tbl>" &
             "<w:p><w:r>" & Anchor("図表 1", "", "", "") & Anchor("図 3", "", "", "") & Anchor("テキスト ボックス 2", "", "", "").Replace("wp:anchor", wrap) &
-            "</w:r></w:p>", Diagram("simple1"))
+            "</w:r></w:p>"
+        Dim work As Func(Of String, String) = Function(wrap) MakeDocument(body(wrap), Diagram("simple1"))
         Dim answer As String = work("wp:anchor")
         Assert.True(Grade(New Verifier4_5_3(), answer, answer) AndAlso Grade(New Verifier4_5_3(), answer, answer, TestMode.Quality))
         Assert.False(Grade(New Verifier4_5_3(), work("wp:inline"), answer))
+        ' The table's phrase split across runs; no drawing named 図 3; a shape filled with an RGB colour
+        For Each doc In {MakeDocument(body("wp:anchor").Replace("適している編み物", "適している</w:t></w:r><w:r><w:t>編み物"), Diagram("simple1")),
+                         MakeDocument(body("wp:anchor").Replace("図 3", "図 4"), Diagram("simple1")),
+                         MakeDocument(body("wp:anchor"), Diagram("simple1", fill:="<a:srgbClr val=""FF0000""/>"))}
+            Assert.False(GradeWithoutThrowing(New Verifier4_5_3(), doc, answer))
+        Next
     End Sub
 
     <Fact>
@@ -266,6 +296,8 @@ Public Class Verifier4Tests
         Assert.False(Grade(New Verifier4_7_2(), work("", ""), answer))
         ' The paragraph after the quote also indented
         Assert.False(Grade(New Verifier4_7_2(), work(line, "<w:ind w:leftChars=""200"" w:left=""420""/>"), answer))
+        ' The paragraphs around the quote without paragraph properties
+        Assert.True(Grade(New Verifier4_7_2(), MakeDocument(P("前") & PP(line & "<w:ind w:left=""420""/>", "「九月二十日のころ、…月見るけしきなり。」") & P("後")), answer))
     End Sub
 
     <Fact>
