@@ -56,7 +56,7 @@ End Property
 Dim workTargetParagraphList As List(Of Paragraph) = GetTargetParagraphList(Me.WorkDocument, TargetParagraphTextList, False)
 Dim answerTargetParagraphList As List(Of Paragraph) = GetTargetParagraphList(Me.AnswerDocument, TargetParagraphTextList, False)
 
-If Not workTargetParagraphList.Count = answerTargetParagraphList.Count Then
+If workTargetParagraphList Is Nothing OrElse Not workTargetParagraphList.Count = answerTargetParagraphList.Count Then
 Return False
 End If
 
@@ -68,6 +68,9 @@ Dim answerTargetParagraph = answerTargetParagraphList(i)
 
 Dim workLevel = GetLevel(Me.WorkDocument, workTargetParagraph)
 Dim answerLevel = GetLevel(Me.AnswerDocument, answerTargetParagraph)
+If workLevel Is Nothing Then
+	Return False
+End If
 
 ' Format and level text come from the resolved level definition, not the
 ' paragraph. Two paragraphs using different numbering instances still pass here if

@@ -29,6 +29,9 @@ Public Class Verifier5_2_1
 	Protected Overrides Function VerifyInner() As Boolean
 		Dim workParagraph As Paragraph = Me.WorkDocument.GetParagraph(TargetText, False, False, True)
 		Dim answerParagraph As Paragraph = Me.AnswerDocument.GetParagraph(TargetText, False, False, True)
+		If workParagraph Is Nothing Then
+			Return False
+		End If
 
 		If Not IsSameTextEffect(workParagraph, answerParagraph) Then
 			Return False
@@ -39,6 +42,9 @@ Public Class Verifier5_2_1
 	Protected Overrides Function VerifyInnerMistake() As Boolean
 		Dim workParagraph As Paragraph = Me.WorkDocument.GetParagraph(TargetMistakeText, True, False, True)
 		Dim answerParagraph As Paragraph = Me.AnswerDocument.GetParagraph(TargetMistakeText, True, False, True)
+		If workParagraph Is Nothing Then
+			Return False
+		End If
 
 		If Not IsSameTextEffect(workParagraph, answerParagraph) Then
 			Return False
@@ -168,7 +174,7 @@ Public Class Verifier5_2_1
 		End If
 
 		' 複合文字の判定
-		If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of FontTypeHintValues))(workRunProperties.RunFonts.Hint, answerRunProperties.RunFonts.Hint, Nothing) Then
+		If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of FontTypeHintValues))(workRunProperties.RunFonts?.Hint, answerRunProperties.RunFonts?.Hint, Nothing) Then
 			Return False
 		End If
 
@@ -257,7 +263,7 @@ Public Class Verifier5_2_1
 		Dim workPresetLineDash As Office2010.Word.PresetLineDashProperties = workTextOutline.Elements(Of Office2010.Word.PresetLineDashProperties)().FirstOrDefault()
 		Dim answerPresetLineDash As Office2010.Word.PresetLineDashProperties = answerTextOutline.Elements(Of Office2010.Word.PresetLineDashProperties)().FirstOrDefault()
 		If workPresetLineDash Is Nothing Xor answerPresetLineDash Is Nothing Then Return False
-		If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of Office2010.Word.PresetLineDashValues))(workPresetLineDash.Val, answerPresetLineDash.Val, Nothing) Then Return False
+		If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of Office2010.Word.PresetLineDashValues))(workPresetLineDash?.Val, answerPresetLineDash?.Val, Nothing) Then Return False
 
 		' ○角を丸くする
 		Dim workRound As Office2010.Word.RoundEmpty = workTextOutline.Elements(Of Office2010.Word.RoundEmpty)().FirstOrDefault()

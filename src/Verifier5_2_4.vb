@@ -45,6 +45,9 @@ Public Class Verifier5_2_4
                 pas1 = tcs1(c).Descendants(Of Paragraph)
                 pas2 = tcs2(c).Descendants(Of Paragraph)
 
+                If pas1.Count < pas2.Count Then
+                    Return False
+                End If
                 Dim paCount As Integer = pas2.Count - 1
                 For p = 0 To paCount
 
@@ -52,8 +55,8 @@ Public Class Verifier5_2_4
                         Continue For
                     End If
 
-                    Dim sbl1 = pas1(p).ParagraphProperties.SpacingBetweenLines
-                    Dim sbl2 = pas2(p).ParagraphProperties.SpacingBetweenLines
+                    Dim sbl1 = pas1(p).ParagraphProperties?.SpacingBetweenLines
+                    Dim sbl2 = pas2(p).ParagraphProperties?.SpacingBetweenLines
 
                     ' A paragraph with no spacing element on either side keeps its default
                     ' spacing and counts as a match.

@@ -13,6 +13,9 @@ Public Class Verifier5_2_5
         '二本目の表を取得
         Dim work2 As Table = AnswerDocument.GetTables.Where(Function(t) t.Descendants(Of Text).Where(Function(te) te.Text.Equals(TargetText)).Count > 0).FirstOrDefault()
 
+        If work1 Is Nothing Then
+            Return False
+        End If
 
         If Not IsSameTableHeader(work1, work2) Then
             Return False

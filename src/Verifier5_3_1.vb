@@ -41,6 +41,9 @@ Public Class Verifier5_3_1
             '「高山植物」がフィールド内でフォーカスされた状態のとき
             '選択解除していないので文字の書式なし
             parentParagraph1 = WorkDocument.GetParagraph(TargetParagraphText, True, False, True)
+            If parentParagraph1 Is Nothing Then
+                Return False
+            End If
             parentParagraphIndex1 = WorkDocument.Body.ChildElements.IndexOf(parentParagraph1)
 
             ' Nothing here means the paragraph has no begin mark or no end mark.

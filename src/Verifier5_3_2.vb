@@ -37,13 +37,13 @@ Public Class Verifier5_3_2
             Return False
         End If
 
-        ' The colour must be an explicit RGB value. A scheme colour leaves RgbColorModelHex empty
-        ' and fails.
+        ' The colour must be an explicit RGB value in a solid fill. A scheme colour leaves
+        ' RgbColorModelHex empty and fails, as does an outline with no solid fill.
         Dim workSolidFill As DocumentFormat.OpenXml.Drawing.SolidFill = workOutline.Elements(Of DocumentFormat.OpenXml.Drawing.SolidFill).FirstOrDefault
 
         Dim ansSolidFill As DocumentFormat.OpenXml.Drawing.SolidFill = ansOutline.Elements(Of DocumentFormat.OpenXml.Drawing.SolidFill).FirstOrDefault
         '色の判定
-        If workSolidFill.RgbColorModelHex Is Nothing Then
+        If workSolidFill?.RgbColorModelHex Is Nothing Then
             Return False
 
         End If

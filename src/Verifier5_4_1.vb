@@ -49,6 +49,9 @@ Public Class Verifier5_4_1
         For Each paragraphText As String In TargetTexts
             '対象の段落
             Dim wParagraph As Paragraph = WorkDocument.GetParagraph(paragraphText, True, True, True)
+            If wParagraph Is Nothing Then
+                Return False
+            End If
 
             Dim wBolds As IEnumerable(Of Bold) = wParagraph.Descendants(Of Bold)
             If wBolds.Count <> 0 Then

@@ -15,6 +15,9 @@ Public Class Verifier5_5_4
         ' --- 項目： 文字の網掛け ---
         Dim paras1 = Me.GetAroundParagraphByText(Me.WorkDocument, TargetText, True)
         Dim paras2 = Me.GetAroundParagraphByText(Me.AnswerDocument, TargetText, True)
+        If paras1 Is Nothing Then
+            Return False
+        End If
 
         ' A found list holds three entries: previous, target and next paragraph. The same
         ' index therefore refers to the same position in both documents.

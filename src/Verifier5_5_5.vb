@@ -18,7 +18,7 @@ Public Class Verifier5_5_5
     Protected Overrides Function VerifyInner() As Boolean
         ' 挿入された変更履歴を確認する.
         Dim insRun = Me.WorkDocument.GetParagraph(TargetText, True, False, True).Descendants(Of InsertedRun)().FirstOrDefault()
-        If insRun Is Nothing And Not insRun.Count() = 1 Then
+        If insRun Is Nothing OrElse Not insRun.Count() = 1 Then
             Return False
         End If
 
@@ -42,7 +42,7 @@ Public Class Verifier5_5_5
 
         ' 削除された変更履歴を確認する.
         Dim delRun = Me.WorkDocument.GetParagraph(TargetText, True, False, True).Descendants(Of DeletedRun)().FirstOrDefault()
-        If delRun Is Nothing And Not delRun.Count() = 1 Then
+        If delRun Is Nothing OrElse Not delRun.Count() = 1 Then
             Return False
         End If
 

@@ -34,7 +34,7 @@ Public Class Verifier5_6_2
             ' 当該段落中のすべてのRunを取得.
             Dim runs = targetPara.Elements(Of Run)()
             For Each targetRun As Run In runs
-                If targetRun.RunProperties.RunFonts Is Nothing Then
+                If targetRun.RunProperties?.RunFonts Is Nothing Then
                     Return False    '検証対象RunにFontの設定があること.
                 End If
 

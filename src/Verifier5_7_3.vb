@@ -108,8 +108,8 @@ Public Class Verifier5_7_3
             Dim runProp1 = answerHeaderSdtRun(1).SdtProperties.Elements(Of RunProperties).FirstOrDefault()
 
             'テキストの色「黒テキスト」の比較
-            If Not IsSameVal_OpenXmlSimpleType(runProp0.Color.ThemeColor, runProp1.Color.ThemeColor, Nothing) Then Return False
-            If Not IsSameVal_OpenXmlSimpleType(runProp0.Color.Val, runProp1.Color.Val, Nothing) Then Return False
+            If Not IsSameVal_OpenXmlSimpleType(runProp0?.Color?.ThemeColor, runProp1?.Color?.ThemeColor, Nothing) Then Return False
+            If Not IsSameVal_OpenXmlSimpleType(runProp0?.Color?.Val, runProp1?.Color?.Val, Nothing) Then Return False
 
             'エイリアスの比較
             Dim sdtAlias0 = runProp0.Elements(Of SdtAlias)().FirstOrDefault()
@@ -255,8 +255,8 @@ Public Class Verifier5_7_3
         Dim answerRunProp = answerProp.Elements(Of RunProperties).FirstOrDefault()
 
         'テキストの色「黒、テキスト」の比較
-        If Not IsSameVal_OpenXmlSimpleType(workRunProp.Color.ThemeColor, answerRunProp.Color.ThemeColor, Nothing) Then Return False
-        If Not IsSameVal_OpenXmlSimpleType(workRunProp.Color.Val, answerRunProp.Color.Val, Nothing) Then Return False
+        If Not IsSameVal_OpenXmlSimpleType(workRunProp?.Color?.ThemeColor, answerRunProp?.Color?.ThemeColor, Nothing) Then Return False
+        If Not IsSameVal_OpenXmlSimpleType(workRunProp?.Color?.Val, answerRunProp?.Color?.Val, Nothing) Then Return False
 
         'エイリアス
         Dim wsdtAlias = workProp.Elements(Of SdtAlias)().FirstOrDefault()

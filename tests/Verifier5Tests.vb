@@ -76,7 +76,9 @@ Public Class Verifier5Tests
         Dim numPr As String = "<w:numPr><w:ilvl w:val=""0""/><w:numId w:val=""1""/></w:numPr>"
         Dim answer As String = MakeDocument(String.Concat(items.Select(Function(t) Para(numPr, R(t)))), numbering)
         Assert.True(Grade(New Verifier5_1_6(), answer, answer))
-        Assert.False(Grade(New Verifier5_1_6(), MakeDocument(String.Concat(items.Select(Function(t, i) Para(If(i < 2, numPr, ""), R(t)))), numbering), answer))
+        Assert.False(GradeWithoutThrowing(New Verifier5_1_6(), MakeDocument(String.Concat(items.Select(Function(t, i) Para(If(i < 2, numPr, ""), R(t)))), numbering), answer))
+        ' An item's text missing
+        Assert.False(GradeWithoutThrowing(New Verifier5_1_6(), MakeDocument(String.Concat(items.Skip(1).Select(Function(t) Para(numPr, R(t)))), numbering), answer))
     End Sub
 
     <Fact>
@@ -84,6 +86,13 @@ Public Class Verifier5Tests
         Dim answer As String = MakeDocument(P("世界遺産について", "<w:rFonts w:hint=""eastAsia""/>") & P("世界遺産とは"))
         Assert.True(Grade(New Verifier5_2_1(), answer, answer, TestMode.Quality))
         Assert.False(Grade(New Verifier5_2_1(), MakeDocument(P("世界遺産について", "<w:rFonts w:hint=""eastAsia""/><w:b/>") & P("世界遺産とは")), answer))
+        ' The heading's text changed; the text below it changed; the heading's run without fonts
+        Assert.False(GradeWithoutThrowing(New Verifier5_2_1(), MakeDocument(P("世界遺産") & P("世界遺産とは")), answer))
+        Assert.False(GradeWithoutThrowing(New Verifier5_2_1(), MakeDocument(P("世界遺産について", "<w:rFonts w:hint=""eastAsia""/>") & P("世界遺産")), answer))
+        Assert.False(GradeWithoutThrowing(New Verifier5_2_1(), MakeDocument(P("世界遺産について", "<w:b/>") & P("世界遺産とは")), answer))
+        ' An outline with no dash on either side
+        Dim outlined As String = MakeDocument(P("世界遺産について", "<w:rFonts w:hint=""eastAsia""/><w14:textOutline w14:w=""9525""><w14:noFill/></w14:textOutline>") & P("世界遺産とは"))
+        Assert.True(Grade(New Verifier5_2_1(), outlined, outlined))
     End Sub
 
     <Fact>
@@ -105,6 +114,9 @@ Public Class Verifier5Tests
         Dim answer As String = MakeDocument(Tbl("知床||<w:spacing w:line=""360"" w:lineRule=""auto""/>"))
         Assert.True(Grade(New Verifier5_2_4(), answer, answer))
         Assert.False(Grade(New Verifier5_2_4(), MakeDocument(Tbl("知床")), answer))
+        ' A cell paragraph without properties; a cell with fewer paragraphs
+        Assert.False(GradeWithoutThrowing(New Verifier5_2_4(), MakeDocument(Tbl("知床").Replace("<w:pPr></w:pPr>", "")), answer))
+        Assert.False(GradeWithoutThrowing(New Verifier5_2_4(), answer, MakeDocument(Tbl("知床||<w:spacing w:line=""360"" w:lineRule=""auto""/>").Replace("</w:tc>", P("屋久島") & "</w:tc>"))))
     End Sub
 
     <Fact>
@@ -112,6 +124,8 @@ Public Class Verifier5Tests
         Dim answer As String = MakeDocument(Tbl("日本の文化遺産").Replace("<w:tr>", "<w:tr><w:trPr><w:tblHeader/></w:trPr>"))
         Assert.True(Grade(New Verifier5_2_5(), answer, answer))
         Assert.False(Grade(New Verifier5_2_5(), MakeDocument(Tbl("日本の文化遺産")), answer))
+        ' No table holding the text
+        Assert.False(GradeWithoutThrowing(New Verifier5_2_5(), MakeDocument(P("日本の文化遺産")), answer))
     End Sub
 
     <Fact>
@@ -120,6 +134,8 @@ Public Class Verifier5Tests
         Dim answer As String = MakeDocument(Para("", R(text), "<w:hyperlink w:anchor=""_参考：高山植物"">" & R("高山植物") & "</w:hyperlink>"))
         Assert.True(Grade(New Verifier5_3_1(), answer, answer))
         Assert.False(Grade(New Verifier5_3_1(), MakeDocument(Para("", R(text), R("高山植物"))), answer))
+        ' No link, and the paragraph's text changed
+        Assert.False(GradeWithoutThrowing(New Verifier5_3_1(), MakeDocument(P("高山植物")), answer))
     End Sub
 
     <Fact>
@@ -129,6 +145,8 @@ Public Class Verifier5Tests
         Dim answer As String = MakeDocument(shape)
         Assert.True(Grade(New Verifier5_3_2(), answer, answer))
         Assert.False(Grade(New Verifier5_3_2(), MakeDocument(shape.Replace("a:srgbClr", "a:schemeClr").Replace("000000", "accent1")), answer))
+        ' An outline without fill
+        Assert.False(GradeWithoutThrowing(New Verifier5_3_2(), MakeDocument(shape.Replace("<a:solidFill><a:srgbClr val=""000000""/></a:solidFill>", "<a:noFill/>")), answer))
     End Sub
 
     <Fact>
@@ -157,6 +175,8 @@ Public Class Verifier5Tests
         Dim answer As String = MakeDocument(body)
         Assert.True(Grade(New Verifier5_4_1(), answer, answer, TestMode.Quality))
         Assert.False(Grade(New Verifier5_4_1(), MakeDocument(body.Replace("</w:rPr><w:t>この", "<w:b/></w:rPr><w:t>この")), answer))
+        ' The first target paragraph's text changed
+        Assert.False(GradeWithoutThrowing(New Verifier5_4_1(), MakeDocument(body.Replace("このたびは、ビジネス", "このたびは")), answer))
     End Sub
 
     <Fact>
@@ -183,6 +203,8 @@ Public Class Verifier5Tests
         Dim answer As String = MakeDocument(body)
         Assert.True(Grade(New Verifier5_5_4(), answer, answer))
         Assert.False(Grade(New Verifier5_5_4(), MakeDocument(P("前") & P("標準体重×カロリー値＝一日に必要なカロリー") & P("後")), answer))
+        ' The sentence changed
+        Assert.False(GradeWithoutThrowing(New Verifier5_5_4(), MakeDocument(P("前") & P("標準体重×カロリー値") & P("後")), answer))
     End Sub
 
     <Fact>
@@ -191,6 +213,11 @@ Public Class Verifier5Tests
         Dim answer As String = MakeDocument(body, Part(Of DocumentSettingsPart)("<w:settings/>"))
         Assert.True(Grade(New Verifier5_5_5(), answer, answer))
         Assert.False(Grade(New Verifier5_5_5(), MakeDocument(body, Part(Of DocumentSettingsPart)("<w:settings><w:trackRevisions/></w:settings>")), answer))
+        ' No tracked insertion; no tracked deletion; an insertion of two runs
+        Dim change = Function(find As String, replacement As String) MakeDocument(body.Replace(find, replacement), Part(Of DocumentSettingsPart)("<w:settings/>"))
+        Assert.False(GradeWithoutThrowing(New Verifier5_5_5(), change("<w:ins w:id=""1"" w:author=""a"">" & R("食事") & "</w:ins>", R("食事")), answer))
+        Assert.False(GradeWithoutThrowing(New Verifier5_5_5(), change("<w:del w:id=""2"" w:author=""a""><w:r><w:delText>献立</w:delText></w:r></w:del>", ""), answer))
+        Assert.False(GradeWithoutThrowing(New Verifier5_5_5(), change(R("食事"), R("食") & R("事")), answer))
     End Sub
 
     <Fact>
@@ -207,6 +234,8 @@ Public Class Verifier5Tests
         Dim answer As String = MakeDocument(Para("<w:rPr>" & font & "</w:rPr>", R("PTA活動のご案内", font)))
         Assert.True(Grade(New Verifier5_6_2(), answer, answer))
         Assert.False(Grade(New Verifier5_6_2(), MakeDocument(Para("<w:rPr/>", R("PTA活動のご案内"))), answer))
+        ' A run without run properties
+        Assert.False(GradeWithoutThrowing(New Verifier5_6_2(), MakeDocument(PP("<w:rPr>" & font & "</w:rPr>", "PTA活動のご案内")), answer))
     End Sub
 
     <Fact>
@@ -227,19 +256,25 @@ Public Class Verifier5Tests
 
     <Fact>
     Public Sub Verifier5_7_3()
+        Dim black As String = "<w:rPr><w:color w:val=""000000""/></w:rPr>"
+        Dim sdt As Func(Of String, String, String) = Function(name, rPr) "<w:sdt><w:sdtPr>" & rPr & "<w:alias w:val=""" & name & """/></w:sdtPr><w:sdtContent>" & R("2020年4月1日") & "</w:sdtContent></w:sdt>"
         Dim parts As Func(Of String, Action(Of MainDocumentPart)) =
-            Function(name)
+            Function(dates)
                 Return Sub(m)
-                           WritePart(m.AddNewPart(Of HeaderPart)(), "<w:hdr>" & Para("<w:jc w:val=""right""/>", R("作成日"), "<w:sdt><w:sdtPr><w:rPr><w:color w:val=""000000""/></w:rPr>" &
-                               "<w:alias w:val=""" & name & """/></w:sdtPr><w:sdtContent>" & R("2020年4月1日") & "</w:sdtContent></w:sdt>") & "</w:hdr>")
+                           WritePart(m.AddNewPart(Of HeaderPart)(), "<w:hdr>" & Para("<w:jc w:val=""right""/>", R("作成日"), dates) & "</w:hdr>")
                            WritePart(m.AddNewPart(Of FooterPart)(), "<w:ftr>" & P("簿記") & "</w:ftr>")
                        End Sub
             End Function
-        Dim answer As String = MakeDocument(P("本文"), parts("日付"))
+        Dim answer As String = MakeDocument(P("本文"), parts(sdt("日付", black)))
         Assert.True(Grade(New Verifier5_7_3(), answer, answer, TestMode.Quality))
         Assert.False(Grade(New Verifier5_7_3(), MakeDocument(P("本文"), Part(Of FooterPart)("<w:ftr>" & P("簿記") & "</w:ftr>")), answer))
         ' The date control under another alias
-        Assert.False(Grade(New Verifier5_7_3(), MakeDocument(P("本文"), parts("発行日")), answer))
+        Assert.False(Grade(New Verifier5_7_3(), MakeDocument(P("本文"), parts(sdt("発行日", black))), answer))
+        ' The date control without run properties
+        Assert.False(GradeWithoutThrowing(New Verifier5_7_3(), MakeDocument(P("本文"), parts(sdt("日付", ""))), answer))
+        ' Against two controls, the second turned into a run without properties
+        Assert.False(GradeWithoutThrowing(New Verifier5_7_3(), MakeDocument(P("本文"), parts(sdt("日付", black) & "<w:r><w:t>2020年4月1日</w:t></w:r>")),
+                                          MakeDocument(P("本文"), parts(sdt("日付", black) & sdt("日付", black)))))
     End Sub
 
 End Class
