@@ -22,7 +22,7 @@ Public Class Verifier1_5_2
     Private Function IsSameTextEffect(ByVal workParagraph As Paragraph, ByVal answerParagraph As Paragraph) As Boolean
         ' The whole phrase must sit in the run's first Text element, so a phrase split across runs
         ' finds no run.
-        Dim workRun As Run = workParagraph.Elements(Of Run)().FirstOrDefault(Function(t) t.Elements(Of Text)().FirstOrDefault()?.InnerText = TargetText)
+        Dim workRun As Run = workParagraph?.Elements(Of Run)().FirstOrDefault(Function(t) t.Elements(Of Text)().FirstOrDefault()?.InnerText = TargetText)
         Dim answerRun As Run = answerParagraph.Elements(Of Run)().FirstOrDefault(Function(t) t.Elements(Of Text)().FirstOrDefault()?.InnerText = TargetText)
         If workRun Is Nothing Then
             Return False

@@ -31,7 +31,7 @@ Public Class Verifier1_6_1
 
             Dim workParagraph = WorkDocument.GetParagraph(targetText, False, False, True)
             Dim answerParagraph = AnswerDocument.GetParagraph(targetText, False, False, True)
-            If Not IsSameTextEffect(workParagraph, answerParagraph, targetText) Then
+            If workParagraph Is Nothing OrElse Not IsSameTextEffect(workParagraph, answerParagraph, targetText) Then
                 Return False
             End If
 
@@ -40,7 +40,7 @@ Public Class Verifier1_6_1
         ' The first flag is True here but False in the heading lookups above.
         Dim workParagraph1 = WorkDocument.GetParagraph(TargetTextMistake, True, False, True)
         Dim answerParagraph1 = AnswerDocument.GetParagraph(TargetTextMistake, True, False, True)
-        If Not IsSameTextEffectMistake(workParagraph1, answerParagraph1, TargetTextMistake) Then
+        If workParagraph1 Is Nothing OrElse Not IsSameTextEffectMistake(workParagraph1, answerParagraph1, TargetTextMistake) Then
             Return False
         End If
 

@@ -34,7 +34,7 @@ Public Class Verifier3_5_6
 
         ' The counts are compared first so that the loop can index the work list by the answer
         ' index without going out of range.
-        If WorkParagraphs.Count <> AnswerParagraphs.Count Then
+        If WorkParagraphs Is Nothing OrElse WorkParagraphs.Count <> AnswerParagraphs.Count Then
             ' 数が異なっていたらOUT
             Return False
         End If

@@ -22,6 +22,7 @@ Public Class Verifier4_7_2
 
         Dim workParagraphs As IEnumerable(Of Paragraph) = GetTargetParagraphList(WorkDocument, TargetBeforeText, TargetAfeterText)
         Dim ansParagraphs As IEnumerable(Of Paragraph) = GetTargetParagraphList(AnswerDocument, TargetBeforeText, TargetAfeterText)
+        If workParagraphs Is Nothing Then Return False
 
         ' Work and answer paragraphs are paired by position within their ranges. The work
         ' range sets the number of iterations.

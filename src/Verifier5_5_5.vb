@@ -17,7 +17,7 @@ Public Class Verifier5_5_5
     ''' </summary>
     Protected Overrides Function VerifyInner() As Boolean
         ' 挿入された変更履歴を確認する.
-        Dim insRun = Me.WorkDocument.GetParagraph(TargetText, True, False, True).Descendants(Of InsertedRun)().FirstOrDefault()
+        Dim insRun = Me.WorkDocument.GetParagraph(TargetText, True, False, True)?.Descendants(Of InsertedRun)().FirstOrDefault()
         If insRun Is Nothing OrElse Not insRun.Count() = 1 Then
             Return False
         End If

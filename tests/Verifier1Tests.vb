@@ -206,6 +206,8 @@ Public Class Verifier1Tests
         Assert.True(Grade(New Verifier1_5_2(), tabbed, tabbed))
         ' The phrase split across two runs
         Assert.False(GradeWithoutThrowing(New Verifier1_5_2(), MakeDocument("<w:p><w:r><w:t>わざわざ</w:t></w:r>" & P("スポーツジムに行かなくても、").Substring(5)), answer))
+        ' The phrase reworded
+        Assert.False(GradeWithoutThrowing(New Verifier1_5_2(), MakeDocument(P("スポーツジムに行かなくても、")), answer))
     End Sub
 
     <Fact>
@@ -255,6 +257,10 @@ Public Class Verifier1Tests
         ' The headings left aligned; a heading split in two runs
         Assert.False(GradeWithoutThrowing(New Verifier1_6_1(), make("<w:jc w:val=""center""/>", ""), answer))
         Assert.False(GradeWithoutThrowing(New Verifier1_6_1(), make("史</w:t>", "</w:t></w:r><w:r><w:t>史</w:t>"), answer))
+        ' A heading reworded; the body text reworded
+        For Each reworded In {make("ザックリ", "ざっくり"), make("祖先は", "先祖は")}
+            Assert.False(GradeWithoutThrowing(New Verifier1_6_1(), reworded, answer))
+        Next
     End Sub
 
     <Fact>

@@ -258,6 +258,8 @@ Public Class Verifier3Tests
         ' 行間なし（段落後の間隔だけ）
         Dim after As String = MakeDocument(PP("<w:spacing w:after=""120""/><w:ind w:left=""420""/>", "秋の中央渓谷は") & PP(format, "皆さまのお申し込みをお待ちしています。"))
         Assert.False(GradeWithoutThrowing(New Verifier3_5_6(), after, answer))
+        ' 範囲の最初の文を書き換えた
+        Assert.False(GradeWithoutThrowing(New Verifier3_5_6(), MakeDocument(PP(format, "秋の渓谷は") & PP(format, "皆さまのお申し込みをお待ちしています。")), answer))
     End Sub
 
     <Fact>

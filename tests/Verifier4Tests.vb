@@ -343,6 +343,8 @@ Public Class Verifier4Tests
         Assert.False(Grade(New Verifier4_7_2(), work(line, "<w:ind w:leftChars=""200"" w:left=""420""/>"), answer))
         ' The paragraphs around the quote without paragraph properties
         Assert.True(Grade(New Verifier4_7_2(), MakeDocument(P("前") & PP(line & "<w:ind w:left=""420""/>", "「九月二十日のころ、…月見るけしきなり。」") & P("後")), answer))
+        ' The quote's opening reworded
+        Assert.False(GradeWithoutThrowing(New Verifier4_7_2(), MakeDocument(P("前") & PP(line, "「九月のころ、…月見るけしきなり。」") & P("後")), answer))
     End Sub
 
     <Fact>

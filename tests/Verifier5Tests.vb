@@ -218,6 +218,8 @@ Public Class Verifier5Tests
         Assert.False(GradeWithoutThrowing(New Verifier5_5_5(), change("<w:ins w:id=""1"" w:author=""a"">" & R("食事") & "</w:ins>", R("食事")), answer))
         Assert.False(GradeWithoutThrowing(New Verifier5_5_5(), change("<w:del w:id=""2"" w:author=""a""><w:r><w:delText>献立</w:delText></w:r></w:del>", ""), answer))
         Assert.False(GradeWithoutThrowing(New Verifier5_5_5(), change(R("食事"), R("食") & R("事")), answer))
+        ' The target phrase reworded
+        Assert.False(GradeWithoutThrowing(New Verifier5_5_5(), change("バランスのよい", "よい"), answer))
     End Sub
 
     <Fact>
