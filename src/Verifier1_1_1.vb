@@ -70,8 +70,8 @@ Public Class Verifier1_1_1
                 ' InnerText joins the text of all runs, so formatting splits inside a
                 ' paragraph do not matter. The comparison is ordinal and case-sensitive, so
                 ' spacing and full-width or half-width characters must match exactly.
-                Dim workInnerText As String = CType(workParagraphs(j), OpenXmlCompositeElement).InnerText
-                Dim answerInnerText As String = CType(answerParagraphs(j), OpenXmlCompositeElement).InnerText
+                Dim workInnerText As String = workParagraphs(j).InnerText
+                Dim answerInnerText As String = answerParagraphs(j).InnerText
                 If Not workInnerText.Equals(answerInnerText) Then
                     Return False
                 End If
@@ -114,11 +114,11 @@ Public Class Verifier1_1_1
 
         ' Only the node0 and node1 labels are compared. Other style labels may differ from the
         ' answer without failing.
-        If Not IsSameSchemaClrNames(workColorPart, answerColorPart, "node0") Then
+        If Not IsSameSchemeColors(workColorPart, answerColorPart, "node0") Then
             Return False
         End If
 
-        If Not IsSameSchemaClrNames(workColorPart, answerColorPart, "node1") Then
+        If Not IsSameSchemeColors(workColorPart, answerColorPart, "node1") Then
             Return False
         End If
 
@@ -129,7 +129,7 @@ Public Class Verifier1_1_1
     ''' Both colours parts are expected to contain a style label with this name. Missing fill
     ''' lists fail.
     ''' </summary>
-    Private Function IsSameSchemaClrNames(ByVal workPart As DiagramColorsPart, ByVal answerPart As DiagramColorsPart, ByVal name As String) As Boolean
+    Private Function IsSameSchemeColors(ByVal workPart As DiagramColorsPart, ByVal answerPart As DiagramColorsPart, ByVal name As String) As Boolean
         Dim workStyleLabel As ColorTransformStyleLabel = workPart.RootElement.Descendants(Of ColorTransformStyleLabel).Where(Function(sl) name.Equals(sl.Name)).FirstOrDefault()
         Dim answerStyleLabel As ColorTransformStyleLabel = answerPart.RootElement.Descendants(Of ColorTransformStyleLabel).Where(Function(sl) name.Equals(sl.Name)).FirstOrDefault()
         Dim workFillColorList As FillColorList = workStyleLabel.Elements(Of FillColorList)().FirstOrDefault()
