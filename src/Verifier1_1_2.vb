@@ -24,7 +24,7 @@ Public Class Verifier1_1_2
     ''' This is a forbidden setting: a shape style containing it fails, so the watermark must
     ''' not be at this rotation.
     ''' </summary>
-    Private ShapeStyleRotaion As String = "rotation:315"
+    Private ShapeStyleRotation As String = "rotation:315"
 
     ''' <summary>
     ''' The doubled quotes give a literal quote in the style text, so the style must contain
@@ -93,7 +93,7 @@ Public Class Verifier1_1_2
             If shapeStyle.Contains(ShapeStylePositionVRel) = False Then
                 Return False
             End If
-            If shapeStyle.Contains(ShapeStyleRotaion) = True Then
+            If shapeStyle.Contains(ShapeStyleRotation) = True Then
                 Return False
             End If
 
@@ -146,18 +146,18 @@ Public Class Verifier1_1_2
         Dim workSdtBlockRun As Run = GetHeaderRunFromSdtBlock(headerParts)
         Dim workSdtRun As Run = GetHeaderRunFromSdtRun(headerParts)
 
-        Dim tagetRun As Run = Nothing
+        Dim targetRun As Run = Nothing
 
         ' When both kinds of content control hold a run, the block-level one is used.
         If workSdtBlockRun IsNot Nothing Then
-            tagetRun = workSdtBlockRun
+            targetRun = workSdtBlockRun
         ElseIf workSdtRun IsNot Nothing Then
-            tagetRun = workSdtRun
+            targetRun = workSdtRun
         Else
             Return False
         End If
 
-        Dim pict As Picture = tagetRun.Elements(Of Picture)().FirstOrDefault()
+        Dim pict As Picture = targetRun.Elements(Of Picture)().FirstOrDefault()
 
         If pict Is Nothing Then
             Return False
@@ -180,7 +180,7 @@ Public Class Verifier1_1_2
         If shapeStyle.Contains(ShapeStylePositionVRel) = False Then
             Return False
         End If
-        If shapeStyle.Contains(ShapeStyleRotaion) = True Then
+        If shapeStyle.Contains(ShapeStyleRotation) = True Then
             Return False
         End If
 
