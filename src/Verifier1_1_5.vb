@@ -189,16 +189,16 @@ Public Class Verifier1_1_5
         If Not IsSameTableGrid(_workTableGrid, _answerTableGrid) Then Return False
 
         '表の行数を比較
-        Dim _workTableRow = workTable.Elements(Of TableRow)()
-        Dim _answerTableRow = answerTable.Elements(Of TableRow)()
-        If (_workTableRow Is Nothing) Xor (_answerTableRow Is Nothing) Then Return False
+        Dim _workTableRows = workTable.Elements(Of TableRow)()
+        Dim _answerTableRows = answerTable.Elements(Of TableRow)()
+        If (_workTableRows Is Nothing) Xor (_answerTableRows Is Nothing) Then Return False
         '両方にTableRowが存在する場合
-        If _workTableRow IsNot Nothing AndAlso _answerTableRow IsNot Nothing Then
+        If _workTableRows IsNot Nothing AndAlso _answerTableRows IsNot Nothing Then
 
             '各表の行情報を比較する
-            For i As Integer = 0 To _answerTableRow.Count - 1
-                Dim _workRow As TableRow = _workTableRow.ElementAtOrDefault(i)
-                Dim _answerRow As TableRow = _answerTableRow.ElementAtOrDefault(i)
+            For i As Integer = 0 To _answerTableRows.Count - 1
+                Dim _workRow As TableRow = _workTableRows.ElementAtOrDefault(i)
+                Dim _answerRow As TableRow = _answerTableRows.ElementAtOrDefault(i)
 
                 ' 解答対象の表の行が足りない場合
                 If _workRow Is Nothing Then Return False
@@ -278,58 +278,58 @@ Public Class Verifier1_1_5
     ''' <summary>
     ''' TableCellMargin要素の比較
     ''' </summary>
-    ''' <param name="workTbleCellMar">解答対象TableCellMarginElement</param>
-    ''' <param name="answerTbleCellMar">解答TableCellMarginElement</param>
+    ''' <param name="workCellMargin">解答対象TableCellMarginElement</param>
+    ''' <param name="answerCellMargin">解答TableCellMarginElement</param>
     ''' <returns>比較結果</returns>
-    Private Function IsSameTblCellMar(workTbleCellMar As TableCellMarginDefault, answerTbleCellMar As TableCellMarginDefault) As Boolean
+    Private Function IsSameTblCellMar(workCellMargin As TableCellMarginDefault, answerCellMargin As TableCellMarginDefault) As Boolean
 
         ' Same Not/Xor precedence as in the table properties: both margins present or both absent
         ' passes, and a margin on one side only fails. The left, bottom and right margins below
         ' work the same way.
-        If Not (workTbleCellMar.TopMargin Is Nothing) Xor (answerTbleCellMar.TopMargin Is Nothing) Then
-            If workTbleCellMar.TopMargin IsNot Nothing AndAlso answerTbleCellMar.TopMargin IsNot Nothing Then
+        If Not (workCellMargin.TopMargin Is Nothing) Xor (answerCellMargin.TopMargin Is Nothing) Then
+            If workCellMargin.TopMargin IsNot Nothing AndAlso answerCellMargin.TopMargin IsNot Nothing Then
                 '上の幅が等しいこと
-                If Not IsSameVal_OpenXmlSimpleType(workTbleCellMar.TopMargin.Width, answerTbleCellMar.TopMargin.Width, Nothing) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(workCellMargin.TopMargin.Width, answerCellMargin.TopMargin.Width, Nothing) Then Return False
 
                 '上の幅指示子が等しいこと
-                If Not IsSameVal_OpenXmlSimpleType(workTbleCellMar.TopMargin.Type, answerTbleCellMar.TopMargin.Type, Nothing) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(workCellMargin.TopMargin.Type, answerCellMargin.TopMargin.Type, Nothing) Then Return False
             End If
         Else
             Return False
         End If
 
-        If Not (workTbleCellMar.TableCellLeftMargin Is Nothing) Xor (answerTbleCellMar.TableCellLeftMargin Is Nothing) Then
-            If workTbleCellMar.TableCellLeftMargin IsNot Nothing AndAlso answerTbleCellMar.TableCellLeftMargin IsNot Nothing Then
+        If Not (workCellMargin.TableCellLeftMargin Is Nothing) Xor (answerCellMargin.TableCellLeftMargin Is Nothing) Then
+            If workCellMargin.TableCellLeftMargin IsNot Nothing AndAlso answerCellMargin.TableCellLeftMargin IsNot Nothing Then
                 '左の幅が等しいこと
-                If Not IsSameVal_OpenXmlSimpleType(workTbleCellMar.TableCellLeftMargin.Width, answerTbleCellMar.TableCellLeftMargin.Width, Nothing) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(workCellMargin.TableCellLeftMargin.Width, answerCellMargin.TableCellLeftMargin.Width, Nothing) Then Return False
 
                 '左の幅指示子が等しいこと
-                If Not IsSameVal_OpenXmlSimpleType(workTbleCellMar.TableCellLeftMargin.Type, answerTbleCellMar.TableCellLeftMargin.Type, Nothing) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(workCellMargin.TableCellLeftMargin.Type, answerCellMargin.TableCellLeftMargin.Type, Nothing) Then Return False
             End If
         Else
             Return False
         End If
 
-        If Not (workTbleCellMar.BottomMargin Is Nothing) Xor (answerTbleCellMar.BottomMargin Is Nothing) Then
-            If workTbleCellMar.BottomMargin IsNot Nothing AndAlso answerTbleCellMar.BottomMargin IsNot Nothing Then
+        If Not (workCellMargin.BottomMargin Is Nothing) Xor (answerCellMargin.BottomMargin Is Nothing) Then
+            If workCellMargin.BottomMargin IsNot Nothing AndAlso answerCellMargin.BottomMargin IsNot Nothing Then
                 '下の幅が等しいこと
-                If Not IsSameVal_OpenXmlSimpleType(workTbleCellMar.BottomMargin.Width, answerTbleCellMar.BottomMargin.Width, Nothing) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(workCellMargin.BottomMargin.Width, answerCellMargin.BottomMargin.Width, Nothing) Then Return False
 
                 '下の幅指示子が等しいこと
-                If Not IsSameVal_OpenXmlSimpleType(workTbleCellMar.BottomMargin.Type, answerTbleCellMar.BottomMargin.Type, Nothing) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(workCellMargin.BottomMargin.Type, answerCellMargin.BottomMargin.Type, Nothing) Then Return False
 
             End If
         Else
             Return False
         End If
 
-        If Not (workTbleCellMar.TableCellRightMargin Is Nothing) Xor (answerTbleCellMar.TableCellRightMargin Is Nothing) Then
-            If workTbleCellMar.TableCellRightMargin IsNot Nothing AndAlso answerTbleCellMar.TableCellRightMargin IsNot Nothing Then
+        If Not (workCellMargin.TableCellRightMargin Is Nothing) Xor (answerCellMargin.TableCellRightMargin Is Nothing) Then
+            If workCellMargin.TableCellRightMargin IsNot Nothing AndAlso answerCellMargin.TableCellRightMargin IsNot Nothing Then
                 '右の幅が等しいこと
-                If Not IsSameVal_OpenXmlSimpleType(workTbleCellMar.TableCellRightMargin.Width, answerTbleCellMar.TableCellRightMargin.Width, Nothing) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(workCellMargin.TableCellRightMargin.Width, answerCellMargin.TableCellRightMargin.Width, Nothing) Then Return False
 
                 '右の幅指示子が等しいこと
-                If Not IsSameVal_OpenXmlSimpleType(workTbleCellMar.TableCellRightMargin.Type, answerTbleCellMar.TableCellRightMargin.Type, Nothing) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(workCellMargin.TableCellRightMargin.Type, answerCellMargin.TableCellRightMargin.Type, Nothing) Then Return False
             End If
         Else
             Return False
@@ -347,11 +347,11 @@ Public Class Verifier1_1_5
     ''' <returns></returns>
     Private Function IsSameTableGrid(workTableGrid As TableGrid, answerTableGrid As TableGrid) As Boolean
 
-        Dim _workGridColumnCount As IEnumerable(Of GridColumn) = workTableGrid.Elements(Of GridColumn)
-        Dim _answerGridColumnCount As IEnumerable(Of GridColumn) = answerTableGrid.Elements(Of GridColumn)
+        Dim _workGridColumns As IEnumerable(Of GridColumn) = workTableGrid.Elements(Of GridColumn)
+        Dim _answerGridColumns As IEnumerable(Of GridColumn) = answerTableGrid.Elements(Of GridColumn)
 
         '表の列数を比較
-        If _workGridColumnCount.Count <> _answerGridColumnCount.Count Then
+        If _workGridColumns.Count <> _answerGridColumns.Count Then
             Return False
         End If
 
@@ -383,17 +383,17 @@ Public Class Verifier1_1_5
             End If
         End If
 
-        Dim _workSdtBlocks As IEnumerable(Of TableCell) = workTableRow.Elements(Of TableCell)()
-        Dim _answerSdtBlocks As IEnumerable(Of TableCell) = answerTableRow.Elements(Of TableCell)()
-        If _workSdtBlocks Is Nothing Xor _answerSdtBlocks Is Nothing Then Return False
-        If _workSdtBlocks IsNot Nothing AndAlso _answerSdtBlocks IsNot Nothing Then
+        Dim _workCells As IEnumerable(Of TableCell) = workTableRow.Elements(Of TableCell)()
+        Dim _answerCells As IEnumerable(Of TableCell) = answerTableRow.Elements(Of TableCell)()
+        If _workCells Is Nothing Xor _answerCells Is Nothing Then Return False
+        If _workCells IsNot Nothing AndAlso _answerCells IsNot Nothing Then
             ' Cells are paired by index up to the answer row's cell count. Only the first SdtBlock
             ' directly inside each cell is looked at.
-            For i As Integer = 0 To _answerSdtBlocks.Count - 1
+            For i As Integer = 0 To _answerCells.Count - 1
                 ' 解答対象の行のセルが足りない場合
-                If _workSdtBlocks.ElementAtOrDefault(i) Is Nothing Then Return False
-                Dim _workSdtBlock As SdtBlock = _workSdtBlocks.ElementAtOrDefault(i).Elements(Of SdtBlock)().FirstOrDefault()
-                Dim _answerSdtBlock As SdtBlock = _answerSdtBlocks.ElementAtOrDefault(i).Elements(Of SdtBlock)().FirstOrDefault()
+                If _workCells.ElementAtOrDefault(i) Is Nothing Then Return False
+                Dim _workSdtBlock As SdtBlock = _workCells.ElementAtOrDefault(i).Elements(Of SdtBlock)().FirstOrDefault()
+                Dim _answerSdtBlock As SdtBlock = _answerCells.ElementAtOrDefault(i).Elements(Of SdtBlock)().FirstOrDefault()
                 ' And evaluates both sides. A pair is compared only when both cells hold a content
                 ' control, so a control present in only one of the two cells is not checked.
                 If _workSdtBlock IsNot Nothing And _answerSdtBlock IsNot Nothing Then
@@ -514,26 +514,26 @@ Public Class Verifier1_1_5
     ''' <returns>SdtBlock</returns>
     Private Function GetHeaderSdtBlock(headerParts As IEnumerable(Of HeaderPart)) As SdtBlock
 
-        Dim _headerContentsParts As IEnumerable(Of SdtBlock)
+        Dim _headerSdtBlocks As IEnumerable(Of SdtBlock)
 
         '各headerPart内にSdtBlock要素が存在するかどうか調べる
         For Each _headerPart As HeaderPart In headerParts
 
             Dim _header As Header = _headerPart.Header
             ' Direct children of the header only; a control nested deeper is not found here.
-            _headerContentsParts = _header.Elements(Of SdtBlock)()
+            _headerSdtBlocks = _header.Elements(Of SdtBlock)()
 
-            If _headerContentsParts.Count > 0 Then
+            If _headerSdtBlocks.Count > 0 Then
 
-                For Each _headerBody As SdtBlock In _headerContentsParts
-                    If _headerBody IsNot Nothing Then
-                        Dim _sdtContentBlock As SdtContentBlock = _headerBody.Elements(Of SdtContentBlock)().FirstOrDefault()
-                        If _sdtContentBlock Is Nothing Then Return _headerBody
+                For Each _headerSdtBlock As SdtBlock In _headerSdtBlocks
+                    If _headerSdtBlock IsNot Nothing Then
+                        Dim _sdtContentBlock As SdtContentBlock = _headerSdtBlock.Elements(Of SdtContentBlock)().FirstOrDefault()
+                        If _sdtContentBlock Is Nothing Then Return _headerSdtBlock
                         ' A header content control is tolerated only when it has both a content
                         ' block and an SdtContentDocPartObject in its properties. The first
                         ' control that lacks either is returned and makes the task fail.
-                        Dim _sdtContentDocPartObject As SdtContentDocPartObject = _headerBody.SdtProperties.Elements(Of SdtContentDocPartObject)().FirstOrDefault()
-                        If _sdtContentDocPartObject Is Nothing Then Return _headerBody
+                        Dim _sdtContentDocPartObject As SdtContentDocPartObject = _headerSdtBlock.SdtProperties.Elements(Of SdtContentDocPartObject)().FirstOrDefault()
+                        If _sdtContentDocPartObject Is Nothing Then Return _headerSdtBlock
                     End If
                 Next
 
