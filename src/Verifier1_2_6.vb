@@ -80,9 +80,9 @@ Public Class Verifier1_2_6
 
         Dim answer_innerSdtBlock As SdtBlock = answer_sdtContentBlock.Elements(Of SdtBlock)().FirstOrDefault
 
-        Dim answer_sdtContentBlock_2 As SdtContentBlock = answer_innerSdtBlock.SdtContentBlock
+        Dim answer_innerSdtContentBlock As SdtContentBlock = answer_innerSdtBlock.SdtContentBlock
 
-        Dim answer_innerParagraph As Paragraph = answer_sdtContentBlock_2.Elements(Of Paragraph)().FirstOrDefault
+        Dim answer_innerParagraph As Paragraph = answer_innerSdtContentBlock.Elements(Of Paragraph)().FirstOrDefault
 
         If answer_innerParagraph.InnerText.Equals(work_innerParagraph.InnerText) = False Then
             Return False
