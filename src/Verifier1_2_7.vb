@@ -127,11 +127,11 @@ Public Class Verifier1_2_7
         Return True
     End Function
 
-    Private Function IsVerifyInnerPattern_B(ByVal sTargetText As String) As Boolean
+    Private Function IsVerifyInnerPattern_B(ByVal sParagraphText As String) As Boolean
 
         ' Takes the last drawing in the paragraph found by AfterParagraphText, so with several
         ' pictures there, the last one is the one checked.
-        Dim work_drawing As Drawing = WorkDocument.GetParagraph(sTargetText, False, True, True)?.Descendants(Of Drawing).LastOrDefault
+        Dim work_drawing As Drawing = WorkDocument.GetParagraph(sParagraphText, False, True, True)?.Descendants(Of Drawing).LastOrDefault
         Dim answer_drawing As Drawing = AnswerDocument.GetDrawing(TargetText)
 
         If work_drawing Is Nothing Then
@@ -216,10 +216,10 @@ Public Class Verifier1_2_7
         Dim answer_BlipFill As DP.BlipFill = answer_drawing.Descendants(Of DP.BlipFill).LastOrDefault
         ' Images count as the same when their part streams have equal length, so a different
         ' picture of identical byte length still passes.
-        Dim work_Basis As ZipPackagePart = Me.GetMainDocumentImagePart(WorkDocument.Document.MainDocumentPart, work_BlipFill.Blip.Embed)
-        Dim answer_Basis As ZipPackagePart = Me.GetMainDocumentImagePart(AnswerDocument.Document.MainDocumentPart, answer_BlipFill.Blip.Embed)
+        Dim work_ImagePart As ZipPackagePart = Me.GetMainDocumentImagePart(WorkDocument.Document.MainDocumentPart, work_BlipFill.Blip.Embed)
+        Dim answer_ImagePart As ZipPackagePart = Me.GetMainDocumentImagePart(AnswerDocument.Document.MainDocumentPart, answer_BlipFill.Blip.Embed)
 
-        If work_Basis.GetStream.Length <> answer_Basis.GetStream.Length Then
+        If work_ImagePart.GetStream.Length <> answer_ImagePart.GetStream.Length Then
             Return False
         End If
 
