@@ -46,7 +46,7 @@ Public Class Verifier1_3_1
     Protected Overrides Function VerifyInner() As Boolean
 
         '作業ファイル（投稿原稿のネタ）の検査
-        If Not IsSameTextForWorkBook() Then
+        If Not IsSameTextForWorkDocument() Then
             Return False
         End If
 
@@ -71,7 +71,7 @@ Public Class Verifier1_3_1
         Else
 
             'ファイルは削除されているものと見て、ファイルの検査直接行う
-            If Not IsSameTextForWorkBook() Then
+            If Not IsSameTextForWorkDocument() Then
                 Return False
             End If
         End If
@@ -79,7 +79,7 @@ Public Class Verifier1_3_1
         Return True
     End Function
 
-    Private Function IsSameTextForWorkBook()
+    Private Function IsSameTextForWorkDocument()
 
         ' Only direct Body paragraphs are scanned, so text inside tables or content controls is
         ' not counted. No paragraph may contain 共同, and at least one must contain 合同.
@@ -98,21 +98,21 @@ Public Class Verifier1_3_1
         Return True
     End Function
 
-    Private Function IsSameText(ByVal mean As FileInfo) As Boolean
+    Private Function IsSameText(ByVal textFile As FileInfo) As Boolean
 
         Dim strData As String = ""
-        Dim intarr As Integer = 0
-        Dim myCustomArray As New List(Of String)()
+        Dim idx As Integer = 0
+        Dim fileLines As New List(Of String)()
 
         ' ReadLine splits on CR, LF or CRLF and drops a final line break, so one trailing newline
         ' adds no empty line.
-        Using sr As New StreamReader(mean.FullName, GetFileEncoding(mean.FullName))
+        Using sr As New StreamReader(textFile.FullName, GetFileEncoding(textFile.FullName))
 
             strData = sr.ReadLine()
 
             Do While Not strData Is Nothing
 
-                myCustomArray.Add(strData)
+                fileLines.Add(strData)
 
                 strData = sr.ReadLine()
             Loop
@@ -121,12 +121,12 @@ Public Class Verifier1_3_1
 
         ' The line count must equal _targetTexts, which holds 14 lines. An extra blank line at the
         ' end fails.
-        If _targetTexts.Count.Equals(myCustomArray.Count) = False Then
+        If _targetTexts.Count.Equals(fileLines.Count) = False Then
             Return False
         End If
 
-        For intarr = 0 To _targetTexts.Count - 1
-            If _targetTexts.Item(intarr).Equals(myCustomArray.Item(intarr)) = False Then
+        For idx = 0 To _targetTexts.Count - 1
+            If _targetTexts.Item(idx).Equals(fileLines.Item(idx)) = False Then
                 Return False
             End If
         Next
