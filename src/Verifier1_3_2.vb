@@ -137,31 +137,31 @@ Public Class Verifier1_3_2
     ''' True only when the file has as many lines as the list and every line is equal by
     ''' ordinal, case-sensitive comparison.
     ''' </summary>
-    Private Function IsSameText(mean As FileInfo, TargetTexts As List(Of String)) As Boolean
+    Private Function IsSameText(textFile As FileInfo, TargetTexts As List(Of String)) As Boolean
         Dim str As String = ""
         Dim i As Integer = 0
-        Dim targetText As New List(Of String)()
+        Dim fileLines As New List(Of String)()
 
         ' The encoding is detected from the bytes, because the file may be saved in any of
         ' several Japanese encodings.
-        Using targetStream As StreamReader = New StreamReader(mean.FullName, GetFileEncoding(mean.FullName))
+        Using targetStream As StreamReader = New StreamReader(textFile.FullName, GetFileEncoding(textFile.FullName))
 
             ' ReadLine drops line terminators, so a final newline adds no line. An empty last
             ' line still counts as a line.
             str = targetStream.ReadLine()
             While Not str Is Nothing
-                targetText.Add(str)
+                fileLines.Add(str)
                 str = targetStream.ReadLine()
             End While
         End Using
 
         ' 行数が合っているか確認する。
-        If Not TargetTexts.Count.Equals(targetText.Count) Then
+        If Not TargetTexts.Count.Equals(fileLines.Count) Then
             Return False
         End If
         ' 文字列が合っているか確認する。
         For i = 0 To TargetTexts.Count - 1
-            If Not TargetTexts.Item(i).Equals(targetText.Item(i)) Then
+            If Not TargetTexts.Item(i).Equals(fileLines.Item(i)) Then
                 Return False
             End If
         Next
@@ -186,7 +186,7 @@ Public Class Verifier1_3_2
     ''' </summary>
     Public Shared Function GetCode(ByVal bytes As Byte()) As System.Text.Encoding
         Dim e1, e2, e3, e4 As Byte
-        Dim latin1 As Boolean = False
+        Dim binary As Boolean = False
         Dim ascii As Boolean
         Dim sjis As Integer
         Dim euc As Integer
@@ -197,16 +197,16 @@ Public Class Verifier1_3_2
         For i = 0 To size - 1
             e1 = bytes(i)
             ' A zero followed by a byte below 128 is taken as UTF-16 little-endian text and
-            ' returns at once, even if an earlier byte already set latin1.
+            ' returns at once, even if an earlier byte already set binary.
             If (e1 <= 6 OrElse e1 = 127) OrElse e1 = 255 Then
-                latin1 = True
+                binary = True
                 If e1 = 0 AndAlso i < size - 1 AndAlso
            bytes(i + 1) <= 127 Then
                     Return System.Text.Encoding.Unicode
                 End If
             End If
         Next
-        If latin1 Then Return Nothing
+        If binary Then Return Nothing
 
         ascii = True
         For i = 0 To size - 1
