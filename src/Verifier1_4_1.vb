@@ -20,17 +20,17 @@ Public Class Verifier1_4_1
             Return False
         End If
 
-        Dim workLayParts As DiagramPersistLayoutPart = WorkDocument.Document.MainDocumentPart.DiagramPersistLayoutParts.FirstOrDefault()
-        Dim answerLayParts As DiagramPersistLayoutPart = AnswerDocument.Document.MainDocumentPart.DiagramPersistLayoutParts.FirstOrDefault()
-        If workLayParts Is Nothing Then Return False
-        Dim worAnstShTree As ShapeTree = workLayParts.RootElement.Elements(Of ShapeTree).FirstOrDefault()
-        If worAnstShTree Is Nothing Then Return False
+        Dim workLayoutPart As DiagramPersistLayoutPart = WorkDocument.Document.MainDocumentPart.DiagramPersistLayoutParts.FirstOrDefault()
+        Dim answerLayoutPart As DiagramPersistLayoutPart = AnswerDocument.Document.MainDocumentPart.DiagramPersistLayoutParts.FirstOrDefault()
+        If workLayoutPart Is Nothing Then Return False
+        Dim workShapeTree As ShapeTree = workLayoutPart.RootElement.Elements(Of ShapeTree).FirstOrDefault()
+        If workShapeTree Is Nothing Then Return False
 
-        Dim ansAnstShTree As ShapeTree = answerLayParts.RootElement.Elements(Of ShapeTree).FirstOrDefault()
+        Dim answerShapeTree As ShapeTree = answerLayoutPart.RootElement.Elements(Of ShapeTree).FirstOrDefault()
         ' Shapes are matched by their position in the shape tree, so order matters as well as
         ' count.
-        Dim worShapes As IEnumerable(Of DocumentFormat.OpenXml.Office.Drawing.Shape) = worAnstShTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)()
-        Dim ansShapes As IEnumerable(Of DocumentFormat.OpenXml.Office.Drawing.Shape) = ansAnstShTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)()
+        Dim worShapes As IEnumerable(Of DocumentFormat.OpenXml.Office.Drawing.Shape) = workShapeTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)()
+        Dim ansShapes As IEnumerable(Of DocumentFormat.OpenXml.Office.Drawing.Shape) = answerShapeTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)()
 
         Dim cworShapes As Integer = worShapes.Count
         Dim cansShapes As Integer = ansShapes.Count
