@@ -17,21 +17,21 @@ Public Class Verifier1_4_2
     End Sub
 
     Protected Overrides Function VerifyInner() As Boolean
-        Dim pMean As Wordprocessing.Paragraph = WorkDocument.GetParagraph(MeanTextStart, True, False, True)
-        Dim APMean As Wordprocessing.Paragraph = WorkDocument.GetParagraph(MeanTextEnd, True, False, True)
-        If pMean Is Nothing OrElse APMean Is Nothing Then
+        Dim workStartPara As Wordprocessing.Paragraph = WorkDocument.GetParagraph(MeanTextStart, True, False, True)
+        Dim workEndPara As Wordprocessing.Paragraph = WorkDocument.GetParagraph(MeanTextEnd, True, False, True)
+        If workStartPara Is Nothing OrElse workEndPara Is Nothing Then
             Return False
         End If
         Dim paras As IEnumerable(Of Wordprocessing.Paragraph) = WorkDocument.GetParagraphs()
 
         ' A section's properties sit in the last paragraph of that section. The paragraph
         ' before the start must therefore end the previous section and carry its sectPr.
-        Dim aBefore As Wordprocessing.Paragraph = paras(paras.IndexOf(pMean) - 1)
+        Dim workBefore As Wordprocessing.Paragraph = paras(paras.IndexOf(workStartPara) - 1)
         ' A paragraph that follows the end must carry the sectPr of the section holding the
         ' target text.
-        Dim aAfter As Wordprocessing.Paragraph = paras(paras.IndexOf(APMean) + 1)
+        Dim workAfter As Wordprocessing.Paragraph = paras(paras.IndexOf(workEndPara) + 1)
 
-        Dim bPara As Wordprocessing.ParagraphProperties = aBefore.ParagraphProperties
+        Dim bPara As Wordprocessing.ParagraphProperties = workBefore.ParagraphProperties
         If bPara Is Nothing Then
             Return False
         End If
@@ -42,8 +42,8 @@ Public Class Verifier1_4_2
         End If
 
         Dim aColumns As New Wordprocessing.Columns()
-        If aAfter IsNot Nothing Then
-            Dim aPara As Wordprocessing.ParagraphProperties = aAfter.ParagraphProperties
+        If workAfter IsNot Nothing Then
+            Dim aPara As Wordprocessing.ParagraphProperties = workAfter.ParagraphProperties
             If aPara Is Nothing Then
                 Return False
             End If
@@ -81,25 +81,25 @@ Public Class Verifier1_4_2
 
         ' The answer document is searched the same way, so both sides compare the same pair of
         ' sections.
-        Dim APStart As Wordprocessing.Paragraph = AnswerDocument.GetParagraph(MeanTextStart, True, False, True)
-        Dim APBbefore As Wordprocessing.Paragraph = AnswerDocument.GetParagraph(MeanTextEnd, True, False, True)
+        Dim ansStartPara As Wordprocessing.Paragraph = AnswerDocument.GetParagraph(MeanTextStart, True, False, True)
+        Dim ansEndPara As Wordprocessing.Paragraph = AnswerDocument.GetParagraph(MeanTextEnd, True, False, True)
         Dim paras2 As IEnumerable(Of Wordprocessing.Paragraph) = AnswerDocument.GetParagraphs()
-        Dim path2 As Wordprocessing.Paragraph = paras2(paras2.IndexOf(APStart) - 1)
-        Dim apath2 As Wordprocessing.Paragraph = paras2(paras2.IndexOf(APBbefore) + 1)
-        Dim ansbPara As Wordprocessing.ParagraphProperties = path2.ParagraphProperties
+        Dim ansBefore As Wordprocessing.Paragraph = paras2(paras2.IndexOf(ansStartPara) - 1)
+        Dim ansAfter As Wordprocessing.Paragraph = paras2(paras2.IndexOf(ansEndPara) + 1)
+        Dim ansbPara As Wordprocessing.ParagraphProperties = ansBefore.ParagraphProperties
         Dim ansbSect As Wordprocessing.SectionProperties = ansbPara.SectionProperties
 
         Dim aparaProp As New Wordprocessing.ParagraphProperties
         Dim ansaSect As New Wordprocessing.SectionProperties
-        Dim AAcolumns As New Wordprocessing.Columns()
-        If apath2 IsNot Nothing Then
-            aparaProp = apath2.ParagraphProperties
+        Dim ansColumns As New Wordprocessing.Columns()
+        If ansAfter IsNot Nothing Then
+            aparaProp = ansAfter.ParagraphProperties
             ansaSect = aparaProp.SectionProperties
         Else
             ansaSect = AnswerDocument.GetSectionProperties()
         End If
 
-        AAcolumns = ansaSect.Elements(Of Wordprocessing.Columns)().FirstOrDefault()
+        ansColumns = ansaSect.Elements(Of Wordprocessing.Columns)().FirstOrDefault()
 
         ' The grid is taken from the section before the target text on both sides.
         Dim docgrid As Wordprocessing.DocGrid = bSect.Elements(Of Wordprocessing.DocGrid)().FirstOrDefault()
@@ -112,13 +112,13 @@ Public Class Verifier1_4_2
         End If
 
         ' Spacing and separator come from the section holding the target text.
-        If Not IsSameVal_OpenXmlSimpleType(aColumns.Space, AAcolumns.Space, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(aColumns.Space, ansColumns.Space, Nothing) Then
             Return False
         End If
         If aColumns.Separator Is Nothing Then
             Return False 'could not confirm if Column Width and Spacing check box is on.
         End If
-        If Not IsSameVal_OpenXmlSimpleType(aColumns.Separator, AAcolumns.Separator, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(aColumns.Separator, ansColumns.Separator, Nothing) Then
             Return False
         End If
 
