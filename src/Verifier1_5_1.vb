@@ -8,7 +8,7 @@ Public Class Verifier1_5_1
     Inherits AbstractWordprocessingDocumentVerifier
 
     Private Const TargetBeforeText As String = "果物などで、食物繊維やビタミンを摂取します。"
-    Private Const TargetAfeterText As String = "3つの栄養素"
+    Private Const TargetAfterText As String = "3つの栄養素"
 
     Protected Overrides Function VerifyInner() As Boolean
 
@@ -21,12 +21,12 @@ Public Class Verifier1_5_1
 
         ' 確認すべきパラグラフを取り出す
         Dim workTargetParagraph As Paragraph = Me.GetTargetParagraphList(
-            Me.WorkDocument, TargetBeforeText, TargetAfeterText).FirstOrDefault(
+            Me.WorkDocument, TargetBeforeText, TargetAfterText).FirstOrDefault(
                 Function(t)
                     Return t.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing)().Any()
                 End Function)
         Dim answerTargetParagraph As Paragraph = Me.GetTargetParagraphList(
-            Me.AnswerDocument, TargetBeforeText, TargetAfeterText).FirstOrDefault(
+            Me.AnswerDocument, TargetBeforeText, TargetAfterText).FirstOrDefault(
                 Function(t)
                     Return t.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing)().Any()
                 End Function)
