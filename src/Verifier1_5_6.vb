@@ -82,18 +82,18 @@ Public Class Verifier1_5_6
                 If rootd1 Is Nothing Then Return False
                 Dim rootd2 As Dsp.ShapeTree = d2.RootElement.Elements(Of Dsp.ShapeTree)().FirstOrDefault
 
-                Dim Slide1Shapes = rootd1.Elements(Of Dsp.Shape)()
-                Dim Slide2Shapes = rootd2.Elements(Of Dsp.Shape)()
-                Dim ShapeCount1 = Slide1Shapes.Count
-                Dim ShapeCount2 = Slide2Shapes.Count
+                Dim Diagram1Shapes = rootd1.Elements(Of Dsp.Shape)()
+                Dim Diagram2Shapes = rootd2.Elements(Of Dsp.Shape)()
+                Dim ShapeCount1 = Diagram1Shapes.Count
+                Dim ShapeCount2 = Diagram2Shapes.Count
                 ' Shapes are paired by position in the shape tree, so their order must match the
                 ' answer's.
                 If ShapeCount1 <> ShapeCount2 Then Return False
 
                 'Shapeの色チェック
                 For i As Integer = 0 To ShapeCount2 - 1
-                    Dim Shape1SF = Slide1Shapes(i).Descendants(Of Dml.SolidFill)
-                    Dim Shape2SF = Slide2Shapes(i).Descendants(Of Dml.SolidFill)
+                    Dim Shape1SF = Diagram1Shapes(i).Descendants(Of Dml.SolidFill)
+                    Dim Shape2SF = Diagram2Shapes(i).Descendants(Of Dml.SolidFill)
                     Dim SFCount1 = Shape1SF.Count
                     Dim SFCount2 = Shape2SF.Count
                     ' Each shape must have as many solid fills as its answer counterpart before
@@ -109,8 +109,8 @@ Public Class Verifier1_5_6
                     Next
 
                     'Shapeの線スタイル・効果チェック
-                    Dim Shape1ShapeStyles = Slide1Shapes(i).Descendants(Of Dsp.ShapeStyle)
-                    Dim Shape2ShapeStyles = Slide2Shapes(i).Descendants(Of Dsp.ShapeStyle)
+                    Dim Shape1ShapeStyles = Diagram1Shapes(i).Descendants(Of Dsp.ShapeStyle)
+                    Dim Shape2ShapeStyles = Diagram2Shapes(i).Descendants(Of Dsp.ShapeStyle)
                     For j As Integer = 0 To Shape2ShapeStyles.Count - 1
                         If Shape2ShapeStyles(j) IsNot Nothing Then
                             ' Line and effect style reference indexes must equal the answer's.
@@ -129,11 +129,11 @@ Public Class Verifier1_5_6
     ''' Passes when the named drawing exists in the work document and has no Inline element.
     ''' </summary>
     Private Function IsSame_DrawingInline(strDrawingName As String) As Boolean
-        Dim Drawing_ As Drawing = GetDrawingbyName(WorkDocument, strDrawingName)
-        Dim Drawing2_ As Drawing = GetDrawingbyName(AnswerDocument, strDrawingName)
+        Dim workDrawing As Drawing = GetDrawingbyName(WorkDocument, strDrawingName)
+        Dim answerDrawing As Drawing = GetDrawingbyName(AnswerDocument, strDrawingName)
         'インライン
-        If Drawing_ Is Nothing Then Return False
-        If Drawing_.Inline IsNot Nothing Then Return False
+        If workDrawing Is Nothing Then Return False
+        If workDrawing.Inline IsNot Nothing Then Return False
         Return True
     End Function
     Private Function GetParagraphByBookmarkName(document As WordprocessingDocument, bookmarkName As String) As Paragraph
