@@ -50,12 +50,12 @@ Public Class Verifier1_4_3
             Return False
         End If
 
-        Dim workDrawing As W.Drawing = GetMean()
+        Dim workDrawing As W.Drawing = GetWorkDrawingInBounds()
         If workDrawing Is Nothing Then
             Return False
         End If
 
-        ' The answer's drawing is located the same way as in GetMean: the first VML shape type
+        ' The answer's drawing is located the same way as in GetWorkDrawingInBounds: the first VML shape type
         ' leads to its enclosing AlternateContent, which holds the DrawingML drawing.
         Dim answerDrawing As W.Drawing = answerPara.Descendants(Of Shapetype)().FirstOrDefault.Ancestors(Of AlternateContent).FirstOrDefault.Descendants(Of W.Drawing).FirstOrDefault()
         If IsSameDrawing(workDrawing, answerDrawing) = False Then
@@ -65,7 +65,7 @@ Public Class Verifier1_4_3
         Return True
     End Function
 
-    Private Function GetMean() As W.Drawing
+    Private Function GetWorkDrawingInBounds() As W.Drawing
         ' A missing element, a null attribute or an unparsable offset throws, and the catch below
         ' turns that into Nothing, so the check fails.
         Try
