@@ -9,38 +9,38 @@ Public Class Verifier2_7_3
     ''' The paragraph holding this heading marks the start; table-of-contents entries begin at
     ''' the paragraph after it.
     ''' </summary>
-    Private Const MokujiStartText As String = "目次"
+    Private Const TocStartText As String = "目次"
 
     Protected Overrides Function VerifyInner() As Boolean
         ' Only the work start paragraph is checked for Nothing.
-        Dim workStartParagraph = WorkDocument.GetParagraph(MokujiStartText, False, False, True)?.NextSibling(Of Paragraph)
-        Dim answerStartParagraph = AnswerDocument.GetParagraph(MokujiStartText, False, False, True).NextSibling(Of Paragraph)
+        Dim workStartParagraph = WorkDocument.GetParagraph(TocStartText, False, False, True)?.NextSibling(Of Paragraph)
+        Dim answerStartParagraph = AnswerDocument.GetParagraph(TocStartText, False, False, True).NextSibling(Of Paragraph)
 
         If workStartParagraph Is Nothing Then
             Return False
         End If
 
-        Dim workMokujiParagraphs = GetMokujiParagraphs(workStartParagraph)
-        Dim answerMokujiParagraphs = GetMokujiParagraphs(answerStartParagraph)
+        Dim workTocParagraphs = GetTocParagraphs(workStartParagraph)
+        Dim answerTocParagraphs = GetTocParagraphs(answerStartParagraph)
 
         ' Entries are paired by index, so the counts must match first.
-        If workMokujiParagraphs.Count <> answerMokujiParagraphs.Count Then
+        If workTocParagraphs.Count <> answerTocParagraphs.Count Then
             Return False
         End If
 
-        For i As Integer = 0 To workMokujiParagraphs.Count - 1
-            Dim workMojujiParagraph = workMokujiParagraphs(i)
-            Dim answerMojujiParagraph = answerMokujiParagraphs(i)
-            Dim workTitleText = GetText(workMojujiParagraph.GetFirstChild(Of Hyperlink))
-            Dim answerTitleText = GetText(answerMojujiParagraph.GetFirstChild(Of Hyperlink))
+        For i As Integer = 0 To workTocParagraphs.Count - 1
+            Dim workTocParagraph = workTocParagraphs(i)
+            Dim answerTocParagraph = answerTocParagraphs(i)
+            Dim workTitleText = GetText(workTocParagraph.GetFirstChild(Of Hyperlink))
+            Dim answerTitleText = GetText(answerTocParagraph.GetFirstChild(Of Hyperlink))
             If Not workTitleText.Equals(answerTitleText) Then
                 Return False
             End If
 
             ' Bold is compared only by the number of Bold elements in each entry's hyperlink,
             ' not by which runs carry them or their values.
-            Dim workBolds = workMojujiParagraph.GetFirstChild(Of Hyperlink).Descendants(Of Bold)()
-            Dim answerBolds = answerMojujiParagraph.GetFirstChild(Of Hyperlink).Descendants(Of Bold)()
+            Dim workBolds = workTocParagraph.GetFirstChild(Of Hyperlink).Descendants(Of Bold)()
+            Dim answerBolds = answerTocParagraph.GetFirstChild(Of Hyperlink).Descendants(Of Bold)()
 
             If workBolds.Count <> answerBolds.Count Then
                 Return False
@@ -55,25 +55,25 @@ Public Class Verifier2_7_3
     ''' </summary>
     ''' <returns></returns>
     Protected Overrides Function VerifyRealInner() As Boolean
-        Dim workStartParagraph = WorkDocument.GetParagraph(MokujiStartText, False, False, True)?.NextSibling(Of Paragraph)
-        Dim answerStartParagraph = AnswerDocument.GetParagraph(MokujiStartText, False, False, True).NextSibling(Of Paragraph)
+        Dim workStartParagraph = WorkDocument.GetParagraph(TocStartText, False, False, True)?.NextSibling(Of Paragraph)
+        Dim answerStartParagraph = AnswerDocument.GetParagraph(TocStartText, False, False, True).NextSibling(Of Paragraph)
 
         If workStartParagraph Is Nothing Then
             Return False
         End If
 
-        Dim workMokujiParagraphs = GetMokujiParagraphs(workStartParagraph)
-        Dim answerMokujiParagraphs = GetMokujiParagraphs(answerStartParagraph)
+        Dim workTocParagraphs = GetTocParagraphs(workStartParagraph)
+        Dim answerTocParagraphs = GetTocParagraphs(answerStartParagraph)
 
-        If workMokujiParagraphs.Count <> answerMokujiParagraphs.Count Then
+        If workTocParagraphs.Count <> answerTocParagraphs.Count Then
             Return False
         End If
 
-        For i As Integer = 0 To workMokujiParagraphs.Count - 1
-            Dim workMojujiParagraph = workMokujiParagraphs(i)
-            Dim answerMojujiParagraph = answerMokujiParagraphs(i)
-            Dim workTitleText = GetText(workMojujiParagraph.GetFirstChild(Of Hyperlink))
-            Dim answerTitleText = GetText(answerMojujiParagraph.GetFirstChild(Of Hyperlink))
+        For i As Integer = 0 To workTocParagraphs.Count - 1
+            Dim workTocParagraph = workTocParagraphs(i)
+            Dim answerTocParagraph = answerTocParagraphs(i)
+            Dim workTitleText = GetText(workTocParagraph.GetFirstChild(Of Hyperlink))
+            Dim answerTitleText = GetText(answerTocParagraph.GetFirstChild(Of Hyperlink))
             ' The entry at index 1 may carry either of two fixed titles rather than the
             ' answer's; every other entry must match the answer exactly.
             If i = 1 Then
@@ -90,8 +90,8 @@ Public Class Verifier2_7_3
             End If
 
 
-            Dim workBolds = workMojujiParagraph.GetFirstChild(Of Hyperlink).Descendants(Of Bold)()
-            Dim answerBolds = answerMojujiParagraph.GetFirstChild(Of Hyperlink).Descendants(Of Bold)()
+            Dim workBolds = workTocParagraph.GetFirstChild(Of Hyperlink).Descendants(Of Bold)()
+            Dim answerBolds = answerTocParagraph.GetFirstChild(Of Hyperlink).Descendants(Of Bold)()
 
             If workBolds.Count <> answerBolds.Count Then
                 Return False
@@ -104,7 +104,7 @@ Public Class Verifier2_7_3
     ''' <summary>
     ''' Returns a List so that Count and indexing by position do not re-walk the document.
     ''' </summary>
-    Private Function GetMokujiParagraphs(startParagraph As Paragraph) As IEnumerable(Of Paragraph)
+    Private Function GetTocParagraphs(startParagraph As Paragraph) As IEnumerable(Of Paragraph)
         Dim paragraphs As New List(Of Paragraph)
         Dim targetParagraph = startParagraph
         ' Collection stops at the first paragraph without a direct hyperlink child, so entries
