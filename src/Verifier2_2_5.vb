@@ -75,12 +75,12 @@ Public Class Verifier2_2_5
                 ' Only the first justification found in the cell decides, normally that of its
                 ' first paragraph.
                 Dim workJustification = workTableCell.Descendants(Of Justification)().FirstOrDefault()
-                Dim anaswerJustification = answerTableCell.Descendants(Of Justification)().FirstOrDefault()
+                Dim answerJustification = answerTableCell.Descendants(Of Justification)().FirstOrDefault()
 
-                If workJustification Is Nothing Xor anaswerJustification Is Nothing Then Return False
+                If workJustification Is Nothing Xor answerJustification Is Nothing Then Return False
 
-                If (workJustification IsNot Nothing AndAlso anaswerJustification IsNot Nothing) Then
-                    If Not IsSameVal_OpenXmlSimpleType(workJustification.Val, anaswerJustification.Val, Nothing) Then Return False
+                If (workJustification IsNot Nothing AndAlso answerJustification IsNot Nothing) Then
+                    If Not IsSameVal_OpenXmlSimpleType(workJustification.Val, answerJustification.Val, Nothing) Then Return False
                 End If
 
                 ' Text is compared exactly, case and whitespace included.
