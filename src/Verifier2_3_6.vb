@@ -17,7 +17,7 @@ Public Class Verifier2_3_6
     ''' The typo check also covers the "おもなメニュー" paragraph, which the real check does not
     ''' compare.
     ''' </summary>
-    Private Shared ReadOnly MisstakeTexts As List(Of String) = New List(Of String)() From {"生パスタ", "チーズ", "おもなメニュー"}
+    Private Shared ReadOnly MistakeTexts As List(Of String) = New List(Of String)() From {"生パスタ", "チーズ", "おもなメニュー"}
 
     Protected Overrides ReadOnly Property IsNeedMistakeCheckAtReal As Boolean
         Get
@@ -97,8 +97,8 @@ Public Class Verifier2_3_6
 
         ' The typo check fails as soon as any of these paragraphs in the work has an
         ' Indentation element. A paragraph that is not found is skipped.
-        For Each misstakeText As String In Verifier2_3_6.MisstakeTexts
-            Dim paraAtWork As Paragraph = Me.WorkDocument.GetParagraph(misstakeText, False, False, True)
+        For Each mistakeText As String In Verifier2_3_6.MistakeTexts
+            Dim paraAtWork As Paragraph = Me.WorkDocument.GetParagraph(mistakeText, False, False, True)
 
             If paraAtWork Is Nothing Then
                 Continue For
