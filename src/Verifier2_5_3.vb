@@ -25,22 +25,22 @@ Public Class Verifier2_5_3
 
         ' Comments are paired by document order. InnerText ignores formatting, so only the
         ' wording has to match.
-        Dim desIndex = 0
+        Dim commentIndex = 0
 
         For Each workComment As Comment In workComments
-            Dim answerComment As Comment = answerComments.ElementAtOrDefault(desIndex)
+            Dim answerComment As Comment = answerComments.ElementAtOrDefault(commentIndex)
 
             If workComment.InnerText <> answerComment.InnerText Then
                 Return False
             End If
 
-            desIndex += 1
+            commentIndex += 1
         Next
 
         ' コメントの処理済みの確認
-        Dim answerCommentsEx As CommentsEx = CType(WorkDocument.Document.MainDocumentPart.WordprocessingCommentsExPart.CommentsEx, CommentsEx)
+        Dim workCommentsEx As CommentsEx = WorkDocument.Document.MainDocumentPart.WordprocessingCommentsExPart.CommentsEx
 
-        For Each dataItem As CommentEx In answerCommentsEx
+        For Each dataItem As CommentEx In workCommentsEx
             ' A single resolved comment fails the check.
             If dataItem.Done.Value Then
                 Return False
