@@ -73,7 +73,7 @@ Public Class Verifier2_5_1
         ' values. Having it in only one fails.
         If Not ((workLevel.StartNumberingValue Is Nothing) Xor (answerLevel.StartNumberingValue Is Nothing)) Then
             If Not workLevel.StartNumberingValue Is Nothing Then
-                If Not IsSameVal_OpenXmlSimpleType(Of DocumentFormat.OpenXml.Int32Value)(CType(workLevel.StartNumberingValue, NonNegativeDecimalNumberType).Val, CType(answerLevel.StartNumberingValue, NonNegativeDecimalNumberType).Val) Then
+                If Not IsSameVal_OpenXmlSimpleType(Of DocumentFormat.OpenXml.Int32Value)(workLevel.StartNumberingValue.Val, answerLevel.StartNumberingValue.Val) Then
                     Return False
                 End If
             End If
@@ -147,7 +147,7 @@ Public Class Verifier2_5_1
         End If
 
         Dim numberingRoot As Numbering = document.NumberingDefinitionsPart.RootElement
-        Dim numberingInst As NumberingInstance = numberingRoot.Elements(Of NumberingInstance).FirstOrDefault(Function(ni) IsSameVal_OpenXmlSimpleType(Of DocumentFormat.OpenXml.Int32Value)(ni.NumberID, CType(numberingProps.NumberingId, NonNegativeDecimalNumberType).Val))
+        Dim numberingInst As NumberingInstance = numberingRoot.Elements(Of NumberingInstance).FirstOrDefault(Function(ni) IsSameVal_OpenXmlSimpleType(Of DocumentFormat.OpenXml.Int32Value)(ni.NumberID, numberingProps.NumberingId.Val))
         If numberingInst Is Nothing Then
             Return Nothing
         End If
@@ -157,7 +157,7 @@ Public Class Verifier2_5_1
             Return Nothing
         End If
 
-        Dim abstractNumElement As AbstractNum = numberingRoot.Elements(Of AbstractNum).FirstOrDefault(Function(an) IsSameVal_OpenXmlSimpleType(Of DocumentFormat.OpenXml.Int32Value)(an.AbstractNumberId, CType(abstractNumIdElement, NonNegativeDecimalNumberType).Val))
+        Dim abstractNumElement As AbstractNum = numberingRoot.Elements(Of AbstractNum).FirstOrDefault(Function(an) IsSameVal_OpenXmlSimpleType(Of DocumentFormat.OpenXml.Int32Value)(an.AbstractNumberId, abstractNumIdElement.Val))
         If abstractNumElement Is Nothing Then
             Return Nothing
         End If
