@@ -23,10 +23,10 @@ Public Class Verifier2_4_1
 
         '作業フォルダのパス（マイドキュメント)
         Dim path As String = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
-        Dim searchDirPath As String = path + "\" + searchFileName & ".docx"
+        Dim searchFilePath As String = path + "\" + searchFileName & ".docx"
 
         'ファイル
-        If File.Exists(searchDirPath) = False Then
+        If File.Exists(searchFilePath) = False Then
             Return False
         End If
 
@@ -44,10 +44,10 @@ Public Class Verifier2_4_1
         '作業フォルダのパス（マイドキュメント)
         Dim path As String = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
         ' The real exercise expects a different file name from the practice one.
-        Dim searchDirPath As String = path + "\" + searchFileNameReal & ".docx"
+        Dim searchFilePath As String = path + "\" + searchFileNameReal & ".docx"
 
         'ファイル
-        If File.Exists(searchDirPath) = False Then
+        If File.Exists(searchFilePath) = False Then
             Return False
         End If
 
