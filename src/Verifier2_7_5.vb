@@ -30,7 +30,7 @@ Public Class Verifier2_7_5
             Dim workParagraph = WorkDocument.GetParagraph(targetText, True, False, True)
             Dim answerParagraph = AnswerDocument.GetParagraph(targetText, True, False, True)
 
-            If workParagraph Is Nothing OrElse Not IsSameFootnote(workParagraph, answerParagraph, targetText) Then
+            If workParagraph Is Nothing OrElse Not IsSameEndnote(workParagraph, answerParagraph, targetText) Then
                 Return False
             End If
         Next
@@ -50,15 +50,15 @@ Public Class Verifier2_7_5
         Return True
     End Function
 
-    Private Function IsSameFootnote(workParagraph As Paragraph, answerparagraph As Paragraph, beforeFootNoteText As String) As Boolean
+    Private Function IsSameEndnote(workParagraph As Paragraph, answerParagraph As Paragraph, beforeEndnoteText As String) As Boolean
         'The runs which have begin footNoteText
         Dim workWithBeginFootNoteTextRuns = workParagraph.Elements(Of Run)
-        Dim answerWithBeginFootNoteTextRuns = answerparagraph.Elements(Of Run)
+        Dim answerWithBeginFootNoteTextRuns = answerParagraph.Elements(Of Run)
 
         ' Only the first Text of each run is tested, so the target must end a single run's
         ' first text; text split across runs does not match.
-        Dim workRun = workWithBeginFootNoteTextRuns.Where(Function(t) t.Elements(Of Text).FirstOrDefault IsNot Nothing AndAlso t.Elements(Of Text).FirstOrDefault.Text.EndsWith(beforeFootNoteText)).FirstOrDefault
-        Dim answerRun = answerWithBeginFootNoteTextRuns.Where(Function(t) t.Elements(Of Text).FirstOrDefault IsNot Nothing AndAlso t.Elements(Of Text).FirstOrDefault.Text.EndsWith(beforeFootNoteText)).FirstOrDefault
+        Dim workRun = workWithBeginFootNoteTextRuns.Where(Function(t) t.Elements(Of Text).FirstOrDefault IsNot Nothing AndAlso t.Elements(Of Text).FirstOrDefault.Text.EndsWith(beforeEndnoteText)).FirstOrDefault
+        Dim answerRun = answerWithBeginFootNoteTextRuns.Where(Function(t) t.Elements(Of Text).FirstOrDefault IsNot Nothing AndAlso t.Elements(Of Text).FirstOrDefault.Text.EndsWith(beforeEndnoteText)).FirstOrDefault
         If workRun Is Nothing Then
             Return False
         Else
@@ -70,18 +70,18 @@ Public Class Verifier2_7_5
             If workWithBeginFootNoteTextRuns(workRunIndex + 1) Is Nothing Then
                 Return False
             Else
-                Dim workFootnoteRun = workWithBeginFootNoteTextRuns(workRunIndex + 1)
-                Dim workFootnoteReference = workFootnoteRun.Elements(Of EndnoteReference).FirstOrDefault
-                If workFootnoteReference Is Nothing Then
+                Dim workEndnoteRun = workWithBeginFootNoteTextRuns(workRunIndex + 1)
+                Dim workEndnoteReference = workEndnoteRun.Elements(Of EndnoteReference).FirstOrDefault
+                If workEndnoteReference Is Nothing Then
                     Return False
                 Else
-                    Dim answerFootnoteRun = answerWithBeginFootNoteTextRuns(answerRunIndex + 1)
-                    Dim answerFootnoteReference = answerFootnoteRun.Elements(Of EndnoteReference).FirstOrDefault
+                    Dim answerEndnoteRun = answerWithBeginFootNoteTextRuns(answerRunIndex + 1)
+                    Dim answerEndnoteReference = answerEndnoteRun.Elements(Of EndnoteReference).FirstOrDefault
 
                     ' Each endnote is looked up by its own document's reference id, so the ids
                     ' need not be equal between documents.
-                    Dim workEndnote = GetEndnote(WorkDocument, CInt(workFootnoteReference.Id.Value))
-                    Dim answerEndnote = GetEndnote(AnswerDocument, CInt(answerFootnoteReference.Id.Value))
+                    Dim workEndnote = GetEndnote(WorkDocument, CInt(workEndnoteReference.Id.Value))
+                    Dim answerEndnote = GetEndnote(AnswerDocument, CInt(answerEndnoteReference.Id.Value))
 
                     If workEndnote Is Nothing Then
                         Return False
