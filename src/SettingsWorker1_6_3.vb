@@ -73,13 +73,12 @@ Public Class SettingsWorker1_6_3
     End Sub
 
     Friend Shared Function GetSourceFileInfo() As IO.FileInfo
-        Return New IO.FileInfo(IO.Path.Combine(GetTemplatePath().FullName, SourceFileName))
+        Return New IO.FileInfo(IO.Path.Combine(GetBibliographyPath().FullName, SourceFileName))
     End Function
 
-    Private Shared Function GetTemplatePath() As IO.DirectoryInfo
+    Private Shared Function GetBibliographyPath() As IO.DirectoryInfo
         Dim roamingFolder As New IO.DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData))
-        Dim wordTemplatePath As New IO.DirectoryInfo(IO.Path.Combine(roamingFolder.FullName, "Microsoft\Bibliography"))
-        Return wordTemplatePath
+        Return New IO.DirectoryInfo(IO.Path.Combine(roamingFolder.FullName, "Microsoft\Bibliography"))
     End Function
 
 End Class
