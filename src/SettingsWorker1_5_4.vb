@@ -85,8 +85,7 @@ End Function
 
 Private Shared Function GetRoamingWordPath() As IO.DirectoryInfo
     Dim roamingFolder As New IO.DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData))
-    Dim wordListGalDataPath As New IO.DirectoryInfo(IO.Path.Combine(roamingFolder.FullName, "Microsoft\Word"))
-    Return wordListGalDataPath
+    Return New IO.DirectoryInfo(IO.Path.Combine(roamingFolder.FullName, "Microsoft\Word"))
 End Function
 #End Region
 
