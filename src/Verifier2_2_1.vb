@@ -29,19 +29,19 @@ Public Class Verifier2_2_1
 
         '上位問題（節）のAlternateContentを下図描画ブロックを格納している
         'すべて取得する
-        Dim workSdtBlockAltContExists = workTopSdtBlock.SdtContentBlock.Descendants(Of AlternateContent)()
-        If workSdtBlockAltContExists Is Nothing Then Return False
+        Dim workAltContents = workTopSdtBlock.SdtContentBlock.Descendants(Of AlternateContent)()
+        If workAltContents Is Nothing Then Return False
 
-        Dim answerSdtBlockAltContExists = ansTopSdtBlock.SdtContentBlock.Descendants(Of AlternateContent)()
+        Dim answerAltContents = ansTopSdtBlock.SdtContentBlock.Descendants(Of AlternateContent)()
         ' The 3-D model sits in the third AlternateContent of the top block (index 2). With fewer
         ' than three, this and the following calls throw an exception rather than returning False.
-        Dim workDrawing As Drawing = workSdtBlockAltContExists(2).Descendants(Of Drawing)().FirstOrDefault()
+        Dim workDrawing As Drawing = workAltContents(2).Descendants(Of Drawing)().FirstOrDefault()
         Dim workGraphicData As GraphicData = workDrawing.Descendants(Of GraphicData)().FirstOrDefault()
         ' DirectCast throws InvalidCastException if the first child of graphicData is parsed as a
         ' typed element instead of an unknown one.
         Dim workUnknownElement As OpenXmlUnknownElement = DirectCast(workGraphicData.FirstChild, OpenXmlUnknownElement)
 
-        Dim answerDrawing As Drawing = answerSdtBlockAltContExists(2).Descendants(Of Drawing)().FirstOrDefault()
+        Dim answerDrawing As Drawing = answerAltContents(2).Descendants(Of Drawing)().FirstOrDefault()
         Dim answerGraphicData As GraphicData = answerDrawing.Descendants(Of GraphicData)().FirstOrDefault()
         Dim answerUnknownElement As OpenXmlUnknownElement = DirectCast(answerGraphicData.FirstChild, OpenXmlUnknownElement)
 
@@ -107,12 +107,12 @@ Public Class Verifier2_2_1
             Dim am3d_LookAttAttrValX As String = Am3d_LookAt.Attributes("x").Value
             Dim am3d_PerspectiveAttrValFov As String = Am3d_Perspective.Attributes("fov").Value
         Next
-        Dim ans2Camera As XmlNodeList = xmlDocAnswerA.GetElementsByTagName("am3d:camera")
-        For Each workCamera As XmlNode In ans2Camera
-            Dim Am3d_Pos = workCamera.SelectSingleNode("am3d:pos", objNamespaceQ)
-            Dim Am3d_Up = workCamera.SelectSingleNode("am3d:up", objNamespaceQ)
-            Dim Am3d_LookAt = workCamera.SelectSingleNode("am3d:lookAt", objNamespaceQ)
-            Dim Am3d_Perspective = workCamera.SelectSingleNode("am3d:perspective", objNamespaceQ)
+        Dim answerCameraTag As XmlNodeList = xmlDocAnswerA.GetElementsByTagName("am3d:camera")
+        For Each answerCamera As XmlNode In answerCameraTag
+            Dim Am3d_Pos = answerCamera.SelectSingleNode("am3d:pos", objNamespaceQ)
+            Dim Am3d_Up = answerCamera.SelectSingleNode("am3d:up", objNamespaceQ)
+            Dim Am3d_LookAt = answerCamera.SelectSingleNode("am3d:lookAt", objNamespaceQ)
+            Dim Am3d_Perspective = answerCamera.SelectSingleNode("am3d:perspective", objNamespaceQ)
             dictAnswerA.Add("am3dPos", Am3d_Pos.OuterXml)
             dictAnswerA.Add("am3dUp", Am3d_Up.OuterXml)
             dictAnswerA.Add("am3dLookAt", Am3d_LookAt.OuterXml)
@@ -147,16 +147,16 @@ Public Class Verifier2_2_1
 
         ' Same rules as the camera: exactly one trans per document, with meterPerModelUnit,
         ' preTrans, scale (with sx, sy and sz), rot and postTrans all present.
-        Dim workCameraMeterPerModelUnitTag As XmlNodeList = xmlDocWorkA.GetElementsByTagName("am3d:trans")
-        For Each workCameraMeterPerModelUnit As XmlNode In workCameraMeterPerModelUnitTag
-            Dim Am3d_MeterPerModelUnit = workCameraMeterPerModelUnit.SelectSingleNode("am3d:meterPerModelUnit", objNamespaceA)
-            Dim Am3d_PreTrans = workCameraMeterPerModelUnit.SelectSingleNode("am3d:preTrans", objNamespaceA)
-            Dim Am3d_Scale = workCameraMeterPerModelUnit.SelectSingleNode("am3d:scale", objNamespaceA)
-            Dim Am3d_SScaleSX = workCameraMeterPerModelUnit.SelectSingleNode("am3d:scale/am3d:sx", objNamespaceA)
-            Dim Am3d_SScaleSY = workCameraMeterPerModelUnit.SelectSingleNode("am3d:scale/am3d:sy", objNamespaceA)
-            Dim Am3d_SScaleSZ = workCameraMeterPerModelUnit.SelectSingleNode("am3d:scale/am3d:sz", objNamespaceA)
-            Dim Am3d_Rot = workCameraMeterPerModelUnit.SelectSingleNode("am3d:rot", objNamespaceA)
-            Dim Am3d_PostTrans = workCameraMeterPerModelUnit.SelectSingleNode("am3d:postTrans", objNamespaceA)
+        Dim workTransformTag As XmlNodeList = xmlDocWorkA.GetElementsByTagName("am3d:trans")
+        For Each workTransform As XmlNode In workTransformTag
+            Dim Am3d_MeterPerModelUnit = workTransform.SelectSingleNode("am3d:meterPerModelUnit", objNamespaceA)
+            Dim Am3d_PreTrans = workTransform.SelectSingleNode("am3d:preTrans", objNamespaceA)
+            Dim Am3d_Scale = workTransform.SelectSingleNode("am3d:scale", objNamespaceA)
+            Dim Am3d_SScaleSX = workTransform.SelectSingleNode("am3d:scale/am3d:sx", objNamespaceA)
+            Dim Am3d_SScaleSY = workTransform.SelectSingleNode("am3d:scale/am3d:sy", objNamespaceA)
+            Dim Am3d_SScaleSZ = workTransform.SelectSingleNode("am3d:scale/am3d:sz", objNamespaceA)
+            Dim Am3d_Rot = workTransform.SelectSingleNode("am3d:rot", objNamespaceA)
+            Dim Am3d_PostTrans = workTransform.SelectSingleNode("am3d:postTrans", objNamespaceA)
             dictworkA.Add("am3dMeterPerModelUnit", Am3d_MeterPerModelUnit.OuterXml)
             dictworkA.Add("am3dPreTrans", Am3d_PreTrans.OuterXml)
             dictworkA.Add("am3dScale", Am3d_Scale.OuterXml)
@@ -189,16 +189,16 @@ Public Class Verifier2_2_1
             Dim Am3d_PostTransAttValDx As String = Am3d_PostTrans.Attributes("dx").Value
         Next
 
-        Dim ans2CameraMeterPerModelUnitTag As XmlNodeList = xmlDocAnswerA.GetElementsByTagName("am3d:trans")
-        For Each workCameraMeterPerModelUnit As XmlNode In ans2CameraMeterPerModelUnitTag
-            Dim Am3d_MeterPerModelUnit = workCameraMeterPerModelUnit.SelectSingleNode("am3d:meterPerModelUnit", objNamespaceQ)
-            Dim Am3d_PreTrans = workCameraMeterPerModelUnit.SelectSingleNode("am3d:preTrans", objNamespaceQ)
-            Dim Am3d_Scale = workCameraMeterPerModelUnit.SelectSingleNode("am3d:scale", objNamespaceQ)
-            Dim Am3d_SScaleSX = workCameraMeterPerModelUnit.SelectSingleNode("am3d:scale/am3d:sx", objNamespaceA)
-            Dim Am3d_SScaleSY = workCameraMeterPerModelUnit.SelectSingleNode("am3d:scale/am3d:sy", objNamespaceA)
-            Dim Am3d_SScaleSZ = workCameraMeterPerModelUnit.SelectSingleNode("am3d:scale/am3d:sz", objNamespaceA)
-            Dim Am3d_Rot = workCameraMeterPerModelUnit.SelectSingleNode("am3d:rot", objNamespaceQ)
-            Dim Am3d_PostTrans = workCameraMeterPerModelUnit.SelectSingleNode("am3d:postTrans", objNamespaceQ)
+        Dim answerTransformTag As XmlNodeList = xmlDocAnswerA.GetElementsByTagName("am3d:trans")
+        For Each answerTransform As XmlNode In answerTransformTag
+            Dim Am3d_MeterPerModelUnit = answerTransform.SelectSingleNode("am3d:meterPerModelUnit", objNamespaceQ)
+            Dim Am3d_PreTrans = answerTransform.SelectSingleNode("am3d:preTrans", objNamespaceQ)
+            Dim Am3d_Scale = answerTransform.SelectSingleNode("am3d:scale", objNamespaceQ)
+            Dim Am3d_SScaleSX = answerTransform.SelectSingleNode("am3d:scale/am3d:sx", objNamespaceA)
+            Dim Am3d_SScaleSY = answerTransform.SelectSingleNode("am3d:scale/am3d:sy", objNamespaceA)
+            Dim Am3d_SScaleSZ = answerTransform.SelectSingleNode("am3d:scale/am3d:sz", objNamespaceA)
+            Dim Am3d_Rot = answerTransform.SelectSingleNode("am3d:rot", objNamespaceQ)
+            Dim Am3d_PostTrans = answerTransform.SelectSingleNode("am3d:postTrans", objNamespaceQ)
             dictAnswerA.Add("am3dMeterPerModelUnit", Am3d_MeterPerModelUnit.OuterXml)
             dictAnswerA.Add("am3dPreTrans", Am3d_PreTrans.OuterXml)
             dictAnswerA.Add("am3dScale", Am3d_Scale.OuterXml)
@@ -246,30 +246,28 @@ Public Class Verifier2_2_1
             Return False
         End If
 
-        Dim workCameraObjViewportTag As XmlNodeList = xmlDocWorkA.GetElementsByTagName("am3d:objViewport")
+        Dim workObjViewportTag As XmlNodeList = xmlDocWorkA.GetElementsByTagName("am3d:objViewport")
         ' This records only whether a viewport is present. The value stays empty when there is no
         ' objViewport and becomes "False" once one exists, because an element's OuterXml is never
         ' blank. Both documents must agree on having a viewport.
         dictworkA.Add("am3dObjViewport", String.Empty)
-        For Each workCameraObjViewport As XmlNode In workCameraObjViewportTag
-            Dim Am3d_OjbViewport = workCameraObjViewport
-            dictworkA("am3dObjViewport") = CStr(String.IsNullOrWhiteSpace(Am3d_OjbViewport.OuterXml))
+        For Each workObjViewport As XmlNode In workObjViewportTag
+            dictworkA("am3dObjViewport") = CStr(String.IsNullOrWhiteSpace(workObjViewport.OuterXml))
         Next
-        Dim ans2CameraObjViewportTag As XmlNodeList = xmlDocAnswerA.GetElementsByTagName("am3d:objViewport")
+        Dim answerObjViewportTag As XmlNodeList = xmlDocAnswerA.GetElementsByTagName("am3d:objViewport")
         dictAnswerA.Add("am3dObjViewport", String.Empty)
-        For Each workCameraObjViewport As XmlNode In ans2CameraObjViewportTag
-            Dim Am3d_OjbViewport = workCameraObjViewport
-            dictAnswerA("am3dObjViewport") = CStr(String.IsNullOrWhiteSpace(Am3d_OjbViewport.OuterXml))
+        For Each answerObjViewport As XmlNode In answerObjViewportTag
+            dictAnswerA("am3dObjViewport") = CStr(String.IsNullOrWhiteSpace(answerObjViewport.OuterXml))
         Next
         If Not dictAnswerA("am3dObjViewport").Equals(dictworkA("am3dObjViewport")) Then
             Return False
         End If
 
         ' Each document needs exactly one ambientLight, with clr and illuminance both present.
-        Dim workCameraAmbientLightTag As XmlNodeList = xmlDocWorkA.GetElementsByTagName("am3d:ambientLight")
-        For Each workCameraAmbientLight As XmlNode In workCameraAmbientLightTag
-            Dim Am3d_Clr = workCameraAmbientLight.SelectSingleNode("am3d:clr", objNamespaceA)
-            Dim Am3d_Illuminance = workCameraAmbientLight.SelectSingleNode("am3d:illuminance", objNamespaceA)
+        Dim workAmbientLightTag As XmlNodeList = xmlDocWorkA.GetElementsByTagName("am3d:ambientLight")
+        For Each workAmbientLight As XmlNode In workAmbientLightTag
+            Dim Am3d_Clr = workAmbientLight.SelectSingleNode("am3d:clr", objNamespaceA)
+            Dim Am3d_Illuminance = workAmbientLight.SelectSingleNode("am3d:illuminance", objNamespaceA)
             dictworkA.Add("am3dclr", Am3d_Clr.OuterXml)
             dictworkA.Add("am3dilluminance", Am3d_Illuminance.OuterXml)
 
@@ -278,15 +276,15 @@ Public Class Verifier2_2_1
             Dim Am3d_IlluminanceAttValN As String = Am3d_Illuminance.Attributes("n").Value
 
         Next
-        Dim ans2CameraAmbientLightTag As XmlNodeList = xmlDocAnswerA.GetElementsByTagName("am3d:ambientLight")
-        For Each workCameraAmbientLight As XmlNode In ans2CameraAmbientLightTag
-            Dim Am3d_Clr = workCameraAmbientLight.SelectSingleNode("am3d:clr", objNamespaceQ)
-            Dim ams3d_Illuminance = workCameraAmbientLight.SelectSingleNode("am3d:illuminance", objNamespaceQ)
+        Dim answerAmbientLightTag As XmlNodeList = xmlDocAnswerA.GetElementsByTagName("am3d:ambientLight")
+        For Each answerAmbientLight As XmlNode In answerAmbientLightTag
+            Dim Am3d_Clr = answerAmbientLight.SelectSingleNode("am3d:clr", objNamespaceQ)
+            Dim Am3d_Illuminance = answerAmbientLight.SelectSingleNode("am3d:illuminance", objNamespaceQ)
             dictAnswerA.Add("am3dclr", Am3d_Clr.OuterXml)
-            dictAnswerA.Add("am3dilluminance", ams3d_Illuminance.OuterXml)
+            dictAnswerA.Add("am3dilluminance", Am3d_Illuminance.OuterXml)
 
-            Dim Am3d_IlluminanceAttValD As String = ams3d_Illuminance.Attributes("d").Value
-            Dim Am3d_IlluminanceAttValN As String = ams3d_Illuminance.Attributes("n").Value
+            Dim Am3d_IlluminanceAttValD As String = Am3d_Illuminance.Attributes("d").Value
+            Dim Am3d_IlluminanceAttValN As String = Am3d_Illuminance.Attributes("n").Value
 
         Next
         ' This clr key comes from ambientLight only. Point light colours are kept in
@@ -298,37 +296,35 @@ Public Class Verifier2_2_1
             Return False
         End If
 
-        Dim workO3dWorkptLights As New List(Of Word3DObjectPtLight)
-        Dim ans2O3dptLights As New List(Of Word3DObjectPtLight)
+        Dim workPtLights As New List(Of Word3DObjectPtLight)
+        Dim answerPtLights As New List(Of Word3DObjectPtLight)
         Dim workptLightTag As XmlNodeList = xmlDocWorkA.GetElementsByTagName("am3d:ptLight")
         For Each workptLightNode As XmlNode In workptLightTag
             Dim Am3d_Clr = workptLightNode.SelectSingleNode("am3d:clr", objNamespaceA)
             Dim Am3d_Intensity = workptLightNode.SelectSingleNode("am3d:intensity", objNamespaceA)
             Dim Am3d_Pos = workptLightNode.SelectSingleNode("am3d:pos", objNamespaceA)
-            Dim O3dptLights As New Word3DObjectPtLight(Am3d_Clr.OuterXml, Am3d_Intensity.OuterXml, Am3d_Pos.OuterXml)
-            workO3dWorkptLights.Add(O3dptLights)
+            workPtLights.Add(New Word3DObjectPtLight(Am3d_Clr.OuterXml, Am3d_Intensity.OuterXml, Am3d_Pos.OuterXml))
         Next
 
-        Dim ans2ptLightTag As XmlNodeList = xmlDocAnswerA.GetElementsByTagName("am3d:ptLight")
-        For Each ans2ptLightNode As XmlNode In ans2ptLightTag
-            Dim Am3d_Clr = ans2ptLightNode.SelectSingleNode("am3d:clr", objNamespaceQ)
-            Dim Am3d_Intensity = ans2ptLightNode.SelectSingleNode("am3d:intensity", objNamespaceQ)
-            Dim Am3d_Pos = ans2ptLightNode.SelectSingleNode("am3d:pos", objNamespaceQ)
-            Dim O3dptLights As New Word3DObjectPtLight(Am3d_Clr.OuterXml, Am3d_Intensity.OuterXml, Am3d_Pos.OuterXml)
-            ans2O3dptLights.Add(O3dptLights)
+        Dim answerPtLightTag As XmlNodeList = xmlDocAnswerA.GetElementsByTagName("am3d:ptLight")
+        For Each answerPtLightNode As XmlNode In answerPtLightTag
+            Dim Am3d_Clr = answerPtLightNode.SelectSingleNode("am3d:clr", objNamespaceQ)
+            Dim Am3d_Intensity = answerPtLightNode.SelectSingleNode("am3d:intensity", objNamespaceQ)
+            Dim Am3d_Pos = answerPtLightNode.SelectSingleNode("am3d:pos", objNamespaceQ)
+            answerPtLights.Add(New Word3DObjectPtLight(Am3d_Clr.OuterXml, Am3d_Intensity.OuterXml, Am3d_Pos.OuterXml))
         Next
 
         ' Lights are paired by their order in the document, not matched by content. The loop runs
         ' over the answer's count, so the work document needs at least as many point lights or the
         ' index throws.
-        For i As Integer = 0 To ans2O3dptLights.Count - 1 Step 1
-            If Not ans2O3dptLights(i).Am3d_PtLightClr.Equals(workO3dWorkptLights(i).Am3d_PtLightClr) Then
+        For i As Integer = 0 To answerPtLights.Count - 1 Step 1
+            If Not answerPtLights(i).Am3d_PtLightClr.Equals(workPtLights(i).Am3d_PtLightClr) Then
                 Return False
             End If
-            If Not ans2O3dptLights(i).Am3d_PtLightIntensity.Equals(workO3dWorkptLights(i).Am3d_PtLightIntensity) Then
+            If Not answerPtLights(i).Am3d_PtLightIntensity.Equals(workPtLights(i).Am3d_PtLightIntensity) Then
                 Return False
             End If
-            If Not ans2O3dptLights(i).Am3d_PtLightPos.Equals(workO3dWorkptLights(i).Am3d_PtLightPos) Then
+            If Not answerPtLights(i).Am3d_PtLightPos.Equals(workPtLights(i).Am3d_PtLightPos) Then
                 Return False
             End If
         Next
