@@ -119,16 +119,16 @@ Public Class Verifier3_1_3
 
                 Dim AnswerTableCellProp As TableCellProperties = AnswerTableCell.TableCellProperties
 
-                Dim WorkvCellWidth As TableCellWidth = WorkTableCellProp.TableCellWidth
+                Dim workCellWidth As TableCellWidth = WorkTableCellProp.TableCellWidth
 
-                If WorkvCellWidth Is Nothing Then
+                If workCellWidth Is Nothing Then
                     Return False
                 End If
 
                 Dim AnswerCellWidth As TableCellWidth = AnswerTableCellProp.TableCellWidth
 
                 ' Only the width type is compared, not the width value.
-                If Not IsSameVal_OpenXmlSimpleType(WorkvCellWidth.Type, AnswerCellWidth.Type) Then
+                If Not IsSameVal_OpenXmlSimpleType(workCellWidth.Type, AnswerCellWidth.Type) Then
                     Return False
                 End If
 
