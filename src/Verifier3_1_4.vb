@@ -23,18 +23,18 @@ Public Class Verifier3_1_4
             Return False
         End If
 
-        Dim docParagaphs As IEnumerable(Of Paragraph) = WorkDocument.GetParagraphs()
-        Dim match_paragraph_Start_index As Integer = docParagaphs.IndexOf(match_paragraph_Start)
-        Dim match_paragraph_End_index As Integer = docParagaphs.IndexOf(match_paragraph_End)
+        Dim docParagraphs As IEnumerable(Of Paragraph) = WorkDocument.GetParagraphs()
+        Dim match_paragraph_Start_index As Integer = docParagraphs.IndexOf(match_paragraph_Start)
+        Dim match_paragraph_End_index As Integer = docParagraphs.IndexOf(match_paragraph_End)
 
         ' The start text must not be the first paragraph and the end text must not be the last, or
         ' these lookups go out of range.
-        Dim match_paragraph_Before As Paragraph = docParagaphs(match_paragraph_Start_index - 1)
-        Dim match_paragraph_After As Paragraph = docParagaphs(match_paragraph_End_index + 1)
+        Dim match_paragraph_Before As Paragraph = docParagraphs(match_paragraph_Start_index - 1)
+        Dim match_paragraph_After As Paragraph = docParagraphs(match_paragraph_End_index + 1)
 
-        Dim paragrah = New WordprocessingDocument.ParagraphWrapper(WorkDocument, match_paragraph_Before)
+        Dim beforeParagraph = New WordprocessingDocument.ParagraphWrapper(WorkDocument, match_paragraph_Before)
         'before段落のテキスト表示が空白であること
-        If Not String.IsNullOrEmpty(paragrah.Text) Then
+        If Not String.IsNullOrEmpty(beforeParagraph.Text) Then
             Return False
         End If
 
@@ -57,35 +57,35 @@ Public Class Verifier3_1_4
         If sectionProp Is Nothing Then
             Return False
         End If
-        Dim sortCoulumn As Columns = sectionProp.Elements(Of Columns).FirstOrDefault()
-        If sortCoulumn Is Nothing Then
+        Dim sectionColumns As Columns = sectionProp.Elements(Of Columns).FirstOrDefault()
+        If sectionColumns Is Nothing Then
             Return False
         End If
 
         '列数 <cols num="2"> ２段（num がなければ１段）
-        If sortCoulumn.ColumnCount Is Nothing OrElse sortCoulumn.ColumnCount.Value <> 2 Then
+        If sectionColumns.ColumnCount Is Nothing OrElse sectionColumns.ColumnCount.Value <> 2 Then
             Return False
         End If
 
         '等幅設定条件（equalWidth がなければ等幅）
-        If sortCoulumn.EqualWidth Is Nothing OrElse sortCoulumn.EqualWidth.Value = True Then
+        If sectionColumns.EqualWidth Is Nothing OrElse sectionColumns.EqualWidth.Value = True Then
             Return False
         End If
 
 
-        Dim sortColms As IEnumerable(Of Column) = sortCoulumn.Elements(Of Column)()
+        Dim columnList As IEnumerable(Of Column) = sectionColumns.Elements(Of Column)()
 
 
         ' Widths are in twips. For example, 5000 and 3000 passes, while 4000 and 4000 fails.
-        Dim apper As Integer = CType(sortColms(0).Width.Value, Integer)
-        Dim lower As Integer = CType(sortColms(1).Width.Value, Integer)
+        Dim firstColumnWidth As Integer = CType(columnList(0).Width.Value, Integer)
+        Dim secondColumnWidth As Integer = CType(columnList(1).Width.Value, Integer)
         '２段目が狭い
-        If lower >= apper Then
+        If secondColumnWidth >= firstColumnWidth Then
             Return False
         End If
 
         '区切り線指定
-        If sortCoulumn.Separator IsNot Nothing AndAlso sortCoulumn.Separator.Value Then
+        If sectionColumns.Separator IsNot Nothing AndAlso sectionColumns.Separator.Value Then
             Return False
         End If
 
