@@ -17,29 +17,29 @@ Public Class Verifier3_1_5
 
         ' Only the last body paragraph is searched, so the model must be anchored there.
         Dim workLastParagraph As Paragraph = WorkDocument.Body.Elements(Of Paragraph).LastOrDefault
-        Dim workAlterrnateContent As AlternateContent = workLastParagraph.Descendants(Of AlternateContent).FirstOrDefault
+        Dim workAlternateContent As AlternateContent = workLastParagraph.Descendants(Of AlternateContent).FirstOrDefault
 
-        If workAlterrnateContent Is Nothing Then
+        If workAlternateContent Is Nothing Then
             Return False
         End If
 
         Dim answerLastParagraph As Paragraph = AnswerDocument.Body.Elements(Of Paragraph).LastOrDefault
-        Dim answerAlterrnateContent As AlternateContent = answerLastParagraph.Descendants(Of AlternateContent).FirstOrDefault
+        Dim answerAlternateContent As AlternateContent = answerLastParagraph.Descendants(Of AlternateContent).FirstOrDefault
 
         '作成者:   作業者に選択された3Dモデルの要素
-        Dim workDrawing As DocumentFormat.OpenXml.Wordprocessing.Drawing = workAlterrnateContent.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing).FirstOrDefault
+        Dim workDrawing As DocumentFormat.OpenXml.Wordprocessing.Drawing = workAlternateContent.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing).FirstOrDefault
         Dim workGraphicData As DocumentFormat.OpenXml.Drawing.GraphicData = workDrawing.Descendants(Of DocumentFormat.OpenXml.Drawing.GraphicData).FirstOrDefault
         ' The model3d content has no typed SDK class, so it is taken as an unknown element and
         ' re-parsed below as plain XML. The first child of graphicData must be such an element.
-        Dim workUnknownElemet As OpenXmlUnknownElement = workGraphicData.FirstChild
+        Dim workUnknownElement As OpenXmlUnknownElement = workGraphicData.FirstChild
 
         '解答:   作業者に選択された3Dモデルと全く同じ要素
-        Dim answerDrawing As DocumentFormat.OpenXml.Wordprocessing.Drawing = answerAlterrnateContent.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing).FirstOrDefault
+        Dim answerDrawing As DocumentFormat.OpenXml.Wordprocessing.Drawing = answerAlternateContent.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing).FirstOrDefault
         Dim answerGraphicData As DocumentFormat.OpenXml.Drawing.GraphicData = answerDrawing.Descendants(Of DocumentFormat.OpenXml.Drawing.GraphicData).FirstOrDefault
-        Dim answerUnknownElemet As OpenXmlUnknownElement = answerGraphicData.FirstChild
+        Dim answerUnknownElement As OpenXmlUnknownElement = answerGraphicData.FirstChild
 
         '3Dオブジェクトの成分同士を比較する
-        If Not IsSame_Word3DObject(workUnknownElemet.OuterXml, answerUnknownElemet.OuterXml) Then
+        If Not IsSame_Word3DObject(workUnknownElement.OuterXml, answerUnknownElement.OuterXml) Then
             Return False
         End If
 
@@ -168,7 +168,7 @@ Public Class Verifier3_1_5
             Dim workScaleSYN As String = workAm3dScaleSY.Attributes("n").Value
             Dim workScaleSZ As String = workAm3dScaleSZ.Attributes("d").Value
             Dim workScaleSZN As String = workAm3dScaleSZ.Attributes("n").Value
-            Dim workRotDZ As String = workAm3dRot.Attributes("ax").Value
+            Dim workRotAx As String = workAm3dRot.Attributes("ax").Value
             Dim workPostTransDZ As String = workAm3dPostTrans.Attributes("dz").Value
             Dim workPostTransDY As String = workAm3dPostTrans.Attributes("dy").Value
             Dim workPostTransDX As String = workAm3dPostTrans.Attributes("dx").Value
@@ -204,7 +204,7 @@ Public Class Verifier3_1_5
             Dim answerScaleSYN As String = answerAm3dScaleSY.Attributes("n").Value
             Dim answerScaleSZ As String = answerAm3dScaleSZ.Attributes("d").Value
             Dim answerScaleSZN As String = answerAm3dScaleSZ.Attributes("n").Value
-            Dim answerRotDZ As String = answerAm3dRot.Attributes("ax").Value
+            Dim answerRotAx As String = answerAm3dRot.Attributes("ax").Value
             Dim answerPostTransDZ As String = answerAm3dPostTrans.Attributes("dz").Value
             Dim answerPostTransDY As String = answerAm3dPostTrans.Attributes("dy").Value
             Dim answerPostTransDX As String = answerAm3dPostTrans.Attributes("dx").Value
@@ -259,8 +259,8 @@ Public Class Verifier3_1_5
             Dim workAm3dIlluminance As XmlNode = AM3dambientLight.SelectSingleNode("am3d:illuminance", workNamespaceManager)
             workDictionary.Add("am3dclr", workAm3dClr.OuterXml)
             workDictionary.Add("am3dilluminance", workAm3dIlluminance.OuterXml)
-            Dim workClrVal As String = workAm3dIlluminance.Attributes("d").Value
-            Dim workClrN As String = workAm3dIlluminance.Attributes("n").Value
+            Dim workIlluminanceVal As String = workAm3dIlluminance.Attributes("d").Value
+            Dim workIlluminanceN As String = workAm3dIlluminance.Attributes("n").Value
         Next
 
         Dim AM3dambientLights_ As XmlNodeList = answerXmlDocument.GetElementsByTagName("am3d:ambientLight")
@@ -269,8 +269,8 @@ Public Class Verifier3_1_5
             Dim answerAm3dIlluminance As XmlNode = AM3dambientLight_.SelectSingleNode("am3d:illuminance", answerNamespaceManager)
             answerDictionary.Add("am3dclr", answerAm3dClr.OuterXml)
             answerDictionary.Add("am3dilluminance", answerAm3dIlluminance.OuterXml)
-            Dim answerClrVal As String = answerAm3dIlluminance.Attributes("d").Value
-            Dim answerClrN As String = answerAm3dIlluminance.Attributes("n").Value
+            Dim answerIlluminanceVal As String = answerAm3dIlluminance.Attributes("d").Value
+            Dim answerIlluminanceN As String = answerAm3dIlluminance.Attributes("n").Value
         Next
 
         If Not answerDictionary("am3dclr").Equals(workDictionary("am3dclr")) Then
@@ -286,38 +286,38 @@ Public Class Verifier3_1_5
         Dim AM3dptLights As XmlNodeList = workXmlDocument.GetElementsByTagName("am3d:ptLight")
         ' Point lights are kept in document order and compared by position, not matched by
         ' content.
-        Dim list = New List(Of Word3DObjectPtLight)
+        Dim workPtLights = New List(Of Word3DObjectPtLight)
         For Each AM3dptLight As XmlNode In AM3dptLights
             Dim workAm3dClr As XmlNode = AM3dptLight.SelectSingleNode("am3d:clr", workNamespaceManager)
             Dim workAm3dintensity As XmlNode = AM3dptLight.SelectSingleNode("am3d:intensity", workNamespaceManager)
             Dim workAm3dPos As XmlNode = AM3dptLight.SelectSingleNode("am3d:pos", workNamespaceManager)
             Dim word3DObjectPtLight As New Word3DObjectPtLight(workAm3dClr.OuterXml, workAm3dintensity.OuterXml, workAm3dPos.OuterXml)
-            list.Add(word3DObjectPtLight)
+            workPtLights.Add(word3DObjectPtLight)
         Next
 
         Dim AM3dptLights_ As XmlNodeList = answerXmlDocument.GetElementsByTagName("am3d:ptLight")
-        Dim list_ = New List(Of Word3DObjectPtLight)
+        Dim answerPtLights = New List(Of Word3DObjectPtLight)
         For Each AM3dptLight_ As XmlNode In AM3dptLights_
             Dim answerAm3dClr As XmlNode = AM3dptLight_.SelectSingleNode("am3d:clr", answerNamespaceManager)
             Dim answerAm3dintensity As XmlNode = AM3dptLight_.SelectSingleNode("am3d:intensity", answerNamespaceManager)
             Dim answerAm3dPos As XmlNode = AM3dptLight_.SelectSingleNode("am3d:pos", answerNamespaceManager)
             Dim word3DObjectPtLight As New Word3DObjectPtLight(answerAm3dClr.OuterXml, answerAm3dintensity.OuterXml, answerAm3dPos.OuterXml)
-            list_.Add(word3DObjectPtLight)
+            answerPtLights.Add(word3DObjectPtLight)
         Next
 
         ' The work must have as many point lights as the answer; with 2 in the answer and 3 in
         ' the work, the model fails.
-        If list.Count <> list_.Count Then
+        If workPtLights.Count <> answerPtLights.Count Then
             Return False
         End If
-        For i As Integer = 0 To list_.Count - 1
-            If Not list_(i).Am3d_PtLightClr.Equals(list(i).Am3d_PtLightClr) Then
+        For i As Integer = 0 To answerPtLights.Count - 1
+            If Not answerPtLights(i).Am3d_PtLightClr.Equals(workPtLights(i).Am3d_PtLightClr) Then
                 Return False
             End If
-            If Not list_(i).Am3d_PtLightIntensity.Equals(list(i).Am3d_PtLightIntensity) Then
+            If Not answerPtLights(i).Am3d_PtLightIntensity.Equals(workPtLights(i).Am3d_PtLightIntensity) Then
                 Return False
             End If
-            If Not list_(i).Am3d_PtLightPos.Equals(list(i).Am3d_PtLightPos) Then
+            If Not answerPtLights(i).Am3d_PtLightPos.Equals(workPtLights(i).Am3d_PtLightPos) Then
                 Return False
             End If
         Next
