@@ -159,17 +159,17 @@ Public Class Verifier3_1_6
                                             .Where(Function(u) u.Text.Equals(TargetParagraphText)).Count() > 0
                     )
                     '段落に設定されているスタイルの型を取得
-                    Dim workStyleType = GetStyleByParagraph(WorkDocument, workParagraph)
+                    Dim workStyle = GetStyleByParagraph(WorkDocument, workParagraph)
                     'スタイルが設定されていない場合
-                    If workStyleType Is Nothing Then
+                    If workStyle Is Nothing Then
                         ' Nothing comes back when no paragraph holds the target text, when it
                         ' has no style id, or when no style's StyleId matches it.
                         Return False
                     Else
                         '段落に設定されているスタイルの型を取得
-                        Dim answerStyleType = GetStyleByParagraph(AnswerDocument, answerParagraph)
+                        Dim answerStyle = GetStyleByParagraph(AnswerDocument, answerParagraph)
                         '段落に同じスタイルの型が設定されていない場合
-                        If Not IsSameVal_OpenXmlSimpleType(workStyleType.StyleName.Val, answerStyleType.StyleName.Val, Nothing) Then
+                        If Not IsSameVal_OpenXmlSimpleType(workStyle.StyleName.Val, answerStyle.StyleName.Val, Nothing) Then
                             ' Styles are compared by their display name (StyleName), not by
                             ' StyleId.
                             Return False
@@ -228,24 +228,24 @@ Public Class Verifier3_1_6
             End If
             ' Of the paragraph mark's run properties, only Color is checked. Other mark formatting
             ' is ignored.
-            Dim workRunProLis = workParagraphProperties.ParagraphMarkRunProperties
-            Dim answerRunProLis = answerParagraphProperties.ParagraphMarkRunProperties
+            Dim workMarkRunProperties = workParagraphProperties.ParagraphMarkRunProperties
+            Dim answerMarkRunProperties = answerParagraphProperties.ParagraphMarkRunProperties
             'マーク書式プロパティ集が存在する
-            If (workRunProLis Is Nothing) Xor (answerRunProLis Is Nothing) Then
+            If (workMarkRunProperties Is Nothing) Xor (answerMarkRunProperties Is Nothing) Then
                 Return False
-            ElseIf Not workRunProLis Is Nothing AndAlso Not answerRunProLis Is Nothing Then
+            ElseIf Not workMarkRunProperties Is Nothing AndAlso Not answerMarkRunProperties Is Nothing Then
                 '「色」要素が存在する場合
-                Dim workColors = workRunProLis.Elements(Of DocumentFormat.OpenXml.Wordprocessing.Color)().FirstOrDefault()
-                Dim answerColors = answerRunProLis.Elements(Of DocumentFormat.OpenXml.Wordprocessing.Color)().FirstOrDefault()
+                Dim workColor = workMarkRunProperties.Elements(Of DocumentFormat.OpenXml.Wordprocessing.Color)().FirstOrDefault()
+                Dim answerColor = answerMarkRunProperties.Elements(Of DocumentFormat.OpenXml.Wordprocessing.Color)().FirstOrDefault()
                 ' A colour passes only when both Val and ThemeColor match. For example, the same
                 ' RGB value with a different theme colour fails.
-                If (workColors Is Nothing) Xor (answerColors Is Nothing) Then
+                If (workColor Is Nothing) Xor (answerColor Is Nothing) Then
                     Return False
-                ElseIf Not workColors Is Nothing AndAlso Not answerColors Is Nothing Then
+                ElseIf Not workColor Is Nothing AndAlso Not answerColor Is Nothing Then
                     '「色」のval属性が異なる
-                    If Not IsSameVal_OpenXmlSimpleType(workColors.Val, answerColors.Val, Nothing) Then
+                    If Not IsSameVal_OpenXmlSimpleType(workColor.Val, answerColor.Val, Nothing) Then
                         Return False
-                    ElseIf Not IsSameVal_OpenXmlSimpleType(workColors.ThemeColor, answerColors.ThemeColor, Nothing) Then
+                    ElseIf Not IsSameVal_OpenXmlSimpleType(workColor.ThemeColor, answerColor.ThemeColor, Nothing) Then
                         Return False
                     End If
                 End If
@@ -268,10 +268,9 @@ Public Class Verifier3_1_6
             If paragraphProp?.ParagraphStyleId Is Nothing Then
                 Return Nothing
             Else
-                Dim style = styles.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Style)() _
+                Return styles.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Style)() _
                         .Where(Function(c) c.StyleId.Value = paragraphProp.ParagraphStyleId.Val.Value) _
                         .FirstOrDefault()
-                Return style
             End If
         End If
     End Function
