@@ -52,12 +52,12 @@ Public Class Verifier3_2_3
         Dim workDiaData As DiagramDataPart = WorkDocument.Document.MainDocumentPart.DiagramDataParts.FirstOrDefault()
         Dim answerDiaData As DiagramDataPart = AnswerDocument.Document.MainDocumentPart.DiagramDataParts.FirstOrDefault()
 
-        Dim textBodyEnList As IEnumerable(Of DocumentFormat.OpenXml.Drawing.Diagrams.TextBody) = workDiaData.RootElement.Descendants(Of DocumentFormat.OpenXml.Drawing.Diagrams.TextBody)()
-        Dim textBodyElesAnsAr As IEnumerable(Of DocumentFormat.OpenXml.Drawing.Diagrams.TextBody) = answerDiaData.RootElement.Descendants(Of DocumentFormat.OpenXml.Drawing.Diagrams.TextBody)()
+        Dim workTextBodies As IEnumerable(Of DocumentFormat.OpenXml.Drawing.Diagrams.TextBody) = workDiaData.RootElement.Descendants(Of DocumentFormat.OpenXml.Drawing.Diagrams.TextBody)()
+        Dim answerTextBodies As IEnumerable(Of DocumentFormat.OpenXml.Drawing.Diagrams.TextBody) = answerDiaData.RootElement.Descendants(Of DocumentFormat.OpenXml.Drawing.Diagrams.TextBody)()
 
         ' The number of diagram text bodies must match the answer's, so adding or deleting shapes
         ' fails even if the remaining text matches.
-        If textBodyEnList.Count <> textBodyElesAnsAr.Count() Then
+        If workTextBodies.Count <> answerTextBodies.Count() Then
             Return False
         End If
 
