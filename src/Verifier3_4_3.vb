@@ -29,7 +29,7 @@ Public Class Verifier3_4_3
     ''' <remarks></remarks>
     Protected Overrides Function VerifyInner() As Boolean
         ' ページ番号フィールド条件判定用
-        Dim fieldItr As Boolean = False
+        Dim fieldFound As Boolean = False
 
         ' フッターの判定
         For Each footer In WorkDocument.Document.MainDocumentPart.FooterParts
@@ -38,25 +38,25 @@ Public Class Verifier3_4_3
                 ' sdtタグ内のフィールドコードの判定
                 If field.InnerText.StartsWith("p. PAGE    \* MERGEFORMAT") Then
                     ' フィールド内のページ番号の配置を取得
-                    Dim JustifyId As Justification = field.Descendants(Of Justification)().FirstOrDefault()
+                    Dim fieldJustification As Justification = field.Descendants(Of Justification)().FirstOrDefault()
                     ' A matching field with no justification is skipped rather than failed,
                     ' and it does not count as found.
-                    If JustifyId Is Nothing Then
+                    If fieldJustification Is Nothing Then
                         Continue For
                     End If
                     ' ページ番号位置の設定合否判定 (右揃え)
-                    If "right".Equals(JustifyId.Val.InnerText) = False Then
+                    If "right".Equals(fieldJustification.Val.InnerText) = False Then
                         ' One matching field that is not right-aligned fails the check, even
                         ' if another footer has a correct one.
                         Return False
                     End If
                     ' フィールドの存在確認のフラグを成立させる
-                    fieldItr = True
+                    fieldFound = True
                 End If
             Next
         Next
         ' False when no footer holds a matching, right-aligned page number field.
-        Return fieldItr
+        Return fieldFound
     End Function
 
     ''' <summary>
@@ -69,8 +69,8 @@ Public Class Verifier3_4_3
         Dim headers As List(Of HeaderPart) = WorkDocument.Document.MainDocumentPart.HeaderParts.ToList()
         ' Any run counts as content, even one with no visible text, so the header must contain
         ' no runs at all.
-        Dim list_obj As IEnumerable(Of HeaderPart) = headers.Where(Function(h) h.Header.Descendants(Of Run)().Count > 0)
-        If list_obj.Count <> 0 Then
+        Dim headersWithRuns As IEnumerable(Of HeaderPart) = headers.Where(Function(h) h.Header.Descendants(Of Run)().Count > 0)
+        If headersWithRuns.Count <> 0 Then
             Return False
         End If
         Return True
