@@ -16,96 +16,96 @@ Public Class Verifier3_3_1
     Protected Overrides Function VerifyInner() As Boolean
 
         ' MeanBookMarkの存在確認
-        Dim EndBookMarkStart As BookmarkStart = GetBookmarkStart(WorkDocument, MeanBookMarkName)
+        Dim workBookMarkStart As BookmarkStart = GetBookmarkStart(WorkDocument, MeanBookMarkName)
 
         ' Only the first bookmark with this name in the main document part is considered, and
         ' if it is missing the check fails.
-        If EndBookMarkStart Is Nothing Then
+        If workBookMarkStart Is Nothing Then
 
             Return False
         End If
 
         ' MeanBookMarkの含まれるParagraphを取得
-        Dim EndBookMarkStartPara As Paragraph = EndBookMarkStart.Ancestors(Of Paragraph)().FirstOrDefault()
+        Dim workBookMarkStartPara As Paragraph = workBookMarkStart.Ancestors(Of Paragraph)().FirstOrDefault()
 
-        If EndBookMarkStartPara Is Nothing Then
-
-            Return False
-        End If
-
-        Dim EndBookMarkStartParaTexts As IEnumerable(Of Text) = EndBookMarkStartPara.Descendants(Of Text)()
-
-        If EndBookMarkStartParaTexts Is Nothing Then
+        If workBookMarkStartPara Is Nothing Then
 
             Return False
         End If
 
-        If EndBookMarkStartParaTexts.Count() = 0 Then
+        Dim workBookMarkStartParaTexts As IEnumerable(Of Text) = workBookMarkStartPara.Descendants(Of Text)()
+
+        If workBookMarkStartParaTexts Is Nothing Then
+
+            Return False
+        End If
+
+        If workBookMarkStartParaTexts.Count() = 0 Then
 
             Return False
         End If
 
         ' Only the first Text element is tested, so MeanTextStart must begin that first run,
         ' not merely the paragraph.
-        Dim EndBookMarkStartParaText As Text = EndBookMarkStartParaTexts(0)
+        Dim workBookMarkStartParaText As Text = workBookMarkStartParaTexts(0)
 
-        If EndBookMarkStartParaText Is Nothing Then
+        If workBookMarkStartParaText Is Nothing Then
 
             Return False
         End If
 
         'Startの型であること
-        If Not EndBookMarkStartParaText.Text.StartsWith(MeanTextStart) Then
+        If Not workBookMarkStartParaText.Text.StartsWith(MeanTextStart) Then
 
             Return False
         End If
 
-        'EndBookMarkStartと対になるMarkEndを取得
-        Dim EndBookMarkEnd As BookmarkEnd = GetBookmarkEnd(WorkDocument, EndBookMarkStart.Id)
+        'workBookMarkStartと対になるMarkEndを取得
+        Dim workBookMarkEnd As BookmarkEnd = GetBookmarkEnd(WorkDocument, workBookMarkStart.Id)
 
-        If EndBookMarkEnd Is Nothing Then
+        If workBookMarkEnd Is Nothing Then
 
             Return False
         End If
 
         ' MeanBookMarkの含まれるParagraphを取得
-        Dim EndBookMarkEndPara As Paragraph = EndBookMarkEnd.Ancestors(Of Paragraph)().FirstOrDefault()
+        Dim workBookMarkEndPara As Paragraph = workBookMarkEnd.Ancestors(Of Paragraph)().FirstOrDefault()
 
-        If EndBookMarkEndPara Is Nothing Then
+        If workBookMarkEndPara Is Nothing Then
             ' A BookmarkEnd can sit outside any paragraph, for example directly in the body
             ' after the range's last paragraph. In that case the nearest earlier sibling
             ' paragraph counts as the end paragraph.
-            EndBookMarkEndPara = EndBookMarkEnd.Parent.Elements(Of Paragraph)().Where(Function(p) EndBookMarkEnd.Parent.Elements().IndexOf(p) < EndBookMarkEnd.Parent.Elements().IndexOf(EndBookMarkEnd)).OrderByDescending(Function(p) EndBookMarkEnd.Parent.Elements().IndexOf(p)).FirstOrDefault()
+            workBookMarkEndPara = workBookMarkEnd.Parent.Elements(Of Paragraph)().Where(Function(p) workBookMarkEnd.Parent.Elements().IndexOf(p) < workBookMarkEnd.Parent.Elements().IndexOf(workBookMarkEnd)).OrderByDescending(Function(p) workBookMarkEnd.Parent.Elements().IndexOf(p)).FirstOrDefault()
 
-            If EndBookMarkEndPara Is Nothing Then
+            If workBookMarkEndPara Is Nothing Then
                 Return False
             End If
 
         End If
 
-        Dim EndBookMarkEndParaTexts As IEnumerable(Of Text) = EndBookMarkEndPara.Descendants(Of Text)()
+        Dim workBookMarkEndParaTexts As IEnumerable(Of Text) = workBookMarkEndPara.Descendants(Of Text)()
 
-        If EndBookMarkEndParaTexts Is Nothing Then
+        If workBookMarkEndParaTexts Is Nothing Then
 
             Return False
         End If
 
-        If EndBookMarkEndParaTexts.Count() = 0 Then
+        If workBookMarkEndParaTexts.Count() = 0 Then
 
             Return False
         End If
 
         ' Only the first Text element is tested, so MeanTextEnd must end that first run, not
         ' the whole paragraph.
-        Dim EndBookMarkEndParaText As Text = EndBookMarkEndParaTexts(0)
+        Dim workBookMarkEndParaText As Text = workBookMarkEndParaTexts(0)
 
-        If EndBookMarkEndParaText Is Nothing Then
+        If workBookMarkEndParaText Is Nothing Then
 
             Return False
         End If
 
         'Endの型であること
-        If Not EndBookMarkEndParaText.Text.EndsWith(MeanTextEnd) Then
+        If Not workBookMarkEndParaText.Text.EndsWith(MeanTextEnd) Then
 
             Return False
         End If
