@@ -13,7 +13,7 @@ Public Class Verifier3_5_6
                                  "手編みセーターの作り方"
                                }
 
-    Private Shared ReadOnly MisstakeTexts As List(Of String) =
+    Private Shared ReadOnly MistakeTexts As List(Of String) =
       New List(Of String) From {
                                 "□準備するもの", "手編みセーターの作り方"
                                }
@@ -102,8 +102,8 @@ Public Class Verifier3_5_6
     ''' </summary>
     Protected Overrides Function VerifyInnerMistake() As Boolean
 
-        For Each MisstakeText In MisstakeTexts
-            Dim paragraph As Paragraph = WorkDocument.GetParagraph(MisstakeText, False, False, True)
+        For Each mistakeText In MistakeTexts
+            Dim paragraph As Paragraph = WorkDocument.GetParagraph(mistakeText, False, False, True)
             If paragraph Is Nothing Then
                 Continue For
             End If
