@@ -76,11 +76,11 @@ Public Class Verifier3_5_7
     Public Function GetDrawingbyName(document As WordprocessingDocument, name As String) As Drawing
 
 
-        Dim Drawingcolelction As IEnumerable(Of Drawing) = document.Body.Descendants(Of Drawing)()
+        Dim drawingCollection As IEnumerable(Of Drawing) = document.Body.Descendants(Of Drawing)()
         Dim returnVal As Drawing = Nothing
 
 
-        For Each Drawing As Drawing In Drawingcolelction
+        For Each Drawing As Drawing In drawingCollection
 
             Dim docProperties As DocProperties = Drawing.Descendants(Of DocProperties).FirstOrDefault()
 
