@@ -33,20 +33,20 @@ Public Class Verifier3_7_1
     ''' <returns></returns>
     Protected Overrides Function VerifyInner() As Boolean
         '課題文書から図形を取得
-        Dim workDrawing As Drawing = Me.GetMinMean()
-        ' Despite its name, answerDrawing is also read from the work document. Each oval must pass
+        Dim workMinMeanDrawing As Drawing = Me.GetMinMean()
+        ' Despite its name, workMaxMeanDrawing is also read from the work document. Each oval must pass
         ' its own position and size limits.
-        Dim answerDrawing As Drawing = Me.GetMaxMean()
+        Dim workMaxMeanDrawing As Drawing = Me.GetMaxMean()
 
         '導線を行った楕円情報がない場合
-        If workDrawing Is Nothing AndAlso answerDrawing Is Nothing Then
+        If workMinMeanDrawing Is Nothing AndAlso workMaxMeanDrawing Is Nothing Then
             ' The check fails only when neither oval passes. One passing oval is enough to
             ' continue.
             Return False
         End If
 
         'どちらかの図形情報を取得
-        Dim firstElement As Drawing = If(workDrawing Is Nothing, answerDrawing, workDrawing)
+        Dim firstElement As Drawing = If(workMinMeanDrawing Is Nothing, workMaxMeanDrawing, workMinMeanDrawing)
 
         '正文書から、図形有する段落を取得
         Dim ansPara As Paragraph = Me.AnswerDocument.GetParagraph(Me.MaxMean.MeanText, True, True, True)
@@ -234,18 +234,18 @@ Public Class Verifier3_7_1
         End If
 
         ' ShapePropertiesの下のPresetGeometryを取得する。
-        Dim workPresetGeomety As A.PresetGeometry = workShapeProperties.Elements(Of A.PresetGeometry)().FirstOrDefault()
-        Dim answerPresetGeomety As A.PresetGeometry = answerShapeProperties.Elements(Of A.PresetGeometry)().FirstOrDefault()
-        If workPresetGeomety Is Nothing Then
+        Dim workPresetGeometry As A.PresetGeometry = workShapeProperties.Elements(Of A.PresetGeometry)().FirstOrDefault()
+        Dim answerPresetGeometry As A.PresetGeometry = answerShapeProperties.Elements(Of A.PresetGeometry)().FirstOrDefault()
+        If workPresetGeometry Is Nothing Then
             Return False
         Else
-            If Not Me.IsSameVal_OpenXmlSimpleType(workPresetGeomety.Preset, answerPresetGeomety.Preset, Nothing) Then
+            If Not Me.IsSameVal_OpenXmlSimpleType(workPresetGeometry.Preset, answerPresetGeometry.Preset, Nothing) Then
                 Return False
             End If
 
             ' The adjust-value lists must be both present or both absent. Their contents are not
             ' compared.
-            If (workPresetGeomety.AdjustValueList Is Nothing) Xor (answerPresetGeomety.AdjustValueList Is Nothing) Then
+            If (workPresetGeometry.AdjustValueList Is Nothing) Xor (answerPresetGeometry.AdjustValueList Is Nothing) Then
                 Return False
             End If
         End If
@@ -270,8 +270,8 @@ Public Class Verifier3_7_1
 
         ' Any VML v:shape under the drawing's grandparent fails the check. V.Oval is a different
         ' type and is not matched.
-        Dim workGraphic As V.Shape = workDrawing.Parent.Parent.Descendants(Of V.Shape).FirstOrDefault
-        If Not IsNothing(workGraphic) Then
+        Dim workVmlShape As V.Shape = workDrawing.Parent.Parent.Descendants(Of V.Shape).FirstOrDefault
+        If Not IsNothing(workVmlShape) Then
             Return False
         End If
 
