@@ -13,11 +13,11 @@ Public Class Verifier3_7_2
 
     Protected Overrides Function VerifyInner() As Boolean
 
-        Dim HeaderPart As System.Collections.Generic.List(Of Packaging.HeaderPart) = Me.WorkDocument.Document.MainDocumentPart.HeaderParts.ToList()
+        Dim headerParts As System.Collections.Generic.List(Of Packaging.HeaderPart) = Me.WorkDocument.Document.MainDocumentPart.HeaderParts.ToList()
 
         ' Any Run fails the check, even one with no text, because runs are counted rather than
         ' their text.
-        If HeaderPart.Where(Function(h) h.Header.Descendants(Of Wordprocessing.Run).Count > 0).Count <> 0 Then
+        If headerParts.Where(Function(h) h.Header.Descendants(Of Wordprocessing.Run).Count > 0).Count <> 0 Then
             Return False
         End If
 
@@ -39,11 +39,11 @@ Public Class Verifier3_7_2
 
     Protected Overrides Function VerifyRealInner() As Boolean
 
-        Dim HeaderPart = Me.WorkDocument.Document.MainDocumentPart.HeaderParts.ToList()
+        Dim headerParts = Me.WorkDocument.Document.MainDocumentPart.HeaderParts.ToList()
 
         ' This repeats the header and footer checks without the author check. Header parts with no
         ' Header root are skipped. Footer roots are not checked for Nothing.
-        If HeaderPart.Where(Function(h) h.Header IsNot Nothing AndAlso h.Header.Descendants(Of Wordprocessing.Run).Count > 0).Count <> 0 Then
+        If headerParts.Where(Function(h) h.Header IsNot Nothing AndAlso h.Header.Descendants(Of Wordprocessing.Run).Count > 0).Count <> 0 Then
             Return False
         End If
 
@@ -83,7 +83,7 @@ Public Class Verifier3_7_2
 
         ' T needs a public constructor taking the outer XML as a String. Without one,
         ' GetConstructor returns Nothing and Invoke throws.
-        Dim OpenXmlElementConstructiorInfo As ConstructorInfo =
+        Dim OpenXmlElementConstructorInfo As ConstructorInfo =
             GetType(T).GetConstructor(
                 New List(Of System.Type)(
                 New System.Type() {GetType(String)}).ToArray)
@@ -91,7 +91,7 @@ Public Class Verifier3_7_2
         For i As Integer = 0 To nodeList.Count - 1
             Dim n As XmlNode = nodeList(i)
             OpenXmlELementList.Add(
-                CType(OpenXmlElementConstructiorInfo.Invoke(
+                CType(OpenXmlElementConstructorInfo.Invoke(
                         New List(Of Object)(New Object() {n.OuterXml}).ToArray),
                     T))
         Next
