@@ -18,17 +18,15 @@ Public Class Verifier4_1_1
 
         ' Entry order in the comments-extended part decides which comment is which. The first
         ' entry must be marked done and the second must not be.
-        Dim foundCommentExErstPart = oCommentEx(0)
-        Dim foundCommentExErst = CType(foundCommentExErstPart, Office2013.Word.CommentEx)
+        Dim foundFirstCommentEx = CType(oCommentEx(0), Office2013.Word.CommentEx)
 
-        If foundCommentExErst.Done.Value = False Then 'Erstcomment 
+        If foundFirstCommentEx.Done.Value = False Then 'Erstcomment 
             Return False
         End If
 
-        Dim foundCommentExZwaitPart = oCommentEx(1)
-        Dim foundCommentExZwait = CType(foundCommentExZwaitPart, Office2013.Word.CommentEx)
+        Dim foundSecondCommentEx = CType(oCommentEx(1), Office2013.Word.CommentEx)
 
-        If foundCommentExZwait.Done.Value = True Then 'Zwaitのcomment  done comment
+        If foundSecondCommentEx.Done.Value = True Then 'Zwaitのcomment  done comment
             Return False
         ElseIf WorkOfficeManager.LastStatus.ShowComments = False Then
             Return False
