@@ -15,19 +15,19 @@ Public Class Verifier4_1_2
     If workParagraph Is Nothing Then Return False
 
     Dim workTargetParagraphIndex As Integer = WorkDocument.Body.Elements(Of Paragraph).IndexOf(workParagraph)
-    Dim workParagraphDit As Paragraph = WorkDocument.Body.Elements(Of Paragraph)()(workTargetParagraphIndex - 1)
-    Dim workSectionProperts As SectionProperties = workParagraphDit.Descendants(Of SectionProperties).FirstOrDefault()
-    If workSectionProperts Is Nothing Then Return False
+    Dim workPreviousParagraph As Paragraph = WorkDocument.Body.Elements(Of Paragraph)()(workTargetParagraphIndex - 1)
+    Dim workSectionProperties As SectionProperties = workPreviousParagraph.Descendants(Of SectionProperties).FirstOrDefault()
+    If workSectionProperties Is Nothing Then Return False
 
     ' The way a section starts is stored in the sectPr that ends that section, not in the one
     ' before the heading. That sectPr is found by matching revision ids, falling back to the
     ' body's last sectPr.
-    Dim s2 As SectionProperties = WorkDocument.Body.Descendants(Of SectionProperties).Where(Function(s) (s.RsidSect.Value = workSectionProperts.RsidR.Value OrElse s.RsidSect.Value = workSectionProperts.RsidSect.Value) AndAlso Not s.Equals(workSectionProperts)).LastOrDefault()
-    If s2 Is Nothing Then
-      s2 = WorkDocument.Body.Descendants(Of SectionProperties).LastOrDefault()
+    Dim workClosingSectionProperties As SectionProperties = WorkDocument.Body.Descendants(Of SectionProperties).Where(Function(s) (s.RsidSect.Value = workSectionProperties.RsidR.Value OrElse s.RsidSect.Value = workSectionProperties.RsidSect.Value) AndAlso Not s.Equals(workSectionProperties)).LastOrDefault()
+    If workClosingSectionProperties Is Nothing Then
+      workClosingSectionProperties = WorkDocument.Body.Descendants(Of SectionProperties).LastOrDefault()
     End If
 
-    Dim workSectionType As SectionType = s2.Elements(Of SectionType).FirstOrDefault()
+    Dim workSectionType As SectionType = workClosingSectionProperties.Elements(Of SectionType).FirstOrDefault()
     ' A missing type element passes, because an absent section type means next page.
     If Not workSectionType Is Nothing AndAlso Not workSectionType.Val.Value = SectionMarkValues.NextPage Then Return False
 
