@@ -30,10 +30,10 @@ Public Class Verifier4_1_4
         If workTable Is Nothing Then Return False
         'TargetBeforeTextの次にあるTextを第一行として指定する
         Dim workTargetTable = WorkDocument.GetParagraph(TargetBeforeText, True, False, True).NextSibling(Of W.Table)()
-        Dim workstargetParagraph = WorkDocument.GetParagraph(TargetBeforeText, True, False, True).NextSibling(Of W.Paragraph)()
+        Dim workTargetParagraph = WorkDocument.GetParagraph(TargetBeforeText, True, False, True).NextSibling(Of W.Paragraph)()
         ' Passes only when the table's index among all body children equals that paragraph's index
         ' counted over body paragraphs alone.
-        If WorkDocument.Body.IndexOf(workTable) <> WorkDocument.Body.Elements(Of W.Paragraph).IndexOf(workstargetParagraph) Then Return False
+        If WorkDocument.Body.IndexOf(workTable) <> WorkDocument.Body.Elements(Of W.Paragraph).IndexOf(workTargetParagraph) Then Return False
         '作業ファイル・解答ファイルの第一行にあるテーブルの行数が同じかを確認
         Dim workTableRows = workTable.Elements(Of W.TableRow).ToList()
         Dim answerTableRows = answerTable.Elements(Of W.TableRow).ToList()
@@ -62,21 +62,21 @@ Public Class Verifier4_1_4
 
         ' Only the first two grid columns are measured; any further columns need only match in
         ' count.
-        Dim Descendant1 = workTable.Descendants(Of W.GridColumn)()
-        Dim Descendant2 = answerTable.Descendants(Of W.GridColumn)()
-        If Descendant1.Count <> Descendant2.Count Then Return False
-        For i = 0 To Descendant1.Count - 1
-            Dim workWidth = Descendant1(i)
-            Dim answerWidth = Descendant2(i)
+        Dim workGridColumns = workTable.Descendants(Of W.GridColumn)()
+        Dim answerGridColumns = answerTable.Descendants(Of W.GridColumn)()
+        If workGridColumns.Count <> answerGridColumns.Count Then Return False
+        For i = 0 To workGridColumns.Count - 1
+            Dim workGridColumn = workGridColumns(i)
+            Dim answerGridColumn = answerGridColumns(i)
 
             Select Case i
                 Case 0
                     '既存の幅だと解答として不足であることを判定する文字列
-                    If workWidth.Width.Value.Equals("2835") Then Return False
+                    If workGridColumn.Width.Value.Equals("2835") Then Return False
                     '範囲指定の比較
-                    If IsSameVal_OpenXmlSimpleType(workWidth.Width, answerWidth.Width, 110) = False Then Return False
+                    If IsSameVal_OpenXmlSimpleType(workGridColumn.Width, answerGridColumn.Width, 110) = False Then Return False
                 Case 1
-                    If IsSameVal_OpenXmlSimpleType(workWidth.Width, answerWidth.Width) = False Then Return False
+                    If IsSameVal_OpenXmlSimpleType(workGridColumn.Width, answerGridColumn.Width) = False Then Return False
             End Select
         Next
         Return True
