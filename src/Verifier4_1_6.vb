@@ -52,13 +52,13 @@ Public Class Verifier4_1_6
     Protected Overrides Function VerifyInner() As Boolean
 
         'すべてのRunのChangeProperityを取得し、RunChangeProperityがあれば、Falseになるようにしておく。
-        Dim workRunProperitiesChanges = WorkDocument.Body.Descendants(Of W.RunPropertiesChange)()
+        Dim workRunPropertiesChanges = WorkDocument.Body.Descendants(Of W.RunPropertiesChange)()
         ' Any formatting change anywhere in the body fails, not only one in the target paragraph.
-        If workRunProperitiesChanges.Count <> 0 Then Return False
+        If workRunPropertiesChanges.Count <> 0 Then Return False
         'すべてのエレメントのInsertRunを取得し、あればFalseになるようにしておく。
-        Dim workInsertedRuncs = WorkDocument.Body.Descendants(Of W.InsertedRun)()
+        Dim workInsertedRuns = WorkDocument.Body.Descendants(Of W.InsertedRun)()
         ' Deleted runs are not counted here.
-        If workInsertedRuncs.Count() <> 0 Then Return False
+        If workInsertedRuns.Count() <> 0 Then Return False
         'ターゲットになる文字を取得
         Dim workTargetParagraph = WorkDocument.GetParagraph(TargetText, True, True, True)
         If workTargetParagraph Is Nothing Then Return False
