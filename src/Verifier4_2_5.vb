@@ -11,7 +11,7 @@ Imports Zalrovan.Mos.Mos2019.Core
 Public Class Verifier4_2_5
     Inherits AbstractWordprocessingDocumentVerifier
 
-    Private Const ColorCodeAqua As String = "FFE599"
+    Private Const ColorCodeLightGold As String = "FFE599"
 
     Protected Overrides Function VerifyInner() As Boolean
 
@@ -22,7 +22,7 @@ Public Class Verifier4_2_5
 
 
         '背景色が設定されていない場合NG
-        If documentBackground.Color Is Nothing OrElse Not ColorCodeAqua.Equals(documentBackground.Color.Value) Then Return False
+        If documentBackground.Color Is Nothing OrElse Not ColorCodeLightGold.Equals(documentBackground.Color.Value) Then Return False
 
         'テーマの色
         If documentBackground.ThemeColor Is Nothing OrElse documentBackground.ThemeColor.Value <> DocumentFormat.OpenXml.Wordprocessing.ThemeColorValues.Accent4 Then Return False
