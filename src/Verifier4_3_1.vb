@@ -14,7 +14,7 @@ Public Class Verifier4_3_1
 
     Private Const TargetBeforeText As String = "自己管理できているか、下の項目をチェックしてみましょう。"
 
-    Private Const TargetAfeterText As String = "規則正しい睡眠と休息を！"
+    Private Const TargetAfterText As String = "規則正しい睡眠と休息を！"
 
     Protected Overrides Function VerifyInner() As Boolean
 
@@ -24,9 +24,9 @@ Public Class Verifier4_3_1
         If WorkDocument.GetTables().Count() <> AnswerDocument.GetTables().Count() Then Return False
 
 
-        Dim workParagraphs As IEnumerable(Of Paragraph) = GetTargetParagraphList(WorkDocument, TargetBeforeText, TargetAfeterText)
+        Dim workParagraphs As IEnumerable(Of Paragraph) = GetTargetParagraphList(WorkDocument, TargetBeforeText, TargetAfterText)
         If workParagraphs Is Nothing OrElse workParagraphs.Count = 0 Then Return False
-        Dim answerParagraphs As IEnumerable(Of Paragraph) = GetTargetParagraphList(AnswerDocument, TargetBeforeText, TargetAfeterText)
+        Dim answerParagraphs As IEnumerable(Of Paragraph) = GetTargetParagraphList(AnswerDocument, TargetBeforeText, TargetAfterText)
 
         'workParagrapshとanswerParagraphsの数が同じであること
         If workParagraphs.Count <> answerParagraphs.Count Then Return False
@@ -47,20 +47,19 @@ Public Class Verifier4_3_1
     '対象範囲内にある段落を全て取得します
     Private Function GetTargetParagraphList(document As WordprocessingDocument, beforeText As String, afterText As String) As IEnumerable(Of Paragraph)
         '範囲指定文字列が存在しないといけない
-        Dim beforePprgraph = document.GetParagraph(beforeText, True, False, True)
+        Dim beforeParagraph = document.GetParagraph(beforeText, True, False, True)
         ' Returns Nothing when either marker paragraph cannot be found.
-        If beforePprgraph Is Nothing Then Return Nothing
-        Dim beforePprgraphIdx As Integer = document.GetParagraphs.IndexOf(beforePprgraph)
+        If beforeParagraph Is Nothing Then Return Nothing
+        Dim beforeParagraphIdx As Integer = document.GetParagraphs.IndexOf(beforeParagraph)
 
-        Dim afterPprgraph = document.GetParagraph(afterText, True, False, True)
-        If afterPprgraph Is Nothing Then Return Nothing
-        Dim afterPprgraphIdx As Integer = document.GetParagraphs.IndexOf(afterPprgraph)
+        Dim afterParagraph = document.GetParagraph(afterText, True, False, True)
+        If afterParagraph Is Nothing Then Return Nothing
+        Dim afterParagraphIdx As Integer = document.GetParagraphs.IndexOf(afterParagraph)
 
         ' Keeps paragraphs strictly between the two marker paragraphs. Both markers are
         ' excluded.
-        Dim targetTables As IEnumerable(Of Paragraph) = document.GetParagraphs().Where(Function(t) document.GetParagraphs().IndexOf(t) > beforePprgraphIdx AndAlso afterPprgraphIdx > document.GetParagraphs().IndexOf(t))
+        Return document.GetParagraphs().Where(Function(t) document.GetParagraphs().IndexOf(t) > beforeParagraphIdx AndAlso afterParagraphIdx > document.GetParagraphs().IndexOf(t))
 
-        Return targetTables
     End Function
 
     Private Function IsSameParagraphText(workParagraph As Paragraph, answerParagraph As Paragraph) As Boolean
