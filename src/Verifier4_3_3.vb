@@ -33,17 +33,15 @@ Public Class Verifier4_3_3
         If Not IsSameVal_OpenXmlSimpleType(workFootnoteProperties.NumberingFormat?.Val, answerFootnoteProperties.NumberingFormat?.Val, Nothing) Then Return False
 
         'work
-        Dim wMainDocumentPart As MainDocumentPart = CType(WorkDocument.Document.MainDocumentPart, MainDocumentPart)
         ' This counts footnote reference marks in the main document, not entries in the
         ' footnotes part. The work file needs the same number of references as the answer.
-        Dim wfootnpteRefs As IEnumerable(Of FootnoteReference) = wMainDocumentPart.RootElement.Descendants(Of FootnoteReference)
+        Dim wFootnoteRefs As IEnumerable(Of FootnoteReference) = WorkDocument.Document.MainDocumentPart.RootElement.Descendants(Of FootnoteReference)
 
         'answer
-        Dim aMainDocumentPart As MainDocumentPart = CType(AnswerDocument.Document.MainDocumentPart, MainDocumentPart)
-        Dim afootnpteRefs As IEnumerable(Of FootnoteReference) = aMainDocumentPart.RootElement.Descendants(Of FootnoteReference)
+        Dim aFootnoteRefs As IEnumerable(Of FootnoteReference) = AnswerDocument.Document.MainDocumentPart.RootElement.Descendants(Of FootnoteReference)
 
         '脚注の数が異なっていたらNG
-        If wfootnpteRefs.Count <> afootnpteRefs.Count Then Return False
+        If wFootnoteRefs.Count <> aFootnoteRefs.Count Then Return False
 
         Return True
 
