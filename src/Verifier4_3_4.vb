@@ -12,7 +12,7 @@ Public Class Verifier4_3_4
   ''' Paragraphs whose runs must keep the answer's formatting, so that an effect applied beyond the
   ''' target fails.
   ''' </summary>
-  Private Shared ReadOnly MisstakeTexts As List(Of String) = New List(Of String)(New String() {
+  Private Shared ReadOnly MistakeTexts As List(Of String) = New List(Of String)(New String() {
     "ストレスは溜め込まないようにしている",
     "国民皆保険制度のもと"
   })
@@ -36,7 +36,7 @@ Public Class Verifier4_3_4
   End Function
 
   Protected Overrides Function VerifyInnerMistake() As Boolean
-    For Each s As String In MisstakeTexts
+    For Each s As String In MistakeTexts
       Dim workParagraph As Paragraph = WorkDocument.GetParagraph(s, True, True, True)
       Dim answerParagraph As Paragraph = AnswerDocument.GetParagraph(s, True, True, True)
       If workParagraph Is Nothing Then Return False
