@@ -21,10 +21,10 @@ Public Class Verifier4_3_5
 
         ' 'テキスト ボックス 1' という名前が付けられたグループに属するObjectを文書内から検索することで、
         ' 対象グループのObjectを特定します
-        Dim workDrawing = GetDrawingbyGroupId(WorkDocument, TargetGroupName)
+        Dim workDrawing = GetDrawingByGroupName(WorkDocument, TargetGroupName)
         If workDrawing Is Nothing Then Return False
 
-        Dim answerDrawing = GetDrawingbyGroupId(AnswerDocument, TargetGroupName)
+        Dim answerDrawing = GetDrawingByGroupName(AnswerDocument, TargetGroupName)
 
         Dim wAnchor = workDrawing.Anchor
         Dim aAnchor = answerDrawing.Anchor
@@ -55,7 +55,7 @@ Public Class Verifier4_3_5
         Return True
     End Function
 
-    Public Function GetDrawingbyGroupId(document As WordprocessingDocument, groupName As String) As Drawing
+    Public Function GetDrawingByGroupName(document As WordprocessingDocument, groupName As String) As Drawing
         ' Returns the first drawing in the body whose first docPr name equals the given name
         ' exactly, or Nothing. Drawings in headers and footers are not searched.
         Dim drawingList As IEnumerable(Of Drawing) = document.Body.Descendants(Of Drawing)()
@@ -63,12 +63,12 @@ Public Class Verifier4_3_5
 
         For Each drawing As Drawing In drawingList
 
-            Dim foundDocPropertie As DW082DrawingObj.DocProperties = drawing.Descendants(Of DW082DrawingObj.DocProperties)().FirstOrDefault()
-            If foundDocPropertie Is Nothing Then
+            Dim foundDocProperties As DW082DrawingObj.DocProperties = drawing.Descendants(Of DW082DrawingObj.DocProperties)().FirstOrDefault()
+            If foundDocProperties Is Nothing Then
                 Continue For ' let's move next.
             End If
 
-            Dim isMatch As Boolean = groupName.Equals(foundDocPropertie.Name)
+            Dim isMatch As Boolean = groupName.Equals(foundDocProperties.Name)
 
             If isMatch Then
                 findDrawing = drawing
