@@ -65,15 +65,15 @@ Public Class Verifier4_4_1
         If WkPrRuns.ElementAtOrDefault(wkRunIndex + 1) Is Nothing Then Return False
         '指定がうまくいったら、Idを捜索し、変数に格納するelements(of W.runl)
         Dim wkScrRunNext As W.Run = WkPrRuns.ElementAtOrDefault(wkRunIndex + 1)
-        Dim wkScrRunFirstFootNoteRefernce As W.FootnoteReference = wkScrRunNext.Elements(Of W.FootnoteReference).FirstOrDefault
-        If wkScrRunFirstFootNoteRefernce Is Nothing Then Return False
+        Dim wkScrRunFirstFootNoteReference As W.FootnoteReference = wkScrRunNext.Elements(Of W.FootnoteReference).FirstOrDefault
+        If wkScrRunFirstFootNoteReference Is Nothing Then Return False
         '解答の捜索
         Dim awScrRunNext As W.Run = AwPrRuns.ElementAtOrDefault(awRunIndex + 1)
-        Dim awScrRunFirstFootNoteRefernce As W.FootnoteReference = awScrRunNext.Elements(Of W.FootnoteReference).FirstOrDefault
+        Dim awScrRunFirstFootNoteReference As W.FootnoteReference = awScrRunNext.Elements(Of W.FootnoteReference).FirstOrDefault
 
         '作業ファイルと解答ファイルのfootnote(脚注)を取得する
-        Dim workfootnote As W.Footnote = GetFootnote(WorkDocument, CInt(wkScrRunFirstFootNoteRefernce.Id.Value))
-        Dim answerfootnote As W.Footnote = GetFootnote(AnswerDocument, CInt(awScrRunFirstFootNoteRefernce.Id.Value))
+        Dim workfootnote As W.Footnote = GetFootnote(WorkDocument, CInt(wkScrRunFirstFootNoteReference.Id.Value))
+        Dim answerfootnote As W.Footnote = GetFootnote(AnswerDocument, CInt(awScrRunFirstFootNoteReference.Id.Value))
         If workfootnote Is Nothing Then Return False
         'ユーザの設定している脚注の中のscrrunの中にschrRunPropertyがあるかを確認する
         If answerfootnote.Descendants(Of W.RunStyle)().Count() <> workfootnote.Descendants(Of W.RunStyle)().Count() Then Return False
