@@ -16,16 +16,16 @@ Public Class Verifier4_4_2
     Protected Overrides Function VerifyInner() As Boolean
         'ヘッダー
         Dim workHeaderParts = WorkDocument.Document.MainDocumentPart.HeaderParts
-        Dim arswerHeaderParts = AnswerDocument.Document.MainDocumentPart.HeaderParts
+        Dim answerHeaderParts = AnswerDocument.Document.MainDocumentPart.HeaderParts
         ' Differing header counts fail before pairing, so ElementAt below never runs past the
         ' answer's list.
-        If workHeaderParts.Count <> arswerHeaderParts.Count Then
+        If workHeaderParts.Count <> answerHeaderParts.Count Then
             Return False
         End If
         For n = 0 To workHeaderParts.Count - 1
 
             Dim wHPart = workHeaderParts.ElementAt(n)
-            Dim aHPart = arswerHeaderParts.ElementAt(n)
+            Dim aHPart = answerHeaderParts.ElementAt(n)
 
             If Not IsSameHeader(wHPart, aHPart) Then
                 Return False
@@ -98,9 +98,9 @@ Public Class Verifier4_4_2
         End If
         ' Only the first plain run is compared, and it is expected to hold the anchored text
         ' box that IsSameParagraphRun inspects.
-        Dim workNoramlRun = workParagraph.Elements(Of Run).FirstOrDefault
-        Dim answerNoramlRun = answerParagraph.Elements(Of Run).FirstOrDefault
-        If IsSameParagraphRun(workNoramlRun, answerNoramlRun) = False Then
+        Dim workNormalRun = workParagraph.Elements(Of Run).FirstOrDefault
+        Dim answerNormalRun = answerParagraph.Elements(Of Run).FirstOrDefault
+        If IsSameParagraphRun(workNormalRun, answerNormalRun) = False Then
             Return False
         End If
         For n = 0 To workSdtRuns.Count - 1
@@ -244,14 +244,14 @@ Public Class Verifier4_4_2
             End If
         End If
 
-        Dim workJutification = workParagraphProperties.Justification
-        Dim answerJutification = answerParagraphProperties.Justification
-        If workJutification Is Nothing Xor answerJutification Is Nothing Then
+        Dim workJustification = workParagraphProperties.Justification
+        Dim answerJustification = answerParagraphProperties.Justification
+        If workJustification Is Nothing Xor answerJustification Is Nothing Then
             Return False
-        ElseIf workJutification IsNot Nothing AndAlso
-               answerJutification IsNot Nothing Then
-            If IsSameVal_OpenXmlSimpleType(workJutification.Val,
-                                          answerJutification.Val, Nothing) = False Then
+        ElseIf workJustification IsNot Nothing AndAlso
+               answerJustification IsNot Nothing Then
+            If IsSameVal_OpenXmlSimpleType(workJustification.Val,
+                                          answerJustification.Val, Nothing) = False Then
                 Return False
             End If
         End If
@@ -308,13 +308,13 @@ Public Class Verifier4_4_2
             Return False
         End If
 
-        Dim workSdtAlies = workSdtProperties.Elements(Of SdtAlias).FirstOrDefault
-        Dim answerSdtAlies = answerSdtProperties.Elements(Of SdtAlias).FirstOrDefault
-        If workSdtAlies Is Nothing Xor answerSdtAlies Is Nothing Then
+        Dim workSdtAlias = workSdtProperties.Elements(Of SdtAlias).FirstOrDefault
+        Dim answerSdtAlias = answerSdtProperties.Elements(Of SdtAlias).FirstOrDefault
+        If workSdtAlias Is Nothing Xor answerSdtAlias Is Nothing Then
             Return False
-        ElseIf workSdtAlies IsNot Nothing AndAlso answerSdtAlies IsNot Nothing Then
-            If IsSameVal_OpenXmlSimpleType(workSdtAlies.Val,
-            answerSdtAlies.Val, Nothing) = False Then
+        ElseIf workSdtAlias IsNot Nothing AndAlso answerSdtAlias IsNot Nothing Then
+            If IsSameVal_OpenXmlSimpleType(workSdtAlias.Val,
+            answerSdtAlias.Val, Nothing) = False Then
                 Return False
             End If
         End If
