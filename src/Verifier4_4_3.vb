@@ -16,13 +16,13 @@ Public Class Verifier4_4_3
 
     Protected Overrides Function VerifyInner() As Boolean
         ' Only the work document may lack the block, and the answer is expected to contain it.
-        Dim workPList = GetAlternateContent(WorkDocument)
-        If workPList Is Nothing Then
+        Dim workAlternateContent = GetAlternateContent(WorkDocument)
+        If workAlternateContent Is Nothing Then
             Return False
         End If
-        Dim answerPList = GetAlternateContent(AnswerDocument)
-        Dim workAlterFall = workPList.Elements(Of AlternateContentFallback)().FirstOrDefault
-        Dim answerAlterFall = answerPList.Elements(Of AlternateContentFallback)().FirstOrDefault
+        Dim answerAlternateContent = GetAlternateContent(AnswerDocument)
+        Dim workAlterFall = workAlternateContent.Elements(Of AlternateContentFallback)().FirstOrDefault
+        Dim answerAlterFall = answerAlternateContent.Elements(Of AlternateContentFallback)().FirstOrDefault
 
         Dim workShape = workAlterFall.Descendants(Of Shape)().FirstOrDefault
         Dim answerShape = answerAlterFall.Descendants(Of Shape)().FirstOrDefault
@@ -35,14 +35,14 @@ Public Class Verifier4_4_3
     End Function
 
     Private Function GetAlternateContent(wordDoc As WordprocessingDocument) As AlternateContent
-        Dim answerPList As AlternateContent = Nothing
+        Dim foundAlternateContent As AlternateContent = Nothing
         For Each ph In wordDoc.Body.Descendants(Of AlternateContent)()
             If ph.InnerText.Contains(TargetText) Then
-                answerPList = ph
+                foundAlternateContent = ph
                 Exit For
             End If
         Next
-        Return answerPList
+        Return foundAlternateContent
     End Function
 
 End Class
