@@ -23,31 +23,31 @@ Public Class Verifier4_5_2
             Return False
         End If
 
-        Dim oldPart = WorkDocument.Document.MainDocumentPart.DiagramStyleParts.FirstOrDefault
-        Dim oldDef = oldPart.StyleDefinition
+        Dim workPart = WorkDocument.Document.MainDocumentPart.DiagramStyleParts.FirstOrDefault
+        Dim workDef = workPart.StyleDefinition
         Dim answerData = AnswerDocument.Body.Descendants(Of GraphicData).FirstOrDefault(
             Function(g) TargetObjectUri.Equals(g.Uri.Value))
         Dim answerPart = AnswerDocument.Document.MainDocumentPart.DiagramStyleParts.FirstOrDefault
         Dim answerDef = answerPart.StyleDefinition
         ' The diagram style is matched by the uniqueId of each document's first diagram style
         ' part.
-        If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(oldDef.UniqueId, answerDef.UniqueId, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(workDef.UniqueId, answerDef.UniqueId, Nothing) Then
             Return False
         End If
 
         ' The persisted layout part holds the rendered shapes and their texts.
-        Dim oldCompPart = WorkDocument.Document.MainDocumentPart.DiagramPersistLayoutParts.FirstOrDefault
+        Dim workCompPart = WorkDocument.Document.MainDocumentPart.DiagramPersistLayoutParts.FirstOrDefault
         Dim answerCompPart = AnswerDocument.Document.MainDocumentPart.DiagramPersistLayoutParts.FirstOrDefault
-        If oldCompPart Is Nothing Then
+        If workCompPart Is Nothing Then
             Return False
         End If
-        Dim shapes = oldCompPart.RootElement.Elements(Of DocumentFormat.OpenXml.Office.Drawing.ShapeTree).FirstOrDefault
-        If shapes Is Nothing Then
+        Dim workShapeTree = workCompPart.RootElement.Elements(Of DocumentFormat.OpenXml.Office.Drawing.ShapeTree).FirstOrDefault
+        If workShapeTree Is Nothing Then
             Return False
         End If
-        Dim answerShapes = answerCompPart.RootElement.Elements(Of DocumentFormat.OpenXml.Office.Drawing.ShapeTree).FirstOrDefault
-        Dim shapeGroups = shapes.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)
-        Dim answerShapeGroups = answerShapes.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)
+        Dim answerShapeTree = answerCompPart.RootElement.Elements(Of DocumentFormat.OpenXml.Office.Drawing.ShapeTree).FirstOrDefault
+        Dim shapeGroups = workShapeTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)
+        Dim answerShapeGroups = answerShapeTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)
 
         If shapeGroups.Count <> answerShapeGroups.Count Then
             Return False
