@@ -182,52 +182,52 @@ Public Class Verifier4_5_3
     ''' Each margin is compared by width and by unit type, so the same number in a different
     ''' unit fails, e.g. 108 as dxa against 108 as pct.
     ''' </summary>
-    Private Function IsSameTblCellMar(workTbleCellMar As TableCellMarginDefault, answerTbleCellMar As TableCellMarginDefault) As Boolean
+    Private Function IsSameTblCellMar(workTblCellMar As TableCellMarginDefault, answerTblCellMar As TableCellMarginDefault) As Boolean
         '上
-        If ((workTbleCellMar.TopMargin Is Nothing) Xor (answerTbleCellMar.TopMargin Is Nothing)) Then
+        If ((workTblCellMar.TopMargin Is Nothing) Xor (answerTblCellMar.TopMargin Is Nothing)) Then
             Return False
         End If
-        If Not (workTbleCellMar.TopMargin Is Nothing OrElse answerTbleCellMar.TopMargin Is Nothing) Then
-            If Not (IsSameVal_OpenXmlSimpleType(workTbleCellMar.TopMargin.Width, answerTbleCellMar.TopMargin.Width, Nothing)) Then
+        If Not (workTblCellMar.TopMargin Is Nothing OrElse answerTblCellMar.TopMargin Is Nothing) Then
+            If Not (IsSameVal_OpenXmlSimpleType(workTblCellMar.TopMargin.Width, answerTblCellMar.TopMargin.Width, Nothing)) Then
                 Return False
             End If
-            If Not (IsSameVal_OpenXmlSimpleType(workTbleCellMar.TopMargin.Type(), answerTbleCellMar.TopMargin.Type(), Nothing)) Then
+            If Not (IsSameVal_OpenXmlSimpleType(workTblCellMar.TopMargin.Type(), answerTblCellMar.TopMargin.Type(), Nothing)) Then
                 Return False
             End If
         End If
         '左
-        If ((workTbleCellMar.TableCellLeftMargin Is Nothing) Xor (answerTbleCellMar.TableCellLeftMargin Is Nothing)) Then
+        If ((workTblCellMar.TableCellLeftMargin Is Nothing) Xor (answerTblCellMar.TableCellLeftMargin Is Nothing)) Then
             Return False
         End If
-        If Not (workTbleCellMar.TableCellLeftMargin Is Nothing OrElse answerTbleCellMar.TableCellLeftMargin Is Nothing) Then
-            If Not (IsSameVal_OpenXmlSimpleType(workTbleCellMar.TableCellLeftMargin.Width, answerTbleCellMar.TableCellLeftMargin.Width, Nothing)) Then
+        If Not (workTblCellMar.TableCellLeftMargin Is Nothing OrElse answerTblCellMar.TableCellLeftMargin Is Nothing) Then
+            If Not (IsSameVal_OpenXmlSimpleType(workTblCellMar.TableCellLeftMargin.Width, answerTblCellMar.TableCellLeftMargin.Width, Nothing)) Then
                 Return False
             End If
-            If Not (IsSameVal_OpenXmlSimpleType(workTbleCellMar.TableCellLeftMargin.Type(), answerTbleCellMar.TableCellLeftMargin.Type(), Nothing)) Then
+            If Not (IsSameVal_OpenXmlSimpleType(workTblCellMar.TableCellLeftMargin.Type(), answerTblCellMar.TableCellLeftMargin.Type(), Nothing)) Then
                 Return False
             End If
         End If
         '下
-        If ((workTbleCellMar.BottomMargin Is Nothing) Xor (answerTbleCellMar.BottomMargin Is Nothing)) Then
+        If ((workTblCellMar.BottomMargin Is Nothing) Xor (answerTblCellMar.BottomMargin Is Nothing)) Then
             Return False
         End If
-        If Not (workTbleCellMar.BottomMargin Is Nothing OrElse answerTbleCellMar.BottomMargin Is Nothing) Then
-            If Not (IsSameVal_OpenXmlSimpleType(workTbleCellMar.BottomMargin.Width, answerTbleCellMar.BottomMargin.Width, Nothing)) Then
+        If Not (workTblCellMar.BottomMargin Is Nothing OrElse answerTblCellMar.BottomMargin Is Nothing) Then
+            If Not (IsSameVal_OpenXmlSimpleType(workTblCellMar.BottomMargin.Width, answerTblCellMar.BottomMargin.Width, Nothing)) Then
                 Return False
             End If
-            If Not (IsSameVal_OpenXmlSimpleType(workTbleCellMar.BottomMargin.Type(), answerTbleCellMar.BottomMargin.Type(), Nothing)) Then
+            If Not (IsSameVal_OpenXmlSimpleType(workTblCellMar.BottomMargin.Type(), answerTblCellMar.BottomMargin.Type(), Nothing)) Then
                 Return False
             End If
         End If
         '右
-        If ((workTbleCellMar.TableCellRightMargin Is Nothing) Xor (answerTbleCellMar.TableCellRightMargin Is Nothing)) Then
+        If ((workTblCellMar.TableCellRightMargin Is Nothing) Xor (answerTblCellMar.TableCellRightMargin Is Nothing)) Then
             Return False
         End If
-        If Not (workTbleCellMar.TableCellRightMargin Is Nothing OrElse answerTbleCellMar.TableCellRightMargin Is Nothing) Then
-            If Not (IsSameVal_OpenXmlSimpleType(workTbleCellMar.TableCellRightMargin.Width, answerTbleCellMar.TableCellRightMargin.Width, Nothing)) Then
+        If Not (workTblCellMar.TableCellRightMargin Is Nothing OrElse answerTblCellMar.TableCellRightMargin Is Nothing) Then
+            If Not (IsSameVal_OpenXmlSimpleType(workTblCellMar.TableCellRightMargin.Width, answerTblCellMar.TableCellRightMargin.Width, Nothing)) Then
                 Return False
             End If
-            If Not (IsSameVal_OpenXmlSimpleType(workTbleCellMar.TableCellRightMargin.Type(), answerTbleCellMar.TableCellRightMargin.Type(), Nothing)) Then
+            If Not (IsSameVal_OpenXmlSimpleType(workTblCellMar.TableCellRightMargin.Type(), answerTblCellMar.TableCellRightMargin.Type(), Nothing)) Then
                 Return False
             End If
         End If
@@ -270,13 +270,13 @@ Public Class Verifier4_5_3
         End If
         If Not (workTableRowProperty Is Nothing OrElse answerTableRowProperty Is Nothing) Then
             '行の配置
-            Dim workTblJsti As TableJustification = workTableRowProperty.Elements(Of TableJustification)().FirstOrDefault()
-            Dim answerTblJsti As TableJustification = answerTableRowProperty.Elements(Of TableJustification)().FirstOrDefault()
-            If ((workTblJsti Is Nothing) Xor (answerTblJsti Is Nothing)) Then
+            Dim workTblJustification As TableJustification = workTableRowProperty.Elements(Of TableJustification)().FirstOrDefault()
+            Dim answerTblJustification As TableJustification = answerTableRowProperty.Elements(Of TableJustification)().FirstOrDefault()
+            If ((workTblJustification Is Nothing) Xor (answerTblJustification Is Nothing)) Then
                 Return False
             End If
-            If Not (workTblJsti Is Nothing OrElse answerTblJsti Is Nothing) Then
-                If Not (IsSameVal_OpenXmlSimpleType(workTblJsti.Val, answerTblJsti.Val, Nothing)) Then
+            If Not (workTblJustification Is Nothing OrElse answerTblJustification Is Nothing) Then
+                If Not (IsSameVal_OpenXmlSimpleType(workTblJustification.Val, answerTblJustification.Val, Nothing)) Then
                     Return False
                 End If
             End If
@@ -293,12 +293,12 @@ Public Class Verifier4_5_3
     Private Function IsSameSdtBlock(workSdtBlock As SdtBlock, answerSdtBlock As SdtBlock) As Boolean
         'プロパティ
         Dim workSdtProp As SdtProperties = workSdtBlock.SdtProperties
-        Dim answerSdtProo As SdtProperties = answerSdtBlock.SdtProperties
-        If ((workSdtProp Is Nothing) Xor (answerSdtProo Is Nothing)) Then
+        Dim answerSdtProp As SdtProperties = answerSdtBlock.SdtProperties
+        If ((workSdtProp Is Nothing) Xor (answerSdtProp Is Nothing)) Then
             Return False
-        ElseIf Not (workSdtProp Is Nothing OrElse answerSdtProo Is Nothing) Then
+        ElseIf Not (workSdtProp Is Nothing OrElse answerSdtProp Is Nothing) Then
             Dim workSdtRPr As RunProperties = workSdtProp.Elements(Of RunProperties).FirstOrDefault()
-            Dim answerSdtRPr As RunProperties = answerSdtProo.Elements(Of RunProperties).FirstOrDefault()
+            Dim answerSdtRPr As RunProperties = answerSdtProp.Elements(Of RunProperties).FirstOrDefault()
             If ((workSdtRPr.Caps Is Nothing) Xor (answerSdtRPr.Caps Is Nothing)) Then
                 Return False
             End If
@@ -311,7 +311,7 @@ Public Class Verifier4_5_3
 
             '内容（InnerText)
             Dim workSdtAlias As SdtAlias = workSdtProp.Elements(Of SdtAlias).FirstOrDefault()
-            Dim answerSdtAlias As SdtAlias = answerSdtProo.Elements(Of SdtAlias).FirstOrDefault()
+            Dim answerSdtAlias As SdtAlias = answerSdtProp.Elements(Of SdtAlias).FirstOrDefault()
 
             If ((workSdtAlias Is Nothing) Xor (answerSdtAlias Is Nothing)) Then
                 Return False
@@ -339,16 +339,16 @@ Public Class Verifier4_5_3
 
         If paraWork Is Nothing Then Return False
 
-        Dim drawingWork As Run = paraWork.Elements(Of Run).FirstOrDefault(Function(t) t.Descendants(Of Drawing).Count() <> 0)
-        Dim drawingResult As Run = paraResult.Elements(Of Run).FirstOrDefault(Function(t) t.Descendants(Of Drawing).Count() <> 0)
-        If drawingWork Is Nothing Then Return False
+        Dim drawingRunWork As Run = paraWork.Elements(Of Run).FirstOrDefault(Function(t) t.Descendants(Of Drawing).Count() <> 0)
+        Dim drawingRunResult As Run = paraResult.Elements(Of Run).FirstOrDefault(Function(t) t.Descendants(Of Drawing).Count() <> 0)
+        If drawingRunWork Is Nothing Then Return False
 
-        Dim propWorkDoc As DocProperties = drawingWork.Descendants(Of DocProperties).FirstOrDefault()
-        Dim propReaultDoc As DocProperties = drawingResult.Descendants(Of DocProperties).FirstOrDefault()
+        Dim propWorkDoc As DocProperties = drawingRunWork.Descendants(Of DocProperties).FirstOrDefault()
+        Dim propResultDoc As DocProperties = drawingRunResult.Descendants(Of DocProperties).FirstOrDefault()
 
         If propWorkDoc Is Nothing Then Return False
-        If Not (IsSameVal_OpenXmlSimpleType(propWorkDoc.Title, propReaultDoc.Title, Nothing)) Then Return False
-        If Not (IsSameVal_OpenXmlSimpleType(propWorkDoc.Description, propReaultDoc.Description, Nothing)) Then Return False
+        If Not (IsSameVal_OpenXmlSimpleType(propWorkDoc.Title, propResultDoc.Title, Nothing)) Then Return False
+        If Not (IsSameVal_OpenXmlSimpleType(propWorkDoc.Description, propResultDoc.Description, Nothing)) Then Return False
 
         Return True
     End Function
@@ -409,11 +409,11 @@ Public Class Verifier4_5_3
             End If
             For idx2 = 0 To answerSolidFillLength - 1
                 If ((workSolidFill.ElementAtOrDefault(idx2) IsNot Nothing) And (answerSolidFill.ElementAtOrDefault(idx2) IsNot Nothing)) Then
-                    Dim WorkSchemeClr As A.SchemeColor = workSolidFill.ElementAtOrDefault(idx2).Descendants(Of A.SchemeColor).FirstOrDefault()
-                    Dim anserSchemeClr As A.SchemeColor = answerSolidFill.ElementAtOrDefault(idx2).Descendants(Of A.SchemeColor).FirstOrDefault()
+                    Dim workSchemeClr As A.SchemeColor = workSolidFill.ElementAtOrDefault(idx2).Descendants(Of A.SchemeColor).FirstOrDefault()
+                    Dim answerSchemeClr As A.SchemeColor = answerSolidFill.ElementAtOrDefault(idx2).Descendants(Of A.SchemeColor).FirstOrDefault()
 
                     '色の比較
-                    If Not (IsSameVal_OpenXmlSimpleType(WorkSchemeClr?.Val, anserSchemeClr?.Val, Nothing)) Then
+                    If Not (IsSameVal_OpenXmlSimpleType(workSchemeClr?.Val, answerSchemeClr?.Val, Nothing)) Then
                         Return False
                     End If
 
@@ -460,8 +460,7 @@ Public Class Verifier4_5_3
     ''' Nothing when no paragraph has the bookmark.
     ''' </summary>
     Private Function GetParagraphByBookmarkName(document As WordprocessingDocument, bookmarkName As String) As Paragraph
-        Dim ps As IEnumerable(Of Paragraph) = document.GetParagraphs()
-        Return ps.FirstOrDefault(
+        Return document.GetParagraphs().FirstOrDefault(
             Function(t)
                 Return t.Elements(Of BookmarkStart)().Where(Function(i) i.Name.Value.ToString() = bookmarkName).Count() <> 0
             End Function)
