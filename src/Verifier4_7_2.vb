@@ -12,7 +12,7 @@ Public Class Verifier4_7_2
     Inherits AbstractWordprocessingDocumentVerifier
 
     Private Const TargetBeforeText As String = "「九月二十日のころ、"
-    Private Const TargetAfeterText As String = "月見るけしきなり。」"
+    Private Const TargetAfterText As String = "月見るけしきなり。」"
 
     Public Sub New()
         MyBase.New()
@@ -20,8 +20,8 @@ Public Class Verifier4_7_2
 
     Protected Overrides Function VerifyInner() As Boolean
 
-        Dim workParagraphs As IEnumerable(Of Paragraph) = GetTargetParagraphList(WorkDocument, TargetBeforeText, TargetAfeterText)
-        Dim ansParagraphs As IEnumerable(Of Paragraph) = GetTargetParagraphList(AnswerDocument, TargetBeforeText, TargetAfeterText)
+        Dim workParagraphs As IEnumerable(Of Paragraph) = GetTargetParagraphList(WorkDocument, TargetBeforeText, TargetAfterText)
+        Dim ansParagraphs As IEnumerable(Of Paragraph) = GetTargetParagraphList(AnswerDocument, TargetBeforeText, TargetAfterText)
         If workParagraphs Is Nothing Then Return False
 
         ' Work and answer paragraphs are paired by position within their ranges. The work
@@ -29,11 +29,11 @@ Public Class Verifier4_7_2
         For i = 0 To workParagraphs.Count - 1
 
             Dim workPara As Paragraph = workParagraphs(i)
-            Dim anserPara As Paragraph = ansParagraphs(i)
+            Dim ansPara As Paragraph = ansParagraphs(i)
 
             '行間の行数設定が不適切な場合は不正解
             Dim workSpacingBetweenLines As SpacingBetweenLines = workPara.ParagraphProperties?.SpacingBetweenLines
-            Dim ansSpacingBetweenLines As SpacingBetweenLines = anserPara.ParagraphProperties?.SpacingBetweenLines
+            Dim ansSpacingBetweenLines As SpacingBetweenLines = ansPara.ParagraphProperties?.SpacingBetweenLines
 
             ' Fails when only one side sets spacing. When neither side does, only the spacing
             ' comparison is skipped; the indent check below still runs.
@@ -52,7 +52,7 @@ Public Class Verifier4_7_2
 
             'インデントが不適切な場合は不正解
             Dim workIndentation As Indentation = workPara.ParagraphProperties?.Indentation
-            Dim ansIndentation As Indentation = anserPara.ParagraphProperties?.Indentation
+            Dim ansIndentation As Indentation = ansPara.ParagraphProperties?.Indentation
 
             If (workIndentation Is Nothing) Xor (ansIndentation Is Nothing) = True Then
                 Return False
