@@ -72,11 +72,11 @@ Public Class Verifier4_7_4
 
         Dim workDoc As XmlDocument = New XmlDocument()
         workDoc.Load(workImagePart.GetStream())
-        Dim answreDoc As XmlDocument = New XmlDocument()
-        answreDoc.Load(answerImagePart.GetStream())
+        Dim answerDoc As XmlDocument = New XmlDocument()
+        answerDoc.Load(answerImagePart.GetStream())
 
         Dim workSVG As XmlNodeList = workDoc.GetElementsByTagName("svg")
-        Dim answerSVG As XmlNodeList = answreDoc.GetElementsByTagName("svg")
+        Dim answerSVG As XmlNodeList = answerDoc.GetElementsByTagName("svg")
 
         If Not answerSVG(0).ChildNodes(0).InnerText.Equals(workSVG(0).ChildNodes(0).InnerText) Then
             Return False
@@ -129,11 +129,11 @@ Public Class Verifier4_7_4
         Dim answerImagePart = AnswerDocument.Document.MainDocumentPart.ImageParts(0)
         Dim workDoc As XmlDocument = New XmlDocument()
         workDoc.Load(workImagePart.GetStream())
-        Dim answreDoc As XmlDocument = New XmlDocument()
-        answreDoc.Load(answerImagePart.GetStream())
+        Dim answerDoc As XmlDocument = New XmlDocument()
+        answerDoc.Load(answerImagePart.GetStream())
 
         Dim workSVG As XmlNodeList = workDoc.GetElementsByTagName("svg")
-        Dim answerSVG As XmlNodeList = answreDoc.GetElementsByTagName("svg")
+        Dim answerSVG As XmlNodeList = answerDoc.GetElementsByTagName("svg")
 
         ' This is a substring test, so other text around the class name in that node is
         ' allowed.
