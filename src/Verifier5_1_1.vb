@@ -170,16 +170,16 @@ Public Class Verifier5_1_1
             Return False
         End If
         'wkの領域内に、mark外の要素が存在するか確認する
-        Dim wfmJcs As IEnumerable(Of ForegroundMark) = wkBackgroundRemoval.Elements(Of ForegroundMark)()
+        Dim wkForegroundMarks As IEnumerable(Of ForegroundMark) = wkBackgroundRemoval.Elements(Of ForegroundMark)()
         ' At least one foreground mark is required, so an empty mark set fails.
-        If wfmJcs.Count = 0 Then
+        If wkForegroundMarks.Count = 0 Then
             Return False
         End If
         ' Each mark's two endpoints go to IsPointInsideGeometry with the outline. A single
         ' rejected mark fails the whole task.
-        For Each wfmJc As ForegroundMark In wfmJcs
-            Dim firstPoint As Point = New Point With {.X = wfmJc.FirstXCoordinate.Value, .Y = wfmJc.FirstYCoordinate.Value}
-            Dim secondPoint As Point = New Point With {.X = wfmJc.SecondXCoordinate.Value, .Y = wfmJc.SecondYCoordinate.Value}
+        For Each wkForegroundMark As ForegroundMark In wkForegroundMarks
+            Dim firstPoint As Point = New Point With {.X = wkForegroundMark.FirstXCoordinate.Value, .Y = wkForegroundMark.FirstYCoordinate.Value}
+            Dim secondPoint As Point = New Point With {.X = wkForegroundMark.SecondXCoordinate.Value, .Y = wkForegroundMark.SecondYCoordinate.Value}
             If Not IsPointInsideGeometry(firstPoint, secondPoint, CoordinateList) Then
                 Return False
             End If
