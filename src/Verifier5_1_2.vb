@@ -33,8 +33,7 @@ Public Class Verifier5_1_2
         If imEffect Is Nothing Then
             Return Nothing
         End If
-        Dim artMark As ArtisticMarker = imEffect.Descendants(Of ArtisticMarker).FirstOrDefault()
-        Return artMark
+        Return imEffect.Descendants(Of ArtisticMarker).FirstOrDefault()
     End Function
 
 End Class
