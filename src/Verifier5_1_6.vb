@@ -16,7 +16,7 @@ Inherits AbstractWordprocessingDocumentVerifier
 ' TargetParagraph（※） と AfterParagraph（．）は1対1の対応をしているので
 ' 比較のために TargetParagraph に影響を与えないよう注意する
 Private Shared _targetParagraphTextList As List(Of String)
-Private Shared _beforeParagraphTextList As List(Of String)
+Private Shared _afterParagraphTextList As List(Of String)
 
 Private ReadOnly Property TargetParagraphTextList As List(Of String)
 Get
@@ -37,12 +37,12 @@ Private ReadOnly Property AfterParagraphTextList As List(Of String)
 Get
 ' This shared field backs AfterParagraphTextList and is filled once, on first
 ' read.
-If _beforeParagraphTextList Is Nothing Then
-	_beforeParagraphTextList = New List(Of String)()
-	_beforeParagraphTextList.Add("ミネラル")
-	_beforeParagraphTextList.Add("食物繊維")
+If _afterParagraphTextList Is Nothing Then
+	_afterParagraphTextList = New List(Of String)()
+	_afterParagraphTextList.Add("ミネラル")
+	_afterParagraphTextList.Add("食物繊維")
 End If
-Return _beforeParagraphTextList
+Return _afterParagraphTextList
 End Get
 End Property
 
