@@ -14,8 +14,8 @@ Public Class Verifier5_2_4
             Return False
         End If
 
-        Dim tbl1 = CType(Me.WorkDocument.GetTables().FirstOrDefault(), Table)
-        Dim tbl2 = CType(Me.AnswerDocument.GetTables().FirstOrDefault(), Table)
+        Dim tbl1 = Me.WorkDocument.GetTables().FirstOrDefault()
+        Dim tbl2 = Me.AnswerDocument.GetTables().FirstOrDefault()
 
         Dim trs1 = tbl1.Elements(Of TableRow)
         Dim trs2 = tbl2.Elements(Of TableRow)
@@ -25,31 +25,31 @@ Public Class Verifier5_2_4
         If trs1.Count <> trs2.Count Then
             Return False
         End If
-        Dim trsCount As Integer = trs2.Count - 1
+        Dim trsLastIndex As Integer = trs2.Count - 1
 
         Dim tcs1 As IEnumerable(Of TableCell)
         Dim tcs2 As IEnumerable(Of TableCell)
         Dim pas1 As IEnumerable(Of Paragraph)
         Dim pas2 As IEnumerable(Of Paragraph)
 
-        For r = 0 To trsCount
+        For r = 0 To trsLastIndex
             tcs1 = trs1(r).Elements(Of TableCell)
             tcs2 = trs2(r).Elements(Of TableCell)
 
             If tcs1.Count <> tcs2.Count Then
                 Return False
             End If
-            Dim tcsCount As Integer = tcs2.Count - 1
+            Dim tcsLastIndex As Integer = tcs2.Count - 1
 
-            For c = 0 To tcsCount
+            For c = 0 To tcsLastIndex
                 pas1 = tcs1(c).Descendants(Of Paragraph)
                 pas2 = tcs2(c).Descendants(Of Paragraph)
 
                 If pas1.Count < pas2.Count Then
                     Return False
                 End If
-                Dim paCount As Integer = pas2.Count - 1
-                For p = 0 To paCount
+                Dim paLastIndex As Integer = pas2.Count - 1
+                For p = 0 To paLastIndex
 
                     If pas1(p).ParagraphProperties Is Nothing AndAlso pas2(p).ParagraphProperties Is Nothing Then
                         Continue For
