@@ -9,15 +9,15 @@ Public Class Verifier5_2_5
     Protected Overrides Function VerifyInner() As Boolean
 
         '一本目の表を取得
-        Dim work1 As Table = WorkDocument.GetTables.FirstOrDefault(Function(t) t.Descendants(Of Text).Where(Function(te) te.Text.Equals(TargetText)).Count > 0)
+        Dim workTable As Table = WorkDocument.GetTables.FirstOrDefault(Function(t) t.Descendants(Of Text).Where(Function(te) te.Text.Equals(TargetText)).Count > 0)
         '二本目の表を取得
-        Dim work2 As Table = AnswerDocument.GetTables.Where(Function(t) t.Descendants(Of Text).Where(Function(te) te.Text.Equals(TargetText)).Count > 0).FirstOrDefault()
+        Dim answerTable As Table = AnswerDocument.GetTables.Where(Function(t) t.Descendants(Of Text).Where(Function(te) te.Text.Equals(TargetText)).Count > 0).FirstOrDefault()
 
-        If work1 Is Nothing Then
+        If workTable Is Nothing Then
             Return False
         End If
 
-        If Not IsSameTableHeader(work1, work2) Then
+        If Not IsSameTableHeader(workTable, answerTable) Then
             Return False
         End If
 
@@ -30,17 +30,17 @@ Public Class Verifier5_2_5
     ''' </summary>
     Private Function IsSameTableHeader(workTable As Table, answerTable As Table) As Boolean
         ' Only direct rows are compared, paired by index.
-        Dim work = workTable.Elements(Of TableRow)()
-        Dim answer = answerTable.Elements(Of TableRow)()
+        Dim workRows = workTable.Elements(Of TableRow)()
+        Dim answerRows = answerTable.Elements(Of TableRow)()
 
         '行数が違えば誤り
-        If Not work.Count = answer.Count Then
+        If Not workRows.Count = answerRows.Count Then
             Return False
         End If
 
-        For i As Integer = 0 To work.Count - 1
-            Dim workRow As TableRow = work(i)
-            Dim answerRow As TableRow = answer(i)
+        For i As Integer = 0 To workRows.Count - 1
+            Dim workRow As TableRow = workRows(i)
+            Dim answerRow As TableRow = answerRows(i)
 
             'どちらか片方にだけ行の詳細がある場合
             If workRow.TableRowProperties Is Nothing Xor answerRow.TableRowProperties Is Nothing Then
