@@ -17,17 +17,17 @@ Public Class Verifier5_2_2
     Protected Overrides Function VerifyInner() As Boolean
 
         'ユーザー(作業)ドキュメントの中から条件のテーブルを取り出し
-        Dim workTable As Table = WorkDocument.GetTables().FirstOrDefault(CType(
+        Dim workTable As Table = WorkDocument.GetTables().FirstOrDefault(
                 Function(t As Table) As Boolean
                     ' A table is picked when one Text element equals the heading exactly. If
                     ' the heading is split across several runs, no single Text matches.
                     Return t.Descendants(Of Text).Where(Function(u) u.Text.Equals(TargetTableText)).Count > 0
-                End Function, Func(Of Table, Boolean)))
+                End Function)
         'サンプル(模範)ドキュメントの中から条件のテーブルを取り出し（比較用）
-        Dim answerTable As Table = AnswerDocument.GetTables().FirstOrDefault(CType(
+        Dim answerTable As Table = AnswerDocument.GetTables().FirstOrDefault(
                 Function(t As Table) As Boolean
                     Return t.Descendants(Of Text).Where(Function(u) u.Text.Equals(TargetTableText)).Count > 0
-                End Function, Func(Of Table, Boolean)))
+                End Function)
 
         'テーブルの中の行を取り出し
         Dim workRows As IEnumerable(Of TableRow) = workTable.Elements(Of TableRow)()

@@ -41,15 +41,15 @@ Public Class Verifier5_2_3
 
         '指定されたテーブルの行数が変わっていないことをチェック
         'ユーザー(作業)ドキュメントの中から条件のテーブルを取り出し
-        Dim workTable As Table = workTables.FirstOrDefault(CType(
+        Dim workTable As Table = workTables.FirstOrDefault(
                 Function(t As Table) As Boolean
                     Return t.Descendants(Of Text).Where(Function(u) u.Text.Equals(TargetTableText)).Count > 0
-                End Function, Func(Of Table, Boolean)))
+                End Function)
         'サンプル(模範)ドキュメントの中から条件のテーブルを取り出し（比較用）
-        Dim answerTable As Table = answerTables.FirstOrDefault(CType(
+        Dim answerTable As Table = answerTables.FirstOrDefault(
                 Function(t As Table) As Boolean
                     Return t.Descendants(Of Text).Where(Function(u) u.Text.Equals(TargetTableText)).Count > 0
-                End Function, Func(Of Table, Boolean)))
+                End Function)
 
         ' Only row counts are compared for this table. Its cell text and formatting are not
         ' checked.
@@ -63,18 +63,18 @@ Public Class Verifier5_2_3
     Protected Overrides Function VerifyInnerMistake() As Boolean
 
         'ユーザー(作業)ドキュメントの中から条件のテーブルを取り出し
-        Dim workTable As Table = WorkDocument.GetTables().FirstOrDefault(CType(
+        Dim workTable As Table = WorkDocument.GetTables().FirstOrDefault(
                 Function(t As Table) As Boolean
                     ' This lookup uses an exact single-Text match, as in the main check. The
                     ' method returns True when this other table's row count equals the
                     ' model's.
                     Return t.Descendants(Of Text).Where(Function(u) u.Text.Equals(CheckTableText)).Count > 0
-                End Function, Func(Of Table, Boolean)))
+                End Function)
         'サンプル(模範)ドキュメントの中から条件のテーブルを取り出し（比較用）
-        Dim answerTable As Table = AnswerDocument.GetTables().FirstOrDefault(CType(
+        Dim answerTable As Table = AnswerDocument.GetTables().FirstOrDefault(
                 Function(t As Table) As Boolean
                     Return t.Descendants(Of Text).Where(Function(u) u.Text.Equals(CheckTableText)).Count > 0
-                End Function, Func(Of Table, Boolean)))
+                End Function)
 
         Return workTable.Elements(Of TableRow)().Count = answerTable.Elements(Of TableRow)().Count
     End Function
