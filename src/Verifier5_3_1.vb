@@ -77,10 +77,10 @@ Public Class Verifier5_3_1
         End If
         ' Both indexes are taken over Body.ChildElements, so equal values mean the link stayed in
         ' the target paragraph.
-        Dim phParagraphIndex As Integer = WorkDocument.Body.ChildElements.IndexOf(parentParagraph)
+        Dim parentParagraphIndex As Integer = WorkDocument.Body.ChildElements.IndexOf(parentParagraph)
 
         '本文に移動していないかの判定
-        If Not (parentParagraphIndex1 = phParagraphIndex) Then
+        If Not (parentParagraphIndex1 = parentParagraphIndex) Then
             Return False
         End If
 
