@@ -18,9 +18,9 @@ Public Class Verifier5_3_4
         Dim WpCoreProperty As Packaging.CoreFilePropertiesPart = WorkDocument.Document.CoreFilePropertiesPart
 
         '作成者タグ取得
-        Dim createrText As String = Me.GetFirstInnerTextByTagName(WpCoreProperty, "dc:creator")
+        Dim creatorText As String = Me.GetFirstInnerTextByTagName(WpCoreProperty, "dc:creator")
         '削除されていることを確認
-        If Not String.IsNullOrEmpty(createrText) Then
+        If Not String.IsNullOrEmpty(creatorText) Then
             Return False
         End If
 
