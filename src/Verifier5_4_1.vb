@@ -85,7 +85,7 @@ Public Class Verifier5_4_1
     End Function
 
     Private Function VerifyInnerMistakeCheck(MistakeTargetTexts As List(Of String)) As Boolean
-        Dim mistakeCount As Integer = 0
+        Dim textIndex As Integer = 0
 
         For Each paragraphText As String In MistakeTargetTexts
             If WorkDocument.GetParagraph(paragraphText, False, True, True) Is Nothing Then
@@ -102,10 +102,10 @@ Public Class Verifier5_4_1
                 End If
                 ap = AnswerDocument.GetParagraph(paragraphText, False, True, True)
             Else
-                If AnswerDocument.GetParagraph(MistakeTargetTextsB(mistakeCount), False, True, True) Is Nothing Then
+                If AnswerDocument.GetParagraph(MistakeTargetTextsB(textIndex), False, True, True) Is Nothing Then
                     Return False
                 End If
-                ap = AnswerDocument.GetParagraph(MistakeTargetTextsB(mistakeCount), False, True, True)
+                ap = AnswerDocument.GetParagraph(MistakeTargetTextsB(textIndex), False, True, True)
             End If
             '段落記号のサイズ
 
@@ -124,7 +124,7 @@ Public Class Verifier5_4_1
                 Return False
             End If
             ' Tracks the position in the list for indexing B.
-            mistakeCount = mistakeCount + 1
+            textIndex = textIndex + 1
         Next
         Return True
     End Function
