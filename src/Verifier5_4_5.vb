@@ -21,23 +21,23 @@ Public Class Verifier5_4_5
 
            ' Elements only returns direct child runs, so runs inside hyperlinks or content
            ' controls are neither counted nor checked.
-           Dim wp = workParagraph.Elements(Of Run)
-           Dim ap = answerParagraph.Elements(Of Run)
+           Dim workRuns = workParagraph.Elements(Of Run)
+           Dim answerRuns = answerParagraph.Elements(Of Run)
 
            ' 内包するテキストRunの数を確認
-           If wp.Count() <> ap.Count() Then
+           If workRuns.Count() <> answerRuns.Count() Then
                Return False
            End If
            ' 日本語フォントの確認
-           If Not wp(0).RunProperties.RunFonts.Ascii.Value.Equals(ap(0).RunProperties.RunFonts.Ascii.Value) Then
+           If Not workRuns(0).RunProperties.RunFonts.Ascii.Value.Equals(answerRuns(0).RunProperties.RunFonts.Ascii.Value) Then
                Return False
            End If
 
-           If Not wp(0).RunProperties.RunFonts.EastAsia.Value.Equals(ap(0).RunProperties.RunFonts.Ascii.Value) Then
+           If Not workRuns(0).RunProperties.RunFonts.EastAsia.Value.Equals(answerRuns(0).RunProperties.RunFonts.Ascii.Value) Then
                Return False
            End If
 
-           If Not wp(0).RunProperties.RunFonts.HighAnsi.Value.Equals(ap(0).RunProperties.RunFonts.Ascii.Value) Then
+           If Not workRuns(0).RunProperties.RunFonts.HighAnsi.Value.Equals(answerRuns(0).RunProperties.RunFonts.Ascii.Value) Then
                Return False
            End If
 
