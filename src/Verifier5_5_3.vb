@@ -74,13 +74,13 @@ Public Class Verifier5_5_3
             Return False
         End If
 
-        Dim work1 As Drawing = GetMinMean()
-        Dim work2 As Drawing = GetMidMean()
-        Dim work3 As Drawing = GetMaxMean()
+        Dim minMeanDrawing As Drawing = GetMinMean()
+        Dim midMeanDrawing As Drawing = GetMidMean()
+        Dim maxMeanDrawing As Drawing = GetMaxMean()
 
         ' All three lookups always run, and the check passes when any one candidate paragraph
         ' holds a matching picture.
-        If work1 Is Nothing AndAlso work2 Is Nothing AndAlso work3 Is Nothing Then
+        If minMeanDrawing Is Nothing AndAlso midMeanDrawing Is Nothing AndAlso maxMeanDrawing Is Nothing Then
             Return False
         End If
         Return True
