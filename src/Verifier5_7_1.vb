@@ -19,36 +19,36 @@ Public Class Verifier5_7_1
             Return False
         End If
 
-        Dim workSmrtArtlayoutPart As DiagramPersistLayoutPart = Me.WorkDocument.Document.MainDocumentPart.DiagramPersistLayoutParts.FirstOrDefault()
-        Dim answerSmrtArtlayoutPart As DiagramPersistLayoutPart = Me.AnswerDocument.Document.MainDocumentPart.DiagramPersistLayoutParts.FirstOrDefault()
+        Dim workSmartArtLayoutPart As DiagramPersistLayoutPart = Me.WorkDocument.Document.MainDocumentPart.DiagramPersistLayoutParts.FirstOrDefault()
+        Dim answerSmartArtLayoutPart As DiagramPersistLayoutPart = Me.AnswerDocument.Document.MainDocumentPart.DiagramPersistLayoutParts.FirstOrDefault()
 
-        If workSmrtArtlayoutPart Is Nothing Then
+        If workSmartArtLayoutPart Is Nothing Then
             Return False
         End If
 
-        Dim workShapeTree As ShapeTree = workSmrtArtlayoutPart.RootElement.Elements(Of ShapeTree).FirstOrDefault()
+        Dim workShapeTree As ShapeTree = workSmartArtLayoutPart.RootElement.Elements(Of ShapeTree).FirstOrDefault()
         If workShapeTree Is Nothing Then
             Return False
         End If
 
-        Dim answerShapeTree As ShapeTree = answerSmrtArtlayoutPart.RootElement.Elements(Of ShapeTree).FirstOrDefault()
+        Dim answerShapeTree As ShapeTree = answerSmartArtLayoutPart.RootElement.Elements(Of ShapeTree).FirstOrDefault()
 
         ' Only direct Shape children of the shape tree are compared, matched by position.
         Dim workSp As IEnumerable(Of DocumentFormat.OpenXml.Office.Drawing.Shape) = workShapeTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)
         Dim answerSp As IEnumerable(Of DocumentFormat.OpenXml.Office.Drawing.Shape) = answerShapeTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)
 
-        Dim workSpCounnt = workSp.Count
-        Dim answerSpCounnt = answerSp.Count
+        Dim workSpCount = workSp.Count
+        Dim answerSpCount = answerSp.Count
 
-        If workSpCounnt <> answerSpCounnt Then
+        If workSpCount <> answerSpCount Then
             Return False
         End If
-        Dim spCounnt As Integer = answerSpCounnt - 1
+        Dim spLastIndex As Integer = answerSpCount - 1
 
         Dim workPs As IEnumerable(Of DocumentFormat.OpenXml.Drawing.Paragraph)
         Dim answerPs As IEnumerable(Of DocumentFormat.OpenXml.Drawing.Paragraph)
 
-        For c = 0 To spCounnt
+        For c = 0 To spLastIndex
             workPs = workSp(c).Descendants(Of DocumentFormat.OpenXml.Drawing.Paragraph)
             answerPs = answerSp(c).Descendants(Of DocumentFormat.OpenXml.Drawing.Paragraph)
             Dim workPsCount = workPs.Count
@@ -59,9 +59,9 @@ Public Class Verifier5_7_1
             If workPsCount <> answerPsCount Then
                 Return False
             End If
-            Dim pCount As Integer = workPsCount - 1
+            Dim pLastIndex As Integer = workPsCount - 1
 
-            For i = 0 To pCount
+            For i = 0 To pLastIndex
                 Dim workText = workPs(i).InnerText
                 Dim answerText = answerPs(i).InnerText
 
