@@ -23,18 +23,18 @@ Public Class Verifier5_7_3
 
         ' Header parts are paired by their position in each list, so both documents must list
         ' their headers in the same order.
-        Dim workFirstHeaderParts = WorkDocument.Document.MainDocumentPart.HeaderParts
-        Dim answerFirstHeaderParts = AnswerDocument.Document.MainDocumentPart.HeaderParts
+        Dim workHeaderParts = WorkDocument.Document.MainDocumentPart.HeaderParts
+        Dim answerHeaderParts = AnswerDocument.Document.MainDocumentPart.HeaderParts
 
         '数が異なる場合
-        If workFirstHeaderParts.Count() <> answerFirstHeaderParts.Count() Then
+        If workHeaderParts.Count() <> answerHeaderParts.Count() Then
             Return False
         End If
 
         ' Every pair must match, and the first mismatch ends the check.
-        For index As Integer = 0 To workFirstHeaderParts.Count() - 1
-            Dim workHeader = workFirstHeaderParts(index)
-            Dim answerHeader = answerFirstHeaderParts(index)
+        For index As Integer = 0 To workHeaderParts.Count() - 1
+            Dim workHeader = workHeaderParts(index)
+            Dim answerHeader = answerHeaderParts(index)
 
             If Not IsSameHeader(workHeader, answerHeader) Then Return False
         Next
@@ -271,19 +271,19 @@ Public Class Verifier5_7_3
         End If
 
         '実際の年月日の比較
-        Dim workSdtContentRut = workSdtRun.SdtContentRun
+        Dim workSdtContentRun = workSdtRun.SdtContentRun
         Dim answerSdtContentRun = answerSdtRun.SdtContentRun
 
         ' When neither control has content, the check passes.
-        If (workSdtContentRut Is Nothing) Xor (answerSdtContentRun Is Nothing) Then
+        If (workSdtContentRun Is Nothing) Xor (answerSdtContentRun Is Nothing) Then
             Return False
-        ElseIf (workSdtContentRut Is Nothing) AndAlso (answerSdtContentRun Is Nothing) Then
+        ElseIf (workSdtContentRun Is Nothing) AndAlso (answerSdtContentRun Is Nothing) Then
             Return True
         End If
 
         ' The displayed date is compared as text, so the same day written in another format
         ' fails.
-        If Not workSdtContentRut.InnerText.Equals(answerSdtContentRun.InnerText) Then
+        If Not workSdtContentRun.InnerText.Equals(answerSdtContentRun.InnerText) Then
             Return False
         End If
 
