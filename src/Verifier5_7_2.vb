@@ -11,9 +11,6 @@ Public Class Verifier5_7_2
     ''' </summary>
     Protected Overrides Function VerifyInner() As Boolean
         ' --- 項目： SmartArtの挿入 ---
-        Dim workPageMargin As PageMargin = Me.WorkDocument.PageMargin
-        Dim answerPageMargin As PageMargin = Me.AnswerDocument.PageMargin
-
-        Return Me.ComparePageMargin(workPageMargin, answerPageMargin, 0, 0, 0, 0)
+        Return Me.ComparePageMargin(Me.WorkDocument.PageMargin, Me.AnswerDocument.PageMargin, 0, 0, 0, 0)
     End Function
 End Class
