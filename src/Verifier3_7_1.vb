@@ -34,8 +34,7 @@ Public Class Verifier3_7_1
     Protected Overrides Function VerifyInner() As Boolean
         '課題文書から図形を取得
         Dim workMinMeanDrawing As Drawing = Me.GetMinMean()
-        ' Despite its name, workMaxMeanDrawing is also read from the work document. Each oval must pass
-        ' its own position and size limits.
+        ' Each oval must pass its own position and size limits.
         Dim workMaxMeanDrawing As Drawing = Me.GetMaxMean()
 
         '導線を行った楕円情報がない場合
