@@ -55,10 +55,9 @@ Public Class Verifier1_3_1
 
     Protected Overrides Function VerifyRealInner() As Boolean
 
-        ' Personal is the user's Documents folder, not the desktop, whatever the variable is
-        ' called.
-        Dim desktop As DirectoryInfo = New DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.Personal))
-        Dim exportFile As FileInfo = New FileInfo(Path.Combine(desktop.FullName, TargetFileName))
+        ' Personal is the user's Documents folder.
+        Dim documentsFolder As DirectoryInfo = New DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.Personal))
+        Dim exportFile As FileInfo = New FileInfo(Path.Combine(documentsFolder.FullName, TargetFileName))
 
         ' With no export file, only the document check runs, so this step can pass without an
         ' export.
