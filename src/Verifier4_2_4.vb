@@ -40,9 +40,9 @@ Public Class Verifier4_2_4
         Dim aboveSectionProperty As ParagraphProperties = aboveTextParagraph.ParagraphProperties
         If aboveSectionProperty Is Nothing Then Return False
         ' The sectPr on the paragraph just before the passage closes the previous section. Its
-        ' docGrid is compared later, even though the variable name says below.
-        Dim belowSectionProperty As SectionProperties = aboveSectionProperty.SectionProperties
-        If belowSectionProperty Is Nothing Then Return False
+        ' docGrid is compared later.
+        Dim aboveSectionProperty2 As SectionProperties = aboveSectionProperty.SectionProperties
+        If aboveSectionProperty2 Is Nothing Then Return False
 
 
         'workファイル
@@ -108,7 +108,7 @@ Public Class Verifier4_2_4
         Dim answerColumns = answerBelowSectionProperty2.Elements(Of Columns)().FirstOrDefault()
 
         '行送りが一致しない場合、NG
-        Dim workDocGrid = belowSectionProperty.Elements(Of DocGrid)().FirstOrDefault()
+        Dim workDocGrid = aboveSectionProperty2.Elements(Of DocGrid)().FirstOrDefault()
         Dim answerDocGrid = answerAboveSectionProperty2.Elements(Of DocGrid)().FirstOrDefault()
         If Not IsSameVal_OpenXmlSimpleType(workDocGrid.LinePitch, answerDocGrid.LinePitch, Nothing) Then Return False
         'グリッド線の種類が異なっていたらNG
