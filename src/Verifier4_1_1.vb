@@ -13,20 +13,20 @@ Public Class Verifier4_1_1
     Protected Overrides Function VerifyInner() As Boolean
         '指摘事項のコメント「完了」に印がついていること
         '指摘事項のコメント「完了」に印がついていないこと
-        Dim oCommentEx = WorkDocument.Document.
+        Dim commentsEx = WorkDocument.Document.
             MainDocumentPart.WordprocessingCommentsExPart.CommentsEx
 
         ' Entry order in the comments-extended part decides which comment is which. The first
         ' entry must be marked done and the second must not be.
-        Dim foundFirstCommentEx = CType(oCommentEx(0), Office2013.Word.CommentEx)
+        Dim foundFirstCommentEx = CType(commentsEx(0), Office2013.Word.CommentEx)
 
-        If foundFirstCommentEx.Done.Value = False Then 'Erstcomment 
+        If foundFirstCommentEx.Done.Value = False Then '1つ目のコメント
             Return False
         End If
 
-        Dim foundSecondCommentEx = CType(oCommentEx(1), Office2013.Word.CommentEx)
+        Dim foundSecondCommentEx = CType(commentsEx(1), Office2013.Word.CommentEx)
 
-        If foundSecondCommentEx.Done.Value = True Then 'Zwaitのcomment  done comment
+        If foundSecondCommentEx.Done.Value = True Then '2つ目のコメント
             Return False
         ElseIf WorkOfficeManager.LastStatus.ShowComments = False Then
             Return False
