@@ -102,9 +102,9 @@ Public Class Verifier2_2_1
             Dim am3d_UpAttrValDy As String = Am3d_Up.Attributes("dy").Value
             Dim am3d_UpAttrValDx As String = Am3d_Up.Attributes("dx").Value
 
-            Dim am3d_LookAttAttrValZ As String = Am3d_LookAt.Attributes("z").Value
-            Dim am3d_LookAttAttrValY As String = Am3d_LookAt.Attributes("y").Value
-            Dim am3d_LookAttAttrValX As String = Am3d_LookAt.Attributes("x").Value
+            Dim am3d_LookAtAttrValZ As String = Am3d_LookAt.Attributes("z").Value
+            Dim am3d_LookAtAttrValY As String = Am3d_LookAt.Attributes("y").Value
+            Dim am3d_LookAtAttrValX As String = Am3d_LookAt.Attributes("x").Value
             Dim am3d_PerspectiveAttrValFov As String = Am3d_Perspective.Attributes("fov").Value
         Next
         Dim answerCameraTag As XmlNodeList = answerXmlDocument.GetElementsByTagName("am3d:camera")
@@ -126,9 +126,9 @@ Public Class Verifier2_2_1
             Dim Am3d_UpAttrValDy As String = Am3d_Up.Attributes("dy").Value
             Dim Am3d_UpAttrValDx As String = Am3d_Up.Attributes("dx").Value
 
-            Dim Am3d_LookAttAttrValZ As String = Am3d_LookAt.Attributes("z").Value
-            Dim Am3d_LookAttAttrValY As String = Am3d_LookAt.Attributes("y").Value
-            Dim Am3d_LookAttAttrValX As String = Am3d_LookAt.Attributes("x").Value
+            Dim Am3d_LookAtAttrValZ As String = Am3d_LookAt.Attributes("z").Value
+            Dim Am3d_LookAtAttrValY As String = Am3d_LookAt.Attributes("y").Value
+            Dim Am3d_LookAtAttrValX As String = Am3d_LookAt.Attributes("x").Value
         Next
         ' Every check compares OuterXml strings ordinally, so attribute order, prefixes and number
         ' text must match exactly. For example, x="0" and x="0.0" count as different.

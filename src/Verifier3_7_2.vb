@@ -77,7 +77,7 @@ Public Class Verifier3_7_2
         xdoc.XmlResolver = Nothing
         xdoc.Load(openXmlPart.GetStream)
 
-        Dim OpenXmlELementList As New List(Of T)
+        Dim OpenXmlElementList As New List(Of T)
         ' This matches the qualified name as written in the part, prefix included, such as "w:r".
         Dim nodeList As XmlNodeList = xdoc.GetElementsByTagName(tagName)
 
@@ -90,11 +90,11 @@ Public Class Verifier3_7_2
 
         For i As Integer = 0 To nodeList.Count - 1
             Dim n As XmlNode = nodeList(i)
-            OpenXmlELementList.Add(
+            OpenXmlElementList.Add(
                 CType(OpenXmlElementConstructorInfo.Invoke(
                         New List(Of Object)(New Object() {n.OuterXml}).ToArray),
                     T))
         Next
-        Return OpenXmlELementList
+        Return OpenXmlElementList
     End Function
 End Class
