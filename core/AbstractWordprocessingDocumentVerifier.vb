@@ -44,7 +44,7 @@ Namespace Core
         End Function
 
         ''' <summary>
-        ''' 課題の検証（オーバーライド元: AbstractOpenXmlDocumentVerifier）
+        ''' 課題の検証
         ''' </summary>
         Protected MustOverride Function VerifyInner() As Boolean
 

@@ -25,7 +25,7 @@ Public Class Verifier1Tests
     End Sub
 
     ''' <summary>A SmartArt shape's text.</summary>
-    Private Shared Function Said(text As String) As String
+    Private Shared Function ShapeText(text As String) As String
         Return "<dsp:txBody><a:p><a:r><a:t>" & text & "</a:t></a:r></a:p></dsp:txBody>"
     End Function
 
@@ -39,7 +39,7 @@ Public Class Verifier1Tests
     Public Sub Verifier1_1_1()
         Dim label As String = "<dgm:fillClrLst><a:schemeClr val=""accent1""/></dgm:fillClrLst></dgm:styleLbl>"
         Dim answer As String = MakeDocument(P(""), Sub(m)
-            AddSmartArt(m, Said("資産"))
+            AddSmartArt(m, ShapeText("資産"))
             WritePart(m.AddNewPart(Of DiagramColorsPart)(), "<dgm:colorsDef><dgm:catLst><dgm:cat type=""accent1"" pri=""11200""/></dgm:catLst>" &
                       "<dgm:styleLbl name=""node0"">" & label & "<dgm:styleLbl name=""node1"">" & label & "</dgm:colorsDef>")
         End Sub)
@@ -147,10 +147,10 @@ Public Class Verifier1Tests
 
     <Fact>
     Public Sub Verifier1_4_1()
-        Dim answer As String = MakeDocument(P(""), Sub(m) AddSmartArt(m, Said("資産"), Said("負債")))
+        Dim answer As String = MakeDocument(P(""), Sub(m) AddSmartArt(m, ShapeText("資産"), ShapeText("負債")))
         Assert.True(Grade(New Verifier1_4_1(), answer, answer))
         ' A shape's text left unchanged
-        Assert.False(Grade(New Verifier1_4_1(), MakeDocument(P(""), Sub(m) AddSmartArt(m, Said("資産"), Said("テキスト"))), answer))
+        Assert.False(Grade(New Verifier1_4_1(), MakeDocument(P(""), Sub(m) AddSmartArt(m, ShapeText("資産"), ShapeText("テキスト"))), answer))
     End Sub
 
     <Fact>
@@ -182,15 +182,15 @@ Public Class Verifier1Tests
     <Fact>
     Public Sub Verifier1_5_1()
         Dim body As String = P("果物などで、食物繊維やビタミンを摂取します。") & "<w:p><w:r><w:drawing><wp:inline/></w:drawing></w:r></w:p>" & P("3つの栄養素")
-        Dim answer As String = MakeDocument(body, Sub(m) AddSmartArt(m, Said("炭水化物")))
+        Dim answer As String = MakeDocument(body, Sub(m) AddSmartArt(m, ShapeText("炭水化物")))
         Assert.True(Grade(New Verifier1_5_1(), answer, answer))
         ' No SmartArt inserted
         Assert.False(Grade(New Verifier1_5_1(), MakeDocument(body), answer))
         ' An empty paragraph before the SmartArt's paragraph
-        Dim work As String = MakeDocument(body.Replace("</w:p><w:p><w:r><w:drawing>", "</w:p><w:p/><w:p><w:r><w:drawing>"), Sub(m) AddSmartArt(m, Said("炭水化物")))
+        Dim work As String = MakeDocument(body.Replace("</w:p><w:p><w:r><w:drawing>", "</w:p><w:p/><w:p><w:r><w:drawing>"), Sub(m) AddSmartArt(m, ShapeText("炭水化物")))
         Assert.True(Grade(New Verifier1_5_1(), work, answer))
         ' No marker paragraph after the SmartArt
-        Assert.False(GradeWithoutThrowing(New Verifier1_5_1(), MakeDocument(body.Replace(P("3つの栄養素"), ""), Sub(m) AddSmartArt(m, Said("炭水化物"))), answer))
+        Assert.False(GradeWithoutThrowing(New Verifier1_5_1(), MakeDocument(body.Replace(P("3つの栄養素"), ""), Sub(m) AddSmartArt(m, ShapeText("炭水化物"))), answer))
     End Sub
 
     <Fact>
